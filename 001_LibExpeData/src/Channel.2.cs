@@ -6,24 +6,8 @@ namespace LibExpeData
     /// <summary>
     /// Channel representation for file
     /// </summary>
-    public class Channel
+    public partial class Channel
     {
-        /// <summary>
-        /// Channel name. 24 bytes truncated.
-        /// </summary>
-        public string Name { get; set; }
-        /// <summary>
-        /// Channel Units. 16 bytest truncated.
-        /// </summary>
-        public string Units { get; set; }
-        /// <summary>
-        /// Channel instrument details. 32 bytes truncated.
-        /// </summary>
-        public string Instrument { get; set; }
-        /// <summary>
-        /// Unused additional peice of data.
-        /// </summary>
-        public byte[] Extra { get; set; }
         /// <summary>
         /// Converts channel to a byte array
         /// </summary>

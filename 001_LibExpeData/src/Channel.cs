@@ -7,7 +7,7 @@ namespace LibExpeData
     /// <summary>
     /// Describes a channel of recorded data
     /// </summary>
-    public class Channel
+    public partial class Channel
     {
         /// <summary>
         /// Channel name
@@ -27,22 +27,6 @@ namespace LibExpeData
         public byte[] Extra = new byte[196];
 
         /// <summary>
-        /// Converts a Channel class into the binary data structure required by the Expedata Footer.
-        /// </summary>
-        /// <returns>
-        /// A 268 byte array containing channel metadata.
-        /// </returns>
-        public byte[] ToByteArray()
-        {
-            byte[] array = new byte[268];
-            Encoding.ASCII.GetBytes(Name.PadRight(24)).CopyTo(array, 0);
-            Encoding.ASCII.GetBytes(Units.PadRight(16)).CopyTo(array, 24);
-            Encoding.ASCII.GetBytes(Instrument.PadRight(32)).CopyTo(array, 40);
-            Extra.CopyTo(array, 72);
-            return array;
-        }
-
-        /// <summary>
         /// Provides string representation of the Channel's name.
         /// </summary>
         /// <returns>
@@ -57,7 +41,7 @@ namespace LibExpeData
     /// <summary>
     /// Represents basic information for an individual ExpeData file.
     /// </summary>
-    public abstract class ExpeData : IDisposable
+    public abstract partial class ExpeData : IDisposable
     {
         /// <summary>
         /// Magic number determining file type.  Always 1003.
@@ -390,7 +374,5 @@ namespace LibExpeData
         }
 
         protected ExpeData() { }
-
-        public abstract void Dispose();
     }
 }

@@ -109,8 +109,9 @@ Partial Public Class FrmSplitALVAREL
         _fileLog = NLog.LogManager.GetLogger("File")
         _fileLog.Trace(Me.Text)
 
-        ' Sets the buttons from the current macro state before the configuration is read.
-        Update_Macro_RunStop_Buttons()
+        ' Sets the buttons from the current macro state before the configuration is read, then
+        ' keeps them following it.
+        InitializeUIUpdateTimer()
 
         'check if application data directories are present and create them if they do not exist
         AppDir = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ZalroRia"

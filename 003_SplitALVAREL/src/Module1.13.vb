@@ -1,4 +1,5 @@
 Imports System.Windows.Forms.DataVisualization.Charting
+Imports CompareMethod = Microsoft.VisualBasic.CompareMethod
 Imports LibDataAnalysis
 
 Partial Module Module1

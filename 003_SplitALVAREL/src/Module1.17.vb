@@ -24,18 +24,18 @@ Partial Module Module1
         Dim Ch As Integer
 
         'track current running macro in case of invoking a macro from within a macro
-        CallingMacroNumber = ThisMacro
+        CallingMacroNumber = Macro.ThisMacro
 
         ' Cleared at entry and again at exit, so each run, nested or not, starts and ends with
         ' marker errors reported.
-        IgnoreMarkerErrors = False
+        Macro.IgnoreMarkerErrors = False
 
         'first resolve any macro call within this macro
         'Recursive parameter replaces old code that used to search for external macro calls, now always true
         MyMacro = Trim(MyMacro)
         ' An empty macro returns -1, the same as a completed one.
         If MyMacro = "" Then Return -1
-        If JumpToEnd = True Then Return -1 'don't interpret if jump-to-end is called
+        If Macro.JumpToEnd = True Then Return -1 'don't interpret if jump-to-end is called
         MyMacro = ReplaceCalls(MyMacro, 0) 'check to see if MyMacro contains a call to an internal macro in the collection and replace it with the stored macro
 
         FrmSplitALVAREL.TxtMacro.Text = MyMacro 'show current macro in case macro display form is open
@@ -58,12 +58,12 @@ Partial Module Module1
             ' Lets the status label repaint and pending UI events run before Cancel is checked
             ' below.
             Application.DoEvents()
-            ThisLine = I
-            FrmSplitALVAREL.ToolStripStatusLabel1.Text = "Macro" & Str(ThisMacro) & " line" & Str(I) & " " & Trim(MacroLines(I))
+            Macro.ThisLine = I
+            FrmSplitALVAREL.ToolStripStatusLabel1.Text = "Macro" & Str(Macro.ThisMacro) & " line" & Str(I) & " " & Trim(MacroLines(I))
             Application.DoEvents()
             CurrentLine = Trim(MacroLines(I))
-            If Cancel = True Then Exit For
-            If JumpToEnd = True Then Exit For
+            If Macro.Cancel = True Then Exit For
+            If Macro.JumpToEnd = True Then Exit For
 
             'first check for instructions to skip
             Skip = False
@@ -92,11 +92,11 @@ Partial Module Module1
             End If
 
             If LCase(CurrentLine) = "stop" Then
-                Answer = MsgBox("STOP command found on macro line" & Str(ThisLine) & "." & vbNewLine & vbNewLine & "Click OK to continue, or CANCEL to quit the macro and" & vbNewLine & "open an editable dialog showing the STOP location.", vbOKCancel + vbCritical, "Macro STOP")
+                Answer = MsgBox("STOP command found on macro line" & Str(Macro.ThisLine) & "." & vbNewLine & vbNewLine & "Click OK to continue, or CANCEL to quit the macro and" & vbNewLine & "open an editable dialog showing the STOP location.", vbOKCancel + vbCritical, "Macro STOP")
                 ' After OK, the STOP line is not marked skipped and is still passed to Interpret
                 ' below.
                 If Answer = vbCancel Then
-                    Cancel = True
+                    Macro.Cancel = True
                     Exit For
                 End If
             End If
@@ -105,7 +105,7 @@ Partial Module Module1
             ' it.
             If LCase(CurrentLine) = "exit for" Then
                 Skip = True
-                LeaveLoop = True
+                Macro.LeaveLoop = True
                 Return -1
             End If
             If LCase(Strings.Left(CurrentLine, 10)) = "run_macro " And Len(CurrentLine) >= 11 Then
@@ -124,12 +124,12 @@ Partial Module Module1
                 ' positive value only comes from a missing run_macro target on a line after the
                 ' first. A cancelled nested run has already set Cancel itself.
                 If MacroLoaded > 0 Then
-                    Cancel = True
+                    Macro.Cancel = True
                     Exit For
                 End If
                 ' Restored so that status text and STOP messages name this macro again after the
                 ' nested run.
-                ThisMacro = CallingMacroNumber 'reset current macro to current
+                Macro.ThisMacro = CallingMacroNumber 'reset current macro to current
             End If
 
             If LCase(Strings.Left(CurrentLine, 5)) = "goto " And Len(CurrentLine) > 5 Then
@@ -152,9 +152,9 @@ Partial Module Module1
                         Search = Search + 1
                     Loop Until Search = UBound(MacroLines)
                     If Found Then
-                        If Cancel = False Then I = Search
+                        If Macro.Cancel = False Then I = Search
                     Else
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("Label " & Strings.Left(TempString, Len(TempString) - 1) & " not found.", vbCritical)
                     End If
                 End If
@@ -168,7 +168,7 @@ Partial Module Module1
                     y = InStr(6, CurrentLine, "}")
                     z = InStr(CurrentLine, " = ")
                     If y < 7 Or z < 8 Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR... TO syntax error.", vbCritical)
                         Exit For
                     End If
@@ -187,7 +187,7 @@ Partial Module Module1
 
                     'look for end value
                     If InStr(LCase(CurrentLine), " to ") < 1 Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR " & ForVariable & " without TO.", vbCritical)
                         Exit For
                     End If
@@ -214,13 +214,13 @@ Partial Module Module1
                     Next
 
                     If y > 0 Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR " & ForVariable & ": invalid nesting.", vbCritical)
                         Exit For
                     End If
 
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR " & ForVariable & " without NEXT " & ForVariable & ".", vbCritical)
                         Exit For
                     End If
@@ -252,7 +252,7 @@ Partial Module Module1
                     ' c', the start becomes 49, the code of '1'. DeltaT holds the end value here.
                     If Start = Missing Or DeltaT = Missing Then 'numeric values not provided, check for letter or number amd convert to(ascii)
                         If Len(CharStart) > 1 Or Len(CharEnd) > 1 Then 'not valid
-                            Cancel = True
+                            Macro.Cancel = True
                             MsgBox("FOR " & ForVariable & ": improper variables.", vbCritical)
                             Exit For
                         End If
@@ -261,7 +261,7 @@ Partial Module Module1
                         ' Only the end character is range-checked. It must be at most 'z' and
                         ' outside the codes between 'Z' and 'a'.
                         If DeltaT > 122 Or (DeltaT > 90 And DeltaT < Strings.Asc("a")) Then
-                            Cancel = True
+                            Macro.Cancel = True
                             MsgBox("FOR " & ForVariable & ": improper variables.", vbCritical)
                             Exit For
                         End If
@@ -276,7 +276,7 @@ Partial Module Module1
                         ' A zero step would never reach the end value, so it is refused before the
                         ' loop starts.
                         If StepSize = 0 Then
-                            Cancel = True
+                            Macro.Cancel = True
                             MsgBox("Illegal step size of 0 in FOR-NEXT.", vbCritical)
                             Exit For
                         End If
@@ -293,7 +293,7 @@ Partial Module Module1
 
                     'loop through the sequence
                     If LoopString = "" Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR " & ForVariable & " without NEXT " & ForVariable & ".", vbCritical)
                         Exit For
                     End If
@@ -301,7 +301,7 @@ Partial Module Module1
                     ' Index is Single and counts down with a negative step. There are no passes
                     ' when the start is already past the end in the step direction.
                     For Index = Start To DeltaT Step StepSize
-                        LeaveLoop = False
+                        Macro.LeaveLoop = False
                         ' LoopString is overwritten, so calls replaced here stay replaced for
                         ' later passes.
                         LoopString = ReplaceCalls(LoopString, 0)
@@ -315,12 +315,12 @@ Partial Module Module1
                         End If
 
 
-                        Debug.Print(SingleMacro & vbCrLf & Str(LeaveLoop))
+                        Debug.Print(SingleMacro & vbCrLf & Str(Macro.LeaveLoop))
                         MacroLoaded = InterpretThisMacro(SingleMacro, False, False, True)
-                        Debug.Print(SingleMacro & vbCrLf & Str(LeaveLoop))
-                        If Cancel = True Then Exit For
-                        If LeaveLoop Then
-                            LeaveLoop = False
+                        Debug.Print(SingleMacro & vbCrLf & Str(Macro.LeaveLoop))
+                        If Macro.Cancel = True Then Exit For
+                        If Macro.LeaveLoop Then
+                            Macro.LeaveLoop = False
                             Exit For
                         End If
                     Next
@@ -343,7 +343,7 @@ Partial Module Module1
                         End If
                     Next
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR time_intervals without NEXT time_intervals.", vbCritical)
                     End If
 
@@ -352,17 +352,17 @@ Partial Module Module1
                     Dim EndTime As String
                     If Lines > 0 Then StartTime = Trim(Strings.Mid(TempString, 1, Lines))
                     If StartTime = "" Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("No start time specified.", vbCritical)
                     End If
                     Lines = InStr(LCase(CurrentLine), " to ")
                     If Lines < 2 Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("No TO.", vbCritical)
                     End If
                     EndTime = Trim(Strings.Mid(CurrentLine, Lines + 3, Len(CurrentLine)))
                     If EndTime = "" Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("No end time specified.", vbCritical)
                     End If
                     Dim FirstSample As Integer
@@ -404,7 +404,7 @@ Partial Module Module1
                         Interpret_Select(TempString)
 
                         MacroLoaded = InterpretThisMacro(CommandFor, False, False, True)
-                        If Cancel Then Exit Do
+                        If Macro.Cancel Then Exit Do
                         SvTimeSample = EvTimeSample
                     Loop
 
@@ -426,18 +426,18 @@ Partial Module Module1
                         End If
                     Next
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR marker_pair without NEXT marker_pair.", vbCritical)
                     End If
 
                     TempString = Trim(Strings.Mid(CurrentLine, 16, Len(CurrentLine)))
                     If TempString = "" Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("No markers specified.", vbCritical)
                     End If
                     Lines = InStr(LCase(TempString), " to ")
                     If Lines < 2 Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("No TO.", vbCritical)
                     End If
                     NextFound = False
@@ -472,7 +472,7 @@ Partial Module Module1
                     ' NextFound is reused as a parse flag and either marker can set it. This error
                     ' fires only when neither marker parses.
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR marker_pair syntax error.", vbCritical)
                     End If
 
@@ -490,7 +490,7 @@ Partial Module Module1
                             Interpret_Select(TempString)
                             MacroLoaded = InterpretThisMacro(CommandFor, False, False, True)
                         End If
-                        If Cancel Then Exit For
+                        If Macro.Cancel Then Exit For
                     Next
 
                     I = EndOfLoop
@@ -511,13 +511,13 @@ Partial Module Module1
                         End If
                     Next
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR more marker without NEXT marker.", vbCritical)
                     End If
 
                     TempString = Trim(Strings.Mid(CurrentLine, 16, Len(CurrentLine)))
                     If TempString = "" Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("No marker specified.", vbCritical)
                     End If
 
@@ -542,7 +542,7 @@ Partial Module Module1
                     End If
 
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR more marker syntax error.", vbCritical)
                     End If
 
@@ -557,7 +557,7 @@ Partial Module Module1
                     Do
                         DoItAgain = Exists_Marker(Chr(Marker1AscII), False, True)
                         If DoItAgain Then MacroLoaded = InterpretThisMacro(CommandFor, False, False, True)
-                        If Cancel Then Exit Do
+                        If Macro.Cancel Then Exit Do
                     Loop Until DoItAgain = False
 
                     I = EndOfLoop
@@ -578,7 +578,7 @@ Partial Module Module1
                         End If
                     Next
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR MORE criterion_values without NEXT criterion_value.", vbCritical)
                     End If
 
@@ -594,10 +594,10 @@ Partial Module Module1
                     ' normal end of the sequence must therefore come from the cursor ending up
                     ' unselected.
                     Do
-                        If Cancel Then Exit Do
+                        If Macro.Cancel Then Exit Do
                         NextFound = Interpret_SelectCriterion(TempString)
                         If Not NextFound Then
-                            Cancel = True
+                            Macro.Cancel = True
                             Exit Do
                         End If
                         If zCursor.Selected Then
@@ -622,13 +622,13 @@ Partial Module Module1
                         End If
                     Next
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR more marker_pairs without NEXT marker_pair.", vbCritical)
                     End If
 
                     TempString = Trim(Strings.Mid(CurrentLine, 22, Len(CurrentLine)))
                     If TempString = "" Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("No markers specified.", vbCritical)
                     End If
                     Lines = InStr(LCase(TempString), " ")
@@ -668,7 +668,7 @@ Partial Module Module1
                     End If
 
                     If Not NextFound Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("FOR more marker_pairs syntax error.", vbCritical)
                     End If
 
@@ -693,7 +693,7 @@ Partial Module Module1
                         TimeSample = GetMarkerPosition(TimeSample + 1, Marker2ASCII, 0, False)
                         If TimeSample >= 0 Then Found2 = True
                         If Found1 = True And Found2 = True Then MacroLoaded = InterpretThisMacro(CommandFor, False, False, True)
-                        If Cancel Then Exit Do
+                        If Macro.Cancel Then Exit Do
                     Loop Until Found1 = False Or Found2 = False
 
                     I = EndOfLoop
@@ -717,7 +717,7 @@ Partial Module Module1
                     ' means there is no matching end.
                     EndOfIf = Get_EndIf(I + 1, MacroLines)
                     If EndOfIf < I + 1 Then
-                        Cancel = True
+                        Macro.Cancel = True
                         MsgBox("Missing 'end if'.", vbCritical)
                     End If
 
@@ -753,7 +753,7 @@ Partial Module Module1
                     Select Case Condition
                         Case "exists_in_remarks"
                             If Len(TempString) < 1 Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("Exists_in_Remarks: No string specified.", vbCritical)
                             End If
                             ' Case-insensitive substring test of the whole argument text against
@@ -761,12 +761,12 @@ Partial Module Module1
                             ExistsReturn = InStr(LCase(ALVAREL.Remarks), LCase(TempString)) > 0
                         Case "exists_analysis", "exists_parameter"
                             If Len(TempString) < 1 Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("Exists_Analysis/parameter: No analysis or parameter name specified.", vbCritical)
                             End If
                             ExistsReturn = False
-                            For J = 0 To UBound(Analysis)
-                                If LCase(Analysis(J)) = LCase(TempString) Then
+                            For J = 0 To UBound(Macro.Analysis)
+                                If LCase(Macro.Analysis(J)) = LCase(TempString) Then
                                     ExistsReturn = True
                                     Exit For
                                 End If
@@ -822,7 +822,7 @@ Partial Module Module1
                                     TempString = Strings.Mid(TempString, 1, Lines - 1)
                                 End If
                             Else 'not a prefixable channel name
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("Channel " & TempString & vbNewLine & "No prefixable channel specified.", vbCritical)
                             End If
                             TempString = LCase(TempString & "_")
@@ -836,13 +836,13 @@ Partial Module Module1
 
                         Case "exists_channel_suffix", "exists_suffix"
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No channel suffix specified.", vbCritical)
                             End If
                             Lines = InStr(TempString, " ")
                             If Lines > 0 Then TempString = Trim(Strings.Left(TempString, Lines))
                             If Not IsNumeric(TempString) Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("Non-numeric channel suffix found.", vbCritical)
                             End If
                             Lines = Val(TempString)
@@ -862,10 +862,10 @@ Partial Module Module1
                             Next
                         Case "batch_start", "start_batch"
                             ' True only on the first item of a batch run.
-                            ExistsReturn = ((Batching = True) And (BatchIndex = 1))
+                            ExistsReturn = ((Macro.Batching = True) And (Macro.BatchIndex = 1))
                         Case "exists_channel_title", "exists_channel"
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No channel specified.", vbCritical)
                             End If
                             TempString = Trim(TempString)
@@ -875,7 +875,7 @@ Partial Module Module1
                             ExistsReturn = (Chno >= 0)
                         Case "no_channel_title", "no_channel"
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No channel specified.", vbCritical)
                             End If
                             Lines = InStr(TempString, " ")
@@ -887,7 +887,7 @@ Partial Module Module1
 
                             Dim ChannelCount As Integer
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No channel specified.", vbCritical)
                             End If
                             Dim ChannelArray() As String
@@ -907,7 +907,7 @@ Partial Module Module1
                             ExistsReturn = Bad = 0
                         Case "exists_column_title", "exists_column"
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No column specified.", vbCritical)
                             End If
                             Chno = MatchColumnTitle(TempString)
@@ -915,7 +915,7 @@ Partial Module Module1
                         Case "exist_column_titles", "exist_columns"
                             Dim ChannelCount As Integer
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No column(s) specified.", vbCritical)
                             End If
                             Dim ChannelArray() As String
@@ -933,7 +933,7 @@ Partial Module Module1
                             ExistsReturn = Bad = 0
                         Case "exists_marker"
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No marker specified.", vbCritical)
                             End If
                             Lines = InStr(TempString, " ")
@@ -941,7 +941,7 @@ Partial Module Module1
                             ExistsReturn = Exists_Marker(TempString, False, False)
                         Case "exists_marker_pair"
                             If TempString = "" Then
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("No marker(s) specified.", vbCritical)
                             End If
                             Lines = InStr(TempString, " ")
@@ -964,7 +964,7 @@ Partial Module Module1
                                 Condition = Trim(LCase(Condition))
                                 'check for any additional parentheses that might indicate a complex condition: not allowed
                                 If InStr(Condition, ")") > 0 Or InStr(Condition, "(") > 0 Then
-                                    Cancel = True
+                                    Macro.Cancel = True
                                     MsgBox("Complex conditionals not allowed: '" & Condition & "'.", vbCritical)
                                 End If
                                 Dim [Operator] As String
@@ -981,7 +981,7 @@ Partial Module Module1
                                 If [Operator] = "" And InStr(Condition, ">") > 1 Then [Operator] = ">"
                                 If [Operator] = "" And InStr(Condition, "<") > 1 Then [Operator] = "<"
                                 If [Operator] = "" Then
-                                    Cancel = True
+                                    Macro.Cancel = True
                                     MsgBox("syntax error in conditional: '" & Condition & "'.", vbCritical)
                                 End If
                                 Lines = InStr(Condition, [Operator])
@@ -989,7 +989,7 @@ Partial Module Module1
                                 Dim CP2 As String
                                 CP1 = Strings.Mid(Condition, 1, Lines - 1)
                                 If Len(Condition) < Lines + Len([Operator]) Then
-                                    Cancel = True
+                                    Macro.Cancel = True
                                     MsgBox("syntax error in conditional: '" & Condition & "'.", vbCritical)
                                 End If
                                 ' CP2 starts one character past the end of the operator, so the
@@ -1018,7 +1018,7 @@ Partial Module Module1
                                 ' GetValue reports Missing for text it cannot read as a number,
                                 ' and that is treated as a syntax error.
                                 If Value1 = Missing Or Value2 = Missing Then
-                                    Cancel = True
+                                    Macro.Cancel = True
                                     MsgBox("syntax error in conditional: '" & [Operator] & "'.", vbCritical)
                                 End If
                                 Select Case [Operator]
@@ -1035,11 +1035,11 @@ Partial Module Module1
                                     Case "<="
                                         ExistsReturn = (Value1 <= Value2)
                                     Case Else
-                                        Cancel = True
+                                        Macro.Cancel = True
                                         MsgBox("syntax error in conditional: '" & [Operator] & "'.", vbCritical)
                                 End Select
                             Else
-                                Cancel = True
+                                Macro.Cancel = True
                                 MsgBox("Cannot interpret conditional:" & vbNewLine & "'" & Condition & "' not recognized.", vbCritical)
                             End If
 
@@ -1047,7 +1047,7 @@ Partial Module Module1
 
                     ' Every condition error above only sets Cancel and lets evaluation carry on.
                     ' This return makes sure none of the IF body runs in that case.
-                    If Cancel Then Return 0
+                    If Macro.Cancel Then Return 0
 
                     CommandIf = ""
                     For J = I + 1 To EndOfIf - 1
@@ -1071,13 +1071,13 @@ Partial Module Module1
                     ' JumpToEnd is checked at entry and on every line, so every active nesting
                     ' level stops. It is never cleared in this function, so later calls return -1
                     ' at once until it is reset elsewhere.
-                    JumpToEnd = True
+                    Macro.JumpToEnd = True
                     Exit For
                 Case "endif", "end if" 'probably rare and unneccessary, but provided just in case
                     Skip = True 'there should always be a previous if in which case nothing happens, unless Stop Here case was imposed.
                 Case Else
                     If Mid(CurrentLine, 1, 4) = "sub " Then  'this should be a sub reached by catching/flowing into it, so declare End of Macro. Probably wrong, just to help debug
-                        JumpToEnd = True
+                        Macro.JumpToEnd = True
                         Exit For
                     End If
             End Select
@@ -1090,21 +1090,21 @@ Partial Module Module1
                     MsgBox("INTERPRET error, command " & CurrentLine)
                     Dim log As NLog.Logger = NLog.LogManager.GetCurrentClassLogger
                     log.Error("INTERPRET error, command: " & CurrentLine)
-                    Cancel = True
+                    Macro.Cancel = True
                 End If
             End If
-            If Cancel Then Exit For
+            If Macro.Cancel Then Exit For
             ' Records the last line handled so the final status text can show it.
             EndOfLoop = I
         Next
-        IgnoreMarkerErrors = False
-        TempString = "Macro" & Str(ThisMacro) & " line" & Str(I)
+        Macro.IgnoreMarkerErrors = False
+        TempString = "Macro" & Str(Macro.ThisMacro) & " line" & Str(I)
         Sw.Stop()
         ' The guard keeps the index in range when EndOfLoop points past the last line.
         If EndOfLoop <= UBound(MacroLines) Then TempString = TempString & " " & MacroLines(EndOfLoop) & " (completed, took " & Format(Sw.ElapsedMilliseconds / 1000, "#.000") & " seconds)"
         FrmSplitALVAREL.ToolStripStatusLabel1.Text = TempString
-        If JumpToEnd Then Return -1
-        If Cancel Then Return 0
+        If Macro.JumpToEnd Then Return -1
+        If Macro.Cancel Then Return 0
         Return -1
     End Function
 

@@ -271,7 +271,7 @@ Partial Public Module Module1
 
         If AnyCase Then
             ' Both the requested code and each marker code are upper-cased, so 'a' and 'A' match.
-            i = Asc(UCase$(Chr(ASCIICode)))
+            i = Asc(UCase(Chr(ASCIICode)))
             ASCIICode = i
         End If
 

@@ -8,11 +8,6 @@ Imports Microsoft.Office.Interop
 
 Partial Module Module1
 
-    ''' <summary>
-    ''' Also the exclusive upper bound (128) for numeric marker codes in ReturnMarker.
-    ''' </summary>
-    Public Const MyDarkRed As Integer = &H80
-
     'Main Structures
 
 

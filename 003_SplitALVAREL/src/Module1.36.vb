@@ -7,21 +7,6 @@ Imports System.Windows.Forms.DataVisualization.Charting
 
 
 Partial Public Module Module1
-    Public Const MyDarkRed As Integer = &H80&
-    Public Const MyRed As Integer = &HFF&
-    Public Const MyPink As Integer = &HFF00FF
-    Public Const MyOrange As Integer = &H66FF&
-    Public Const MyLightOrange As Integer = &H99FF&
-    Public Const MyLime As Integer = &HCC99&
-    Public Const MyYellow As Integer = &HFFFF&
-    Public Const MyGreen As Integer = &H8000&
-    Public Const MyTeal As Integer = &H808000
-    Public Const MyBlue As Integer = &HFF0000
-    Public Const MyPaleBlue As Integer = &HFFCC99
-    Public Const MyBlueGrey As Integer = &H996666
-    Public Const MyViolet As Integer = &H800080
-    Public Const MyLavender As Integer = &HFF99CC
-    Public Const MyGrey50 As Integer = &H808080
 
     Public Function ExistsSuffix(ByVal Suffix As Integer) As Boolean
         Dim j As Integer, zChannel As String, zTarget As String, Found As Integer

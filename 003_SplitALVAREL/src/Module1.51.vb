@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Math
 Imports System.Windows.Forms.DataVisualization.Charting
+Imports CompareMethod = Microsoft.VisualBasic.CompareMethod
 Imports LibDataAnalysis
 Imports LibDataAnalysis.Filtering
 Imports LibDataAnalysis.ProcessTimeSeries

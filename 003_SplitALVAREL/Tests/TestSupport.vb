@@ -1,0 +1,93 @@
+Imports System.Drawing
+
+''' <summary>
+''' Shared set-up for the program's tests: shows the main form once (its Load reads the config),
+''' writes small data files with LibExpeData's writer, opens them through File > Reopen and
+''' closes any message box the program raises, so no test waits on a user.
+''' </summary>
+<TestClass>
+Public Class TestSupport
+
+    Public Shared WorkDir As String
+    Private Shared WithEvents _dismissTimer As Timer
+
+    <AssemblyInitialize>
+    Public Shared Sub Init(context As TestContext)
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        WorkDir = Path.Combine(Path.GetTempPath(), "alvarel-tests-" & Process.GetCurrentProcess().Id)
+        Directory.CreateDirectory(WorkDir)
+        _dismissTimer = New Timer With {.Interval = 200}
+        _dismissTimer.Start()
+        FrmSplitALVAREL.Show()
+        Application.DoEvents()
+    End Sub
+
+    <AssemblyCleanup>
+    Public Shared Sub Cleanup()
+        _dismissTimer.Stop()
+        Macro.Cancel = False
+        FrmSplitALVAREL.Close()
+    End Sub
+
+    ''' <summary>Message boxes shown while a test runs are answered with their default button.</summary>
+    Private Shared Sub DismissMessageBoxes(sender As Object, e As EventArgs) Handles _dismissTimer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name = "MessageBoxForm" Then
+                LastMessage = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t <> "")
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Any text of the last message box that was dismissed.</summary>
+    Public Shared LastMessage As String
+
+    ''' <summary>
+    ''' Writes a data file of the given channels; value(channel, sample) gives each sample.
+    ''' markers are (sample, key) pairs.
+    ''' </summary>
+    Public Shared Function MakeDataFile(name As String, channels As String(), samples As Integer,
+                                        value As Func(Of Integer, Integer, Single),
+                                        Optional markers As (Sample As Integer, Key As Char)() = Nothing) As String
+        Dim file = Path.Combine(WorkDir, name & ".exp")
+        Using writer As New ExpeDataWriter()
+            writer.SetFileInfo(file)
+            writer.SampleInterval = 1
+            For Each ch In channels
+                writer.WriteChannel(ch, "", "")
+            Next
+            writer.Initialize()
+            For s = 0 To samples - 1
+                writer.NewSample()
+                For c = 0 To channels.Length - 1
+                    writer.WriteSample(c, value(c, s))
+                Next
+            Next
+            If markers IsNot Nothing Then
+                For Each m In markers
+                    writer.WriteMarker(New Marker With {.Sample = CUInt(m.Sample), .Key = AscW(m.Key)})
+                Next
+            End If
+            writer.End()
+        End Using
+        Return file
+    End Function
+
+    ''' <summary>Opens a data file as File > Reopen does.</summary>
+    Public Shared Sub OpenDataFile(file As String)
+        ALVAREL.Name = file
+        FrmSplitALVAREL.ReopenToolStripMenuItem.PerformClick()
+    End Sub
+
+    ''' <summary>Runs macro text through the interpreter as Run does; returns its result.</summary>
+    Public Shared Function RunMacro(text As String) As Integer
+        Macro.Cancel = False
+        Macro.JumpToEnd = False
+        Return InterpretThisMacro(text.Replace(vbLf, vbCrLf).Replace(vbCr & vbCr, vbCr), True)
+    End Function
+
+    ''' <summary>The samples of a channel of the open data.</summary>
+    Public Shared Function Channel(index As Integer) As Single()
+        Return zData(index).Take(ALVAREL.Samples).ToArray()
+    End Function
+End Class
