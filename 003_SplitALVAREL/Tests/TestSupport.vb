@@ -6,14 +6,13 @@ Imports System.Drawing
 ''' closes any message box the program raises, so no test waits on a user.
 ''' </summary>
 <TestClass>
-Public Class TestSupport
+Public Class TestSetup
 
-    Public Shared WorkDir As String
     Private Shared WithEvents _dismissTimer As Timer
 
     <AssemblyInitialize>
     Public Shared Sub Init(context As TestContext)
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        Environment.CurrentDirectory = Path.GetDirectoryName(GetType(TestSetup).Assembly.Location)
         WorkDir = Path.Combine(Path.GetTempPath(), "alvarel-tests-" & Process.GetCurrentProcess().Id)
         Directory.CreateDirectory(WorkDir)
         _dismissTimer = New Timer With {.Interval = 200}
@@ -38,15 +37,27 @@ Public Class TestSupport
             End If
         Next
     End Sub
+End Class
+
+Public Module TestSupport
+
+    Public WorkDir As String
+
+    ''' <summary>The program's main form, its default instance as the modules use it.</summary>
+    Public ReadOnly Property FrmSplitALVAREL As Global.SplitALVAREL.FrmSplitALVAREL
+        Get
+            Return Global.SplitALVAREL.My.MyProject.Forms.FrmSplitALVAREL
+        End Get
+    End Property
 
     ''' <summary>Any text of the last message box that was dismissed.</summary>
-    Public Shared LastMessage As String
+    Public LastMessage As String
 
     ''' <summary>
     ''' Writes a data file of the given channels; value(channel, sample) gives each sample.
     ''' markers are (sample, key) pairs.
     ''' </summary>
-    Public Shared Function MakeDataFile(name As String, channels As String(), samples As Integer,
+    Public Function MakeDataFile(name As String, channels As String(), samples As Integer,
                                         value As Func(Of Integer, Integer, Single),
                                         Optional markers As (Sample As Integer, Key As Char)() = Nothing) As String
         Dim file = Path.Combine(WorkDir, name & ".exp")
@@ -74,20 +85,20 @@ Public Class TestSupport
     End Function
 
     ''' <summary>Opens a data file as File > Reopen does.</summary>
-    Public Shared Sub OpenDataFile(file As String)
+    Public Sub OpenDataFile(file As String)
         ALVAREL.Name = file
         FrmSplitALVAREL.ReopenToolStripMenuItem.PerformClick()
     End Sub
 
     ''' <summary>Runs macro text through the interpreter as Run does; returns its result.</summary>
-    Public Shared Function RunMacro(text As String) As Integer
+    Public Function RunMacro(text As String) As Integer
         Macro.Cancel = False
         Macro.JumpToEnd = False
         Return InterpretThisMacro(text.Replace(vbLf, vbCrLf).Replace(vbCr & vbCr, vbCr), True)
     End Function
 
     ''' <summary>The samples of a channel of the open data.</summary>
-    Public Shared Function Channel(index As Integer) As Single()
+    Public Function Channel(index As Integer) As Single()
         Return zData(index).Take(ALVAREL.Samples).ToArray()
     End Function
-End Class
+End Module

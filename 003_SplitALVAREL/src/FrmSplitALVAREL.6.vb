@@ -263,7 +263,9 @@ Partial Public Class FrmSplitALVAREL
         End If
 
 
+        Macro.Batching = True : Macro.BatchIndex = 0
         For Each myFile In fileList
+            Macro.BatchIndex += 1
             ALVAREL.Name = myFile
             ALVAREL_Read_DataFile(New ExpeMetaData)
             selectedFiles = ""
@@ -279,6 +281,7 @@ Partial Public Class FrmSplitALVAREL
             If Macro.Cancel Then Exit For
 
         Next
+        Macro.Batching = False
 
     End Sub
 

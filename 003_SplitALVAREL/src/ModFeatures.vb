@@ -1,6 +1,6 @@
 Module ModFeatures
     ''' <summary>
-    ''' Module-wide flag visible to all code; it starts as False.
+    ''' Module-wide flag visible to all code; it starts as True, so BindLiveMacros binds the graph commands.
     ''' </summary>
-    Public LiveMacros As Boolean = False
+    Public LiveMacros As Boolean = True
 End Module

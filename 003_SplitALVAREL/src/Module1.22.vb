@@ -248,7 +248,7 @@ Partial Module Module1
             Case "grouped_rfid_intake", "grouped_rfid_uptake"
                 Interpret_Transform = Interpret_Intake_GroupedRFID(a)
             Case "intake_pattern", "intake_pattern_analysis"
-                Interpret_Transform = Interpret_Intake_Pattern(a)
+                Interpret_Transform = Interpret_Intake(a & " only_pattern_analysis")
             Case "intermittent_mass_processing_windelta"
                 Interpret_Transform = Interpret_Mass_Processing_winDelta(a)
             Case "savitsky_golay", "savitzky_golay"
@@ -317,6 +317,45 @@ Partial Module Module1
                         v = 0
                     End If
                     zData(ALVAREL.Target)(j) = v
+                Next j
+                Interpret_Transform = True
+            Case "exponential"
+                Dim Base As Single
+                Dim pr As String
+                pr = GetStringParameterString(a, "base")
+                Base = GetValue(pr, 0)
+                Dim j As Integer
+                ' A missing base, or one of 0 or less, uses e. With base 10, a value of 2 becomes
+                ' 100.
+                For j = Samp0 To Samp1
+                    If Base > 0 Then
+                        zData(ALVAREL.Target)(j) = CSng(Base ^ zData(ALVAREL.Active)(j))
+                    Else
+                        zData(ALVAREL.Target)(j) = CSng(Math.Exp(zData(ALVAREL.Active)(j)))
+                    End If
+                Next j
+                Interpret_Transform = True
+            Case "sum", "absolute_sum"
+                Dim RunningSum As Single = 0
+                Dim j As Integer
+                ' Running sum of the samples, or of their absolute values: 1, -2, 3 gives 1, -1, 2,
+                ' or 1, 3, 6 as absolute_sum.
+                For j = Samp0 To Samp1
+                    If token(1) = "sum" Then RunningSum += zData(ALVAREL.Active)(j) Else RunningSum += Math.Abs(zData(ALVAREL.Active)(j))
+                    zData(ALVAREL.Target)(j) = RunningSum
+                Next j
+                Interpret_Transform = True
+            Case "remove_mode"
+                ' The mode is the mean of the fullest bin when the samples are binned sd_multiplier
+                ' standard deviations wide; it is subtracted, so the commonest level becomes 0.
+                Dim Values() As Single = zData(ALVAREL.Active).Skip(Samp0).Take(Samp1 - Samp0 + 1).ToArray()
+                Dim Mean As Single = Values.Average()
+                Dim Width As Double = GetValue(GetStringParameterString(a, "sd_multiplier"), 0) * Math.Sqrt(Values.Average(Function(v) (v - Mean) ^ 2))
+                If Width <= 0 Then Width = 1
+                Dim ModeValue As Single = Values.GroupBy(Function(v) Math.Floor(v / Width)).OrderByDescending(Function(g) g.Count()).First().Average()
+                Dim j As Integer
+                For j = Samp0 To Samp1
+                    zData(ALVAREL.Target)(j) = zData(ALVAREL.Active)(j) - ModeValue
                 Next j
                 Interpret_Transform = True
             Case Else

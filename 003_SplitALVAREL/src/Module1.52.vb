@@ -296,6 +296,10 @@ Partial Public Module Module1
         Public Daemon_Instructions As String
         Public Daemon_Source_Data As String
         Public Daemon_Destination As String
+        ''' <summary>
+        ''' Runs the graph and analyze command functions by name (BindLiveMacros)
+        ''' </summary>
+        Public Shared ReadOnly MacroExec As New MacroExec
 
     End Structure
 

@@ -101,6 +101,16 @@ Partial Public Module Module1
             Case "invoke", "invoke_daemon" : Interpret = Interpret_Invoke(InputString)
             Case "assign", "make", "let", "append" : Interpret = Interpret_Assign(InputString)
             Case "correction", "correct" : Interpret = Interpret_Correction(InputString)
+            Case "convert"
+                ' Deg C to saturation water vapour pressure in kPa (Tetens formula), or kPa back to
+                ' the dew point in deg C, over samples i..j: 20 C gives 2.338 kPa.
+                MakeUndo()
+                Interpret = Param(1) = "celsius_to_kpa_wvp" Or Param(1) = "kpa_wvp_to_celsius"
+                For k As Integer = i To j
+                    Dim v As Single = zData(ALVAREL.Active)(k)
+                    If Param(1) = "celsius_to_kpa_wvp" Then zData(ALVAREL.Target)(k) = CSng(0.61078 * Math.Exp(17.27 * v / (v + 237.3)))
+                    If Param(1) = "kpa_wvp_to_celsius" Then zData(ALVAREL.Target)(k) = CSng(237.3 * Math.Log(v / 0.61078) / (17.27 - Math.Log(v / 0.61078)))
+                Next
             Case "create" : Interpret = Interpret_Create(InputString)
             Case "delete", "erase" : Interpret = Interpret_Delete(InputString)
             Case "equalize_channels" : Interpret = Interpret_Equalize_Channels(InputString)
@@ -114,6 +124,7 @@ Partial Public Module Module1
                 ' flag off.
                 If Param(i2) = "=" Then i2 += 1
                 If Param(i2) = "true" Then Macro.IgnoreMarkerErrors = True Else Macro.IgnoreMarkerErrors = False
+                Interpret = True
 
             Case "contiguous" : Interpret = Interpret_Contiguous(InputString)
 

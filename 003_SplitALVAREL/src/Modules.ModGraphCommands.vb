@@ -33,7 +33,7 @@ Module ModGraphCommands
 #Region "Common"
     <GraphCommandAttribute("Transform.Common.Linear")>
     Public Function TransformLinear(ByVal sender As Object, ByVal args As GraphEventArgs) As String
-        Return "transform span"
+        Return "transform normalize all_samples"
     End Function
 
     <GraphCommandAttribute("Transform.Common.Exponent.Cube Root")>
@@ -101,7 +101,7 @@ Module ModGraphCommands
 
     <GraphCommandAttribute("Transform.Common.Reciprocal")>
     Public Function TransformReciprocal(ByVal sender As Object, ByVal args As GraphEventArgs) As String
-        Return "transform reciprocal all_samples"
+        Return "transform power all_samples exponent -1"
     End Function
 
     <GraphCommandAttribute("Transform.Common.Divide")>
@@ -145,7 +145,7 @@ Module ModGraphCommands
 
     <GraphCommandAttribute("Transform.Common.Center")>
     Public Function TransformCommonCenter(ByVal sender As Object, ByVal args As GraphEventArgs) As String
-        Return "transform center all_samples"
+        Return "correction zero_channel all_samples"
     End Function
 
     <GraphCommandAttribute("Transform.Common.Normalize")>
@@ -650,7 +650,7 @@ Module ModGraphCommands
     End Function
     <GraphCommandAttribute("Tools.Delete.Markers")>
     Public Function ToolsDeleteMarkers(ByVal sender As Object, ByVal args As GraphEventArgs) As String
-        Return "Delete markers"
+        Return "Delete all_markers"
     End Function
 #End Region
 #End Region
@@ -666,7 +666,7 @@ Module ModGraphCommands
 
     <GraphCommandAttribute("Tools.Marker Ops.Delete Markers")>
     Public Function ToolsMarkersDelete(sender As Object, args As GraphEventArgs) As String
-        Return "delete markers"
+        Return "delete all_markers"
     End Function
 
     <GraphCommandAttribute("Tools.Marker Ops.Select Using Markers")>

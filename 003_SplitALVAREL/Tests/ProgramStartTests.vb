@@ -1,0 +1,31 @@
+<TestClass>
+Public Class ProgramStartTests
+
+    <TestMethod>
+    Public Sub Start_OpensTheMainWindowAndClosingSavesTheConfig()
+        Dim configFile = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ZalroRia", "config.txt")
+        File.Delete(configFile)
+        Dim form As New Global.SplitALVAREL.FrmSplitALVAREL()
+        form.Show()
+        Application.DoEvents()
+        StringAssert.StartsWith(form.Text, "ZalroRia Macro Interpreter v")
+        CollectionAssert.AreEqual({"Information", "Analysis", "Spreadsheet"}, form.TabControl1.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray())
+        Assert.AreEqual(1000, form.DGV1.RowCount)
+        form.Close()
+        StringAssert.Contains(File.ReadAllText(configFile), "LastMacroPath ")
+    End Sub
+
+    <TestMethod>
+    Public Sub RunAndStopButtons_FollowTheMacroState()
+        OpenDataFile(MakeDataFile("buttons", {"a"}, 10, Function(c, s) s))
+        FrmSplitALVAREL.TxtMacro.Text = "active a"
+        Macro.Running = True
+        Dim until = DateTime.Now.AddSeconds(3)
+        While DateTime.Now < until AndAlso Not FrmSplitALVAREL.BtnMacroStop.Enabled
+            Application.DoEvents()
+        End While
+        Macro.Running = False
+        Assert.IsTrue(FrmSplitALVAREL.BtnMacroStop.Enabled)
+        Assert.IsFalse(FrmSplitALVAREL.BtnMacroRun.Enabled)
+    End Sub
+End Class

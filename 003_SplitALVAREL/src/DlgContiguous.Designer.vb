@@ -1,0 +1,179 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class DlgContiguous
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
+        Me.Cancel_Button = New System.Windows.Forms.Button()
+        Me.OK_Button = New System.Windows.Forms.Button()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.TxtValue = New System.Windows.Forms.TextBox()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.TxtZeroValue = New System.Windows.Forms.TextBox()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.TxtMinDuration = New System.Windows.Forms.TextBox()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.TxtInterrupt = New System.Windows.Forms.TextBox()
+        Me.Label5 = New System.Windows.Forms.Label()
+        Me.TxtMinStart = New System.Windows.Forms.TextBox()
+        Me.TableLayoutPanel1.SuspendLayout()
+        Me.SuspendLayout()
+        'TableLayoutPanel1
+        Me.TableLayoutPanel1.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.TableLayoutPanel1.ColumnCount = 2
+        Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
+        Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
+        Me.TableLayoutPanel1.Controls.Add(Me.Cancel_Button, 0, 0)
+        Me.TableLayoutPanel1.Controls.Add(Me.OK_Button, 1, 0)
+        Me.TableLayoutPanel1.Location = New System.Drawing.Point(167, 183)
+        Me.TableLayoutPanel1.Margin = New System.Windows.Forms.Padding(4)
+        Me.TableLayoutPanel1.Name = "TableLayoutPanel1"
+        Me.TableLayoutPanel1.RowCount = 1
+        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
+        Me.TableLayoutPanel1.Size = New System.Drawing.Size(195, 36)
+        Me.TableLayoutPanel1.TabIndex = 0
+        'Cancel_Button
+        Me.Cancel_Button.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.Cancel_Button.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.Cancel_Button.Location = New System.Drawing.Point(4, 4)
+        Me.Cancel_Button.Margin = New System.Windows.Forms.Padding(4)
+        Me.Cancel_Button.Name = "Cancel_Button"
+        Me.Cancel_Button.Size = New System.Drawing.Size(89, 28)
+        Me.Cancel_Button.TabIndex = 1
+        Me.Cancel_Button.Text = "Cancel"
+        'OK_Button
+        Me.OK_Button.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.OK_Button.Location = New System.Drawing.Point(101, 4)
+        Me.OK_Button.Margin = New System.Windows.Forms.Padding(4)
+        Me.OK_Button.Name = "OK_Button"
+        Me.OK_Button.Size = New System.Drawing.Size(89, 28)
+        Me.OK_Button.TabIndex = 0
+        Me.OK_Button.Text = "OK"
+        'Label1
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(12, 18)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(150, 17)
+        Me.Label1.TabIndex = 2
+        Me.Label1.Text = "Value"
+        'TxtValue
+        Me.TxtValue.Location = New System.Drawing.Point(190, 15)
+        Me.TxtValue.Name = "TxtValue"
+        Me.TxtValue.Size = New System.Drawing.Size(170, 24)
+        Me.TxtValue.TabIndex = 3
+        Me.TxtValue.Text = "1"
+        'Label2
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(12, 50)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(150, 17)
+        Me.Label2.TabIndex = 4
+        Me.Label2.Text = "Value for short runs"
+        'TxtZeroValue
+        Me.TxtZeroValue.Location = New System.Drawing.Point(190, 47)
+        Me.TxtZeroValue.Name = "TxtZeroValue"
+        Me.TxtZeroValue.Size = New System.Drawing.Size(170, 24)
+        Me.TxtZeroValue.TabIndex = 5
+        Me.TxtZeroValue.Text = "0"
+        'Label3
+        Me.Label3.AutoSize = True
+        Me.Label3.Location = New System.Drawing.Point(12, 82)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(150, 17)
+        Me.Label3.TabIndex = 6
+        Me.Label3.Text = "Minimum duration"
+        'TxtMinDuration
+        Me.TxtMinDuration.Location = New System.Drawing.Point(190, 79)
+        Me.TxtMinDuration.Name = "TxtMinDuration"
+        Me.TxtMinDuration.Size = New System.Drawing.Size(170, 24)
+        Me.TxtMinDuration.TabIndex = 7
+        Me.TxtMinDuration.Text = "0"
+        'Label4
+        Me.Label4.AutoSize = True
+        Me.Label4.Location = New System.Drawing.Point(12, 114)
+        Me.Label4.Name = "Label4"
+        Me.Label4.Size = New System.Drawing.Size(150, 17)
+        Me.Label4.TabIndex = 8
+        Me.Label4.Text = "Allowed interruption"
+        'TxtInterrupt
+        Me.TxtInterrupt.Location = New System.Drawing.Point(190, 111)
+        Me.TxtInterrupt.Name = "TxtInterrupt"
+        Me.TxtInterrupt.Size = New System.Drawing.Size(170, 24)
+        Me.TxtInterrupt.TabIndex = 9
+        Me.TxtInterrupt.Text = "0"
+        'Label5
+        Me.Label5.AutoSize = True
+        Me.Label5.Location = New System.Drawing.Point(12, 146)
+        Me.Label5.Name = "Label5"
+        Me.Label5.Size = New System.Drawing.Size(150, 17)
+        Me.Label5.TabIndex = 10
+        Me.Label5.Text = "Bridge runs from length"
+        'TxtMinStart
+        Me.TxtMinStart.Location = New System.Drawing.Point(190, 143)
+        Me.TxtMinStart.Name = "TxtMinStart"
+        Me.TxtMinStart.Size = New System.Drawing.Size(170, 24)
+        Me.TxtMinStart.TabIndex = 11
+        Me.TxtMinStart.Text = "60"
+        'DlgContiguous
+        Me.AcceptButton = Me.OK_Button
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.CancelButton = Me.Cancel_Button
+        Me.ClientSize = New System.Drawing.Size(374, 231)
+        Me.Controls.Add(Me.TxtMinStart)
+        Me.Controls.Add(Me.Label5)
+        Me.Controls.Add(Me.TxtInterrupt)
+        Me.Controls.Add(Me.Label4)
+        Me.Controls.Add(Me.TxtMinDuration)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.TxtZeroValue)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.TxtValue)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.TableLayoutPanel1)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.Margin = New System.Windows.Forms.Padding(4)
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "DlgContiguous"
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Find Contiguous Criterion Sections"
+        Me.TableLayoutPanel1.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Friend WithEvents TableLayoutPanel1 As TableLayoutPanel
+    Friend WithEvents OK_Button As Button
+    Friend WithEvents Cancel_Button As Button
+    Friend WithEvents Label1 As Label
+    Friend WithEvents TxtValue As TextBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents TxtZeroValue As TextBox
+    Friend WithEvents Label3 As Label
+    Friend WithEvents TxtMinDuration As TextBox
+    Friend WithEvents Label4 As Label
+    Friend WithEvents TxtInterrupt As TextBox
+    Friend WithEvents Label5 As Label
+    Friend WithEvents TxtMinStart As TextBox
+End Class
