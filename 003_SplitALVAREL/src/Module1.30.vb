@@ -174,8 +174,8 @@ Partial Public Module Module1
                 Case "startzero"
                     startzero = True
                     RegParams.xStartAtZero = True
-                Case "xchannel"       'expecting a 0-based value for the channel
-                    xchan = Val(p(i + 1))
+                Case "xchannel"       'expecting a 0-based value for the channel, or its name
+                    xchan = If(IsNumeric(p(i + 1)), Val(p(i + 1)), -1)
                     i += 1
                     If xchan < 0 Then
                         xchan = GetChannelNumber(p(i))

@@ -57,6 +57,7 @@ namespace LibExpeDataUI
                 try
                 {
                     callback(this, args);
+                    SetSelection(_cursorStart, _cursorEnd);
                 }
                 catch (GraphCommandException)
                 {
