@@ -266,7 +266,7 @@ Partial Module Module1
                 If Intercept = Missing Then
                     Intercept = 0
                 End If
-                If Slope = Missing Then
+                If Slope = Missing Or GetStringParameterString(a, "slope") = "" Then
                     'Fail if there is no slope. Slope is required.
                     Return False
                 End If

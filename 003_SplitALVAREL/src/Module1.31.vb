@@ -148,7 +148,7 @@ Partial Public Module Module1
                         ' lower.
                         d = zData(ch)(i) - x
                         T = T + d
-                        bsample = i + 1
+                        bsample = 0 'the loop fills every later sample, so no tail is left
                     Else
                         ' The mask held up to the last sample, so the rest is filled after the
                         ' loop from xstr.

@@ -1,0 +1,176 @@
+''' <summary>
+''' The macro language's transform, correction and channel-arithmetic commands, run as macros
+''' through InterpretThisMacro on small data files; each channel is checked against what the
+''' command's name says it computes.
+''' </summary>
+<TestClass>
+Public Class MacroTransformsCorrectionsArithmeticTests
+
+    Private Shared Function Ch(name As String) As Single()
+        Return TestSupport.Channel(GetChannelNumber(name))
+    End Function
+
+    <TestMethod>
+    Public Sub Transforms_EachCommandComputesItsFunction()
+        ' Every channel holds the sample number, except alt (0, 2, 0, 2 ...) and flag (0).
+        Dim names = {"x", "norm", "alt", "deriv", "gen", "flag", "integ", "sd", "zt", "lin", "pow", "log"}
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("transforms", names, 10,
+            Function(c, s) If(names(c) = "alt", 2 * (s Mod 2), If(names(c) = "flag", 0, s))))
+        Assert.AreEqual(-1, TestSupport.RunMacro(
+            "active channel norm" & vbLf & "transform normalize" & vbLf &
+            "active channel alt" & vbLf & "transform difference_sum" & vbLf &
+            "active channel deriv" & vbLf & "transform derivative timebase minutes" & vbLf &
+            "active channel x" & vbLf & "transform general expression gen = x*2+1" & vbLf &
+            "transform general expression if x>4 then flag=1 else flag=-1" & vbLf &
+            "active channel integ" & vbLf & "transform integrate" & vbLf &
+            "active channel sd" & vbLf & "transform sliding_sd window 3" & vbLf &
+            "active channel zt" & vbLf & "transform z_transform z 2" & vbLf &
+            "active channel lin" & vbLf & "transform linear slope -0.5 intercept 3 from 2 to 5" & vbLf &
+            "active channel pow" & vbLf & "transform power exponent 2" & vbLf &
+            "active channel log" & vbLf & "transform logarithm base 2"))
+
+        Assert.AreEqual(1 / 3.0F, Ch("norm")(3), 0.0001)
+        Assert.AreEqual(1.0F, Ch("norm")(9), 0.0001)
+        Assert.AreEqual(18.0F, Ch("alt")(9), 0.0001)            ' nine changes of 2
+        Assert.AreEqual(60.0F, Ch("deriv")(5), 0.0001)          ' 1 per second is 60 per minute
+        Assert.AreEqual(9.0F, Ch("gen")(4), 0.0001)
+        Assert.AreEqual(-1.0F, Ch("flag")(4))
+        Assert.AreEqual(1.0F, Ch("flag")(5))
+        Assert.AreEqual(10.0F, Ch("integ")(4), 0.0001)          ' 0+1+2+3+4
+        Assert.AreEqual(1.0F, Ch("sd")(5), 0.0001)
+        Assert.AreEqual(5.5F, Ch("zt")(5), 0.0001)              ' slope 1 over z 2 added
+        CollectionAssert.AreEqual({0.0F, 1, 2, 1.5F, 1, 0.5F, 6}, Ch("lin").Take(7).ToArray())
+        Assert.AreEqual(81.0F, Ch("pow")(9), 0.0001)
+        Assert.AreEqual(3.0F, Ch("log")(8), 0.0001)
+        Assert.AreEqual(0.0F, Ch("log")(0))                     ' no log of 0
+    End Sub
+
+    <TestMethod>
+    Public Sub Corrections_EachCommandMendsItsChannel()
+        ' box and tri: 10 every fifth sample, else 2; poly: s^2; spike: s with 100 at 10;
+        ' gaps: s with 0 at 7 and 8; roll: a counter that wraps at 10; the others: s.
+        Dim names = {"box", "tri", "poly", "spike", "gaps", "roll", "lag", "zero", "span"}
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("corrections2", names, 20,
+            Function(c, s)
+                Select Case names(c)
+                    Case "box", "tri" : Return If(s Mod 5 = 0, 10, 2)
+                    Case "poly" : Return s * s
+                    Case "spike" : Return If(s = 10, 100, s)
+                    Case "gaps" : Return If(s = 7 Or s = 8, 0, s)
+                    Case "roll" : Return s Mod 10
+                    Case Else : Return s
+                End Select
+            End Function))
+        Assert.AreEqual(-1, TestSupport.RunMacro(
+            "active channel box" & vbLf & "correction smooth neighbors 3" & vbLf &
+            "active channel tri" & vbLf & "correction smooth_triangular neighbors 3" & vbLf &
+            "active channel poly" & vbLf & "correction smooth_polynomial neighbors 5" & vbLf &
+            "active channel spike" & vbLf & "correction despike max_width 3" & vbLf &
+            "active channel gaps" & vbLf & "correction dezero" & vbLf &
+            "active channel roll" & vbLf & "correction count_rollover" & vbLf &
+            "active channel lag" & vbLf & "correction lag shift 2" & vbLf &
+            "active channel zero" & vbLf & "correction zero_channel from 0 to 4" & vbLf &
+            "active channel span" & vbLf & "correction span_channel span 10 from 0 to 4"))
+
+        Assert.AreEqual(14 / 3.0F, Ch("box")(4), 0.0001)        ' (2+2+10)/3
+        Assert.AreEqual(2.0F, Ch("box")(2), 0.0001)
+        Assert.AreEqual(6.0F, Ch("tri")(5), 0.0001)             ' (2+2*10+2)/4
+        Assert.AreEqual(49.0F, Ch("poly")(7), 0.001)            ' a quadratic stays
+        Assert.AreEqual(10.0F, Ch("spike")(10), 0.0001)
+        CollectionAssert.AreEqual({6.0F, 7, 8, 9}, Ch("gaps").Skip(6).Take(4).ToArray())
+        Assert.AreEqual(18.0F, Ch("roll")(19))                  ' the wrap holds 9, then counts on
+        Assert.AreEqual(7.0F, Ch("lag")(5))
+        Assert.AreEqual(19.0F, Ch("lag")(19))
+        Assert.AreEqual(-2.0F, Ch("zero")(0), 0.0001)           ' minus the mean of samples 0..4
+        Assert.AreEqual(50.0F, Ch("span")(10), 0.0001)          ' mean 2 of 0..4 scaled to 10
+    End Sub
+
+    <TestMethod>
+    Public Sub ChannelArithmetic_GasExchangeEnergyAndChannelTools()
+        ' bp reads 200 (out of range) at sample 3; cnt counts up, msk holds 1 at 20..29;
+        ' wheel_1 turns once a sample at 60..69; xp, yp step 3 and 4 a sample; ramp has a glitch.
+        Dim names = {"bp", "wvp", "flow", "o2d", "co2d", "o2c", "flowc", "vo2", "vco2", "vh2o", "rq", "ee",
+                     "prod", "quot", "eq", "xp", "yp", "dist", "cnt", "msk", "wheel_1", "ramp"}
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("arithmetic", names, 100,
+            Function(c, s)
+                Select Case names(c)
+                    Case "bp" : Return If(s = 3, 200, 100)
+                    Case "wvp" : Return 2
+                    Case "flow" : Return 500
+                    Case "o2d", "o2c" : Return 0.01F
+                    Case "co2d" : Return 0.008F
+                    Case "xp" : Return 3 * s
+                    Case "yp" : Return 4 * s
+                    Case "cnt" : Return s
+                    Case "msk" : Return If(s >= 20 And s < 30, 1, 0)
+                    Case "wheel_1" : Return If(s >= 60 And s < 70, 1, 0)
+                    Case "ramp" : Return If(s >= 43 And s <= 46, 1000, s)
+                    Case Else : Return 0
+                End Select
+            End Function))
+        ALVAREL.Remarks = "Recorded by Promethion Live"
+        Assert.AreEqual(-1, TestSupport.RunMacro(
+            "do bp_correct gas_channel o2c bp_channel bp" & vbLf &
+            "do wvp_correct gas_channel o2c bp_channel bp wvp_channel wvp" & vbLf &
+            "do flow_correct flow_channel flow bp_channel bp wvp_channel wvp target_channel flowc" & vbLf &
+            "do vo2 flow_channel flow o2_channel o2d co2_channel co2d target_channel vo2" & vbLf &
+            "do vco2 flow_channel flow o2_channel o2d co2_channel co2d target_channel vco2" & vbLf &
+            "do vh2o flow_channel flow gas_channel o2d target_channel vh2o" & vbLf &
+            "do rq o2_channel vo2 co2_channel vco2 target_channel rq" & vbLf &
+            "do ee_weir o2_channel vo2 co2_channel vco2 target_channel ee" & vbLf &
+            "do multiply x_channel flow y_channel o2d target_channel prod" & vbLf &
+            "do divide x_channel flow constant 4 target_channel quot" & vbLf &
+            "do equate x_channel eq y_channel flow" & vbLf &
+            "xy_to_distance x_channel xp y_channel yp destination_channel dist" & vbLf &
+            "mask_counter counter_channel cnt mask_if msk == 1" & vbLf &
+            "make_wheel_pattern animals all" & vbLf &
+            "active channel ramp" & vbLf & "select data from 40 to 50" & vbLf & "interpolate linear selected"))
+
+        Assert.AreEqual(0.01F * 101.325F / 98, Ch("o2c")(3), 0.000001)   ' BP to 101.325 kPa, then dry
+        Assert.AreEqual(490.0F, Ch("flowc")(0), 0.001)
+        Dim vo2 = 500 * (0.01 - 0.2094 * 0.008) / (1 - 0.2094)
+        Dim vco2 = 500 * (0.008 + 0.0004 * 0.01) / 1.0004
+        Assert.AreEqual(vo2, Ch("vo2")(0), 0.0001)
+        Assert.AreEqual(vco2, Ch("vco2")(0), 0.0001)
+        Assert.AreEqual(500 * 0.01 / 0.99, Ch("vh2o")(0), 0.0001)
+        Assert.AreEqual(vco2 / vo2, Ch("rq")(0), 0.0001)
+        Assert.AreEqual(60 * (3.941 * vo2 + 1.106 * vco2) / 1000, Ch("ee")(0), 0.0001) ' kcal/h from ml/min
+        Assert.AreEqual(5.0F, Ch("prod")(0), 0.0001)
+        Assert.AreEqual(125.0F, Ch("quot")(0))
+        Assert.AreEqual(500.0F, Ch("eq")(0))
+        Assert.AreEqual(50.0F, Ch("dist")(10), 0.001)
+        ' The counter stands still while masked and the 10 counts gained there come off later.
+        Assert.AreEqual(19.0F, Ch("cnt")(25))
+        Assert.AreEqual(40.0F, Ch("cnt")(50))
+        Assert.AreEqual(89.0F, Ch("cnt")(99))
+        ' One bout from sample 60: 11 samples, 10 revolutions, no pause, 3.59 m.
+        StringAssert.Contains(Macro.MacroString2, "1" & vbTab & "000060" & vbTab)
+        StringAssert.Contains(Macro.MacroString2, vbTab & "11" & vbTab & "10" & vbTab & "0" & vbTab & "3.59" & vbTab)
+        ' The selection becomes a ramp from sample 40's value in steps of (50 - 40) / 11.
+        Assert.AreEqual(40 + 5 * 10 / 11.0F, Ch("ramp")(45), 0.001)
+    End Sub
+
+    <TestMethod>
+    Public Sub Rules_BadCommandsAreRejectedAndLeaveTheData()
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("rules", {"x", "y"}, 10, Function(c, s) s))
+        Assert.IsTrue(Interpret("active channel x"))
+        Dim before = TestSupport.Channel(0)
+        For Each line In {"transform bogus",
+                          "transform linear intercept 1",
+                          "transform normalize channel nosuch",
+                          "transform general expression if x>1 x=1",
+                          "correction bogus",
+                          "do vo2 flow_channel x o2_channel nosuch co2_channel y target_channel x",
+                          "do rq o2_channel x co2_channel y",
+                          "do divide x_channel y constant 0 target_channel x",
+                          "mask_counter counter_channel x mask_if nosuch == 1",
+                          "xy_to_distance x_channel x y_channel nosuch"}
+            Assert.IsFalse(Interpret(line), line)
+            CollectionAssert.AreEqual(before, TestSupport.Channel(0), line)
+        Next
+        Assert.IsFalse(Interpret("transform general expression"))
+        StringAssert.Contains(ALVAREL.ErrorString, "Expression not specified")
+        zCursor.Selected = False
+        Assert.IsFalse(Interpret("interpolate linear"))
+    End Sub
+End Class
