@@ -517,7 +517,7 @@ Evaluate:
         Loop While k <> 0
 
         e = ""
-        For k = 0 To 1
+        For k = 0 To Math.Min(1, ALVAREL.Channels - 1) ' a file may hold one channel
             e = e & "v" & Format(k, "000") & "=" & Str(v(k)) & vbCrLf
             e = e & "c" & Format(k, "000") & "=" & Str(zData(k)(Index)) & vbCrLf
         Next k

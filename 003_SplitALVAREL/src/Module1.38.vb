@@ -378,10 +378,10 @@ Partial Public Module Module1
 
         For AnimalNum = 1 To MyDarkRed
 
-            ' The tables are re-created for every cage, so each cage starts from zero.
+            ' The tables are re-created for every cage, so each cage starts from zero; with
+            ' means_only the sums and counts gather over all cages for the averages.
             ReDim output_data_string_array(16, 16)
-            ReDim Weighted_Average(16, 16)
-            ReDim Count(16, 16)
+            If AnimalNum = 1 Or Not meansOnly Then ReDim Weighted_Average(16, 16) : ReDim Count(16, 16)
             OutputData = ""
 
             ' Cages not flagged in bitmask produce no output and do not advance DorkLine.

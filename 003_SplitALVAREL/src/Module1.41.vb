@@ -451,7 +451,7 @@ Partial Public Module Module1
                             End Select
                         Next
                         s = vbCrLf
-                        sX.AppendLine()
+                        sX.Append(s) ' AppendLine ends lines with a bare LF under Mono
                     Loop
                 End If
             Next ii

@@ -41,7 +41,7 @@ Partial Public Module Module1
         Dim bResult(,) As Double
         ' Tokens 0 and 1 are not read as options. Valued keywords consume the next token by
         ' advancing j.
-        For j = 2 To zUbound - 1
+        For j = 2 To zUbound
             Select Case ca(j)
                 Case "selected"
                 Case "all_samples"

@@ -477,6 +477,7 @@ Partial Public Module Module1
             Dim macroCommand As String = $"transform intake_processing channel {valuechannel} {parameters} rfid_channel {rfidchannel}"
             ALVAREL.Active = i
             ALVAREL.Target = i
+            Macro.MacroString2 = "" ' a feeder without events writes no table, so none is read
             Interpret(macroCommand)
             Interpret("undo")
             Dim targetdictionary = If(v.StartsWith("food"), foodMatrix, waterMatrix)
@@ -516,13 +517,14 @@ Partial Public Module Module1
         End If
         Dim k1, k2, time As Integer
         Dim ct As Single
-        ' Only the first two tags are tabulated. With a single tag, k2 is 0.
+        ' Only the first two tags are tabulated. With a single tag, k2 is 0, with empty columns.
         k1 = kka(0)
         If kka.Length > 1 Then
             k2 = kka(1)
         Else
             k2 = 0
         End If
+        If Not foodMatrix.ContainsKey(k2) Then foodMatrix.Add(k2, New Single(MacroLines + 1) {}) : waterMatrix.Add(k2, New Single(MacroLines + 1) {})
         ct = 0
         ' Converts per-bin amounts to running totals. For example, 0.2, 0, 0.5 becomes 0.2, 0.2,
         ' 0.7.

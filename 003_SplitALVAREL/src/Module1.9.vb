@@ -406,6 +406,7 @@ Partial Public Module Module1
                                         iResult += 1
                                     End If
                                     If zDestination = "spreadsheet" Then
+                                        If Spread_GetTitle(SpreadSheet.Col) <> "" Then SpreadSheet.Col += 1 ' the next criterion value gets the next column
                                         FrmSplitALVAREL.DGV1.Columns(SpreadSheet.Col).Name = jCh
                                         ' Set to -1 so that the first increment writes the first
                                         ' value to row 0.
@@ -432,6 +433,7 @@ Partial Public Module Module1
                                 If iNthFound = 0 Then
                                     iResult += 1
                                     If zDestination = "spreadsheet" Then
+                                        If Spread_GetTitle(SpreadSheet.Col) <> "" Then SpreadSheet.Col += 1 ' the next criterion value gets the next column
                                         FrmSplitALVAREL.DGV1.Columns(SpreadSheet.Col).Name = "Date_Time_" & Format(iCrita, "")
                                         SpreadSheet.Row = -1
                                     ElseIf zDestination = "clipboard" Then
