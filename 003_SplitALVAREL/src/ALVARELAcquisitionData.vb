@@ -9,9 +9,9 @@ Public Class ALVARELAcquisitionData
 
     Public Sub New()
         ' The header time marks the end of the recording; the start is found by stepping back over
-        ' all samples. With 3600 samples and SInt 2, that is 1800 seconds back.
+        ' all samples. With 3600 samples and SInt 2, that is 7200 seconds back.
         _endDate = New DateTime(ALVAREL.Year, ALVAREL.Month, ALVAREL.Day, ALVAREL.Hour, ALVAREL.Minute, ALVAREL.Second)
-        _startDate = _endDate.AddSeconds(-(ALVAREL.Samples * (1.0F / ALVAREL.SInt)))
+        _startDate = _endDate.AddSeconds(-(ALVAREL.Samples * ALVAREL.SInt))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

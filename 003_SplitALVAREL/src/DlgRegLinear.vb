@@ -110,7 +110,7 @@ Public Class DlgRegLinear
                 Next i
             Else
                 For i = 0 To tdc
-                    xPoints(i) = (zCursor.FromSample + i * ALVAREL.SInt * RegParams.XSecMultiplier)
+                    xPoints(i) = ((zCursor.FromSample + i) * ALVAREL.SInt * RegParams.XSecMultiplier)
                 Next i
             End If
         Else
@@ -152,7 +152,7 @@ Public Class DlgRegLinear
         ChartRegression.Series(1).Points.Clear()
         ' A straight line needs only its two end points; both ends need at least one point in
         ' xPoints.
-        ChartRegression.Series(1).Points.AddXY(xPoints(0), intercept)
+        ChartRegression.Series(1).Points.AddXY(xPoints(0), intercept + xPoints(0) * slope)
         ChartRegression.Series(1).Points.AddXY(xPoints.Last, intercept + xPoints.Last * slope)
     End Sub
 

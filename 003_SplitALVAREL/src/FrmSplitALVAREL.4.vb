@@ -14,10 +14,10 @@ Partial Public Class FrmSplitALVAREL
         Dim sdt As String
         Dim mark As Integer
 
-        ' Splits at the last backslash. For example, "C:\data\run1.dat" gives PathName "C:\data\",
-        ' which keeps the trailing backslash, and FileName "run1.dat". A name with no backslash
+        ' Splits at the last backslash or slash. For example, "C:\data\run1.dat" gives PathName "C:\data\",
+        ' which keeps the trailing backslash, and FileName "run1.dat". A name with neither
         ' leaves both unchanged.
-        ip = InStrRev(ALVAREL.Name, "\")
+        ip = InStrRev(Replace(ALVAREL.Name, "/", "\"), "\")
         If ip > 0 Then
             ALVAREL.FileName = Mid(ALVAREL.Name, ip + 1, Len(ALVAREL.Name))
             ALVAREL.PathName = Mid(ALVAREL.Name, 1, ip)

@@ -293,7 +293,7 @@ Partial Public Class FrmSplitALVAREL
         If FullPathName = "" Then Exit Sub
 
         ' FilePath keeps the trailing backslash. A name without a backslash gets "?" as its path.
-        K = InStrRev(FullPathName, "\")
+        K = InStrRev(Replace(FullPathName, "/", "\"), "\")
         If K > 1 Then
             FileName = Mid(FullPathName, K + 1, Len(FullPathName))
             FilePath = Mid(FullPathName, 1, K)
@@ -325,9 +325,9 @@ Partial Public Class FrmSplitALVAREL
         SaveFileDialog1.ShowDialog()
         Dim FullPathName As String = SaveFileDialog1.FileName
         If FullPathName = "" Then Return
-        k = InStrRev(FullPathName, "\")
-        ' Only a full path with a backslash is written. FileName is the part after the last
-        ' backslash, and PathName keeps that backslash.
+        k = InStrRev(Replace(FullPathName, "/", "\"), "\")
+        ' Only a full path with a backslash or slash is written. FileName is the part after the
+        ' last one, and PathName keeps it.
         If k > 0 Then
             ALVAREL.FileName = Mid(FullPathName, k + 1, Len(FullPathName))
             ALVAREL.PathName = Mid(FullPathName, 1, k)
@@ -621,7 +621,8 @@ Partial Public Class FrmSplitALVAREL
             SaveFileDialog1.DefaultExt = "exp"
         End If
         SaveFileDialog1.ShowDialog()
-        FullPathName = SaveFileDialog1.FileName
+        ' The writers take a name with a backslash as a full path.
+        FullPathName = Replace(SaveFileDialog1.FileName, "/", "\")
         If FullPathName = "" Then Exit Sub
 
         If InStr(LCase(Format), "csv") > 0 Then

@@ -215,7 +215,7 @@ Partial Public Class FrmSplitALVAREL
 
         For Each FileOriginal In OpenFileDialog1.FileNames
             File = FileOriginal
-            Fpos = InStrRev(File, "\")
+            Fpos = InStrRev(Replace(File, "/", "\"), "\")
             ' Names failing this check are left out of the confirmation list, but the loop below
             ' still pre-processes every selected file.
             If Fpos > 2 And Fpos < Len(File) Then
@@ -452,7 +452,7 @@ Partial Public Class FrmSplitALVAREL
     Private Sub TxtMacro_TextChanged(sender As Object, e As EventArgs) Handles TxtMacro.TextChanged
         Update_Macro_RunStop_Buttons()
         SaveMacroCollectionToolStripMenuItem.Enabled = True
-        BtnMacroRun.Enabled = True
+        BtnMacroRun.Enabled = Not Macro.Running
     End Sub
 
     Sub UpdateInfo()

@@ -246,10 +246,10 @@ Partial Public Class FrmSplitALVAREL
         End If
         ALVAREL.MaxChannels = ALVAREL.Channels
         ALVAREL.Version = 1.02
-        ' Err is reused here as the position of the last backslash. For example, "C:\data\run.csv"
-        ' gives 8, so FileName is "run.csv" and PathName is "C:\data\". With no backslash the
-        ' position is 0, PathName is empty and FileName is the whole name.
-        Err = InStrRev(fName, "\")
+        ' Err is reused here as the position of the last backslash or slash. For example,
+        ' "C:\data\run.csv" gives 8, so FileName is "run.csv" and PathName is "C:\data\". With
+        ' neither the position is 0, PathName is empty and FileName is the whole name.
+        Err = InStrRev(Replace(fName, "/", "\"), "\")
         ALVAREL.FileName = Mid(fName, Err + 1, Len(fName))
         ALVAREL.PathName = Mid(fName, 1, Err)
         ALVAREL.CanUndo = 0

@@ -141,7 +141,7 @@ Public Class FrmVisualizer
             Exit Sub
         End If
         scriptfile = OpenFileDialog1.FileName
-        i = InStrRev(scriptfile, "\")
+        i = InStrRev(Replace(scriptfile, "/", "\"), "\")
         locale = Mid(scriptfile, 1, i - 1)
         ' This is a case-insensitive substring test. Any folder whose path appears inside
         ' scriptPath counts as already in place, and nothing is copied.
@@ -149,7 +149,7 @@ Public Class FrmVisualizer
             Dim sr As StreamReader = File.OpenText(scriptfile)
             Dim script As String = sr.ReadToEnd
             sr.Close()
-            i = InStrRev(scriptfile, "\")
+            i = InStrRev(Replace(scriptfile, "/", "\"), "\")
             ' Mid starts at the backslash, so script_name keeps it: "C:\x\viz.py" gives "\viz.py",
             ' and the destination becomes "...\ZalroRia\viz.py".
             script_name = Mid(scriptfile, i, Len(scriptfile))
@@ -232,7 +232,7 @@ Public Class FrmVisualizer
 
         '
         ' get the experiment name and make that the default folder name
-        i = InStrRev(locn, "\")
+        i = InStrRev(Replace(locn, "/", "\"), "\")
         ' Example: "C:\data\exp 1.csv" gives "exp 1.csv", then "exp 1", then "exp 1_vis", then
         ' "exp_1_vis". The .csv suffix is guaranteed by the data step.
         foldername = Mid(locn, i + 1, Len(locn))
@@ -311,7 +311,7 @@ Public Class FrmVisualizer
 
         ' With "C:\data\run1.csv", folder is "C:\data\" (trailing backslash kept) and file is
         ' "run1.csv". Without a backslash nothing is written.
-        i = InStrRev(Macro.Daemon_Source_Data, "\")
+        i = InStrRev(Replace(Macro.Daemon_Source_Data, "/", "\"), "\")
         If i < 1 Then Exit Sub
         folder = Mid(Macro.Daemon_Source_Data, 1, i)
         file = Mid(Macro.Daemon_Source_Data, i + 1, Len(Macro.Daemon_Source_Data))

@@ -720,8 +720,8 @@ Partial Public Module Module1
                 Return True
 
             Case "no_markers", "no_marker"
-                ' Only the count is reset; the Markers array keeps its size and old entries.
                 ALVAREL.Markers = 0
+                ReDim Markers(1)
                 Return True
 
             Case "time_marker"
@@ -886,12 +886,12 @@ Partial Public Module Module1
                 If sampleTime >= dayStart And sampleTime < dayEnd Then
                     levels(0) = dayValue
                     state = dayValue
-                    If useMarkers Then Markers(ALVAREL.Markers) = 0 + 1000000 * Asc(dayMarker)
+                    If useMarkers Then Markers(ALVAREL.Markers - 1) = 0 + 1000000 * Asc(dayMarker)
                 Else
                     'night or pulse
                     levels(0) = nightValue
                     state = nightValue
-                    If useMarkers Then Markers(ALVAREL.Markers) = 0 + 1000000 * Asc(nightMarker)
+                    If useMarkers Then Markers(ALVAREL.Markers - 1) = 0 + 1000000 * Asc(nightMarker)
                 End If
                 For idx = 0 To ALVAREL.Samples - 1
                     ' Each sample's time is read as text and parsed with CDate.
@@ -918,7 +918,7 @@ Partial Public Module Module1
                                     ALVAREL.Markers += 1
                                     ' Spare slots are kept beyond the count.
                                     ReDim Preserve Markers(ALVAREL.Markers + 5)
-                                    If useMarkers Then Markers(ALVAREL.Markers) = idx + 1000000 * Asc(nightMarker)
+                                    If useMarkers Then Markers(ALVAREL.Markers - 1) = idx + 1000000 * Asc(nightMarker)
                                 End If
                             End If
                         Case nightValue
@@ -932,7 +932,7 @@ Partial Public Module Module1
                                 If useMarkers Then
                                     ALVAREL.Markers += 1
                                     ReDim Preserve Markers(ALVAREL.Markers + 5)
-                                    Markers(ALVAREL.Markers) = idx + 1000000 * Asc(dayMarker)
+                                    Markers(ALVAREL.Markers - 1) = idx + 1000000 * Asc(dayMarker)
                                 End If
                             End If
                     End Select
@@ -952,7 +952,7 @@ Partial Public Module Module1
                     End If
                     ALVAREL.Markers += 1
                     ReDim Preserve Markers(ALVAREL.Markers)
-                    If useMarkers Then Markers(ALVAREL.Markers) = idx + 1000000 * Asc(a)
+                    If useMarkers Then Markers(ALVAREL.Markers - 1) = idx + 1000000 * Asc(a)
                     ' MarkerSort runs once, after all markers of this command are added.
                     MarkerSort()
                 Else
@@ -1411,14 +1411,14 @@ Partial Public Module Module1
                         startMarker = markerNames(markerIndex)
                         markerIndex += 1
                         eventStart = sample
-                        Interpret_Assign("assign marker" & Str(sample) & " " & a)
                         sample += jump
                         inEvent = True
                         If sample >= toSample Then Exit For
                         ' indicate end of section
                         For idx = sample + 1 To toSample
                             ' From the sample after the skip, this looks for the next sample
-                            ' where the condition holds. The event ends one sample before it.
+                            ' where the condition no longer holds. The event ends one sample
+                            ' before it.
                             sampleValue = zData(channel)(idx)
                             isMet = False
                             Select Case comparison
@@ -1435,7 +1435,7 @@ Partial Public Module Module1
                                 Case 5
                                     isMet = (sampleValue <> threshold)
                             End Select
-                            If isMet Then
+                            If Not isMet Then
                                 markerIndex = markerIndex Mod markerCount
                                 a = markerNames(markerIndex)
                                 markerIndex += 1
@@ -1475,7 +1475,7 @@ Partial Public Module Module1
                 markerCode = 0
                 If Len(a) >= 3 Then
                     If Left(LCase(a), 2) = "n(" Then
-                        markerCode = GetValue(Mid(a, 3, 3), 0)
+                        markerCode = Val(Mid(a, 3, 3))
                     End If
                 Else
                     a = Left(a, 1)
@@ -1486,7 +1486,7 @@ Partial Public Module Module1
                 ' The marker is placed at the selection start, without clamping or sorting.
                 idx = zCursor.FromSample
                 idx = idx + markerCode * 1000000
-                Markers(ALVAREL.Markers) = idx
+                Markers(ALVAREL.Markers - 1) = idx
                 FrmSplitALVAREL.UpdateInfo()
                 Return True
 
@@ -1507,7 +1507,7 @@ Partial Public Module Module1
                 markerCode = 0
                 If Len(a) >= 3 Then
                     If Left(LCase(a), 2) = "n(" Then
-                        markerCode = GetValue(Mid(a, 3, 3), 0)
+                        markerCode = Val(Mid(a, 3, 3))
                     End If
                 Else
                     a = Left(a, 1)
@@ -1518,7 +1518,7 @@ Partial Public Module Module1
                 ' The marker is placed at the selection end, without clamping or sorting.
                 idx = zCursor.ToSample
                 idx = idx + markerCode * 1000000
-                Markers(ALVAREL.Markers) = idx
+                Markers(ALVAREL.Markers - 1) = idx
                 FrmSplitALVAREL.UpdateInfo()
                 Return True
 
@@ -1538,7 +1538,7 @@ Partial Public Module Module1
                 markerCode = 0
                 If Len(a) >= 3 Then
                     If Left(LCase(a), 2) = "n(" Then
-                        markerCode = GetValue(Mid(a, 3, 3), 0)
+                        markerCode = Val(Mid(a, 3, 3))
                     End If
                 Else
                     a = Left(a, 1)
@@ -1550,7 +1550,7 @@ Partial Public Module Module1
                 ' 15 also gives 10 + 2 = 12.
                 idx = zCursor.FromSample + CInt((zCursor.ToSample - zCursor.FromSample) / 2)
                 idx = idx + markerCode * 1000000
-                Markers(ALVAREL.Markers) = idx
+                Markers(ALVAREL.Markers - 1) = idx
                 FrmSplitALVAREL.UpdateInfo()
                 Return True
 
@@ -1594,7 +1594,7 @@ Partial Public Module Module1
                 markerCode = 0
                 If Len(a) >= 3 Then
                     If Left(LCase(a), 2) = "n(" Then
-                        markerCode = GetValue(Mid(a, 3, 3), 0)
+                        markerCode = Val(Mid(a, 3, 3))
                     End If
                 Else
                     a = Left(a, 1)
@@ -1611,7 +1611,7 @@ Partial Public Module Module1
                 markerCode = 0
                 If Len(a) >= 3 Then
                     If Left(LCase(a), 2) = "n(" Then
-                        markerCode = GetValue(Mid(a, 3, 3), 0)
+                        markerCode = Val(Mid(a, 3, 3))
                     End If
                 Else
                     a = Left(a, 1)
@@ -1717,11 +1717,11 @@ Partial Public Module Module1
                     ALVAREL.Markers += 1
                     ReDim Preserve Markers(ALVAREL.Markers + 10)
                     idx = eventStart + startCode * 1000000
-                    Markers(ALVAREL.Markers) = idx
+                    Markers(ALVAREL.Markers - 1) = idx
                     ALVAREL.Markers += 1
                     ReDim Preserve Markers(ALVAREL.Markers + 10)
                     idx = eventEnd + endCode * 1000000
-                    Markers(ALVAREL.Markers) = idx
+                    Markers(ALVAREL.Markers - 1) = idx
                     ' The next search starts half a window past the end, and the inner loop
                     ' adds one first. Example: eventEnd 200 with a window of 6 resumes at 204.
                     idx = eventEnd + windowSamples \ 2
@@ -1966,14 +1966,13 @@ Partial Public Module Module1
                 ' the code of their first character, so "AB" is stored as "A".
                 If Len(a) >= 3 Then
                     If Left(LCase(a), 2) = "n(" Then
-                        markerCode = GetValue(Mid(a, 3, 3), 0)
+                        markerCode = Val(Mid(a, 3, 3))
                     End If
                 Else
                     a = Left(a, 1)
                     markerCode = Asc(a)
                 End If
-                ' ALVAREL.Markers is both the count and the index of the newest entry. The count
-                ' rises before each write, so entries start at index 1.
+                ' Entries start at index 0, so the newest one sits at the count less one.
                 ALVAREL.Markers += 1
                 ReDim Preserve Markers(ALVAREL.Markers + 10)
                 ' Include capacity to modify last 10 markers
@@ -1982,7 +1981,7 @@ Partial Public Module Module1
                 ' Example: sample 1234 with marker "X" (code 88) is stored as 88001234. Sample
                 ' numbers must stay below 1,000,000 to stay apart from the code. n() codes
                 ' have at most three digits, so the value stays within Integer range.
-                Markers(ALVAREL.Markers) = idx
+                Markers(ALVAREL.Markers - 1) = idx
                 FrmSplitALVAREL.UpdateInfo()
 
             Case Else

@@ -93,8 +93,8 @@ Partial Module Module1
 
             If LCase(CurrentLine) = "stop" Then
                 Answer = MsgBox("STOP command found on macro line" & Str(Macro.ThisLine) & "." & vbNewLine & vbNewLine & "Click OK to continue, or CANCEL to quit the macro and" & vbNewLine & "open an editable dialog showing the STOP location.", vbOKCancel + vbCritical, "Macro STOP")
-                ' After OK, the STOP line is not marked skipped and is still passed to Interpret
-                ' below.
+                ' After OK the macro goes on with the next line.
+                Skip = True
                 If Answer = vbCancel Then
                     Macro.Cancel = True
                     Exit For
@@ -975,7 +975,7 @@ Partial Module Module1
                                 If InStr(Condition, ">=") > 1 Then [Operator] = ">="
                                 If [Operator] = "" And InStr(Condition, "<=") > 1 Then [Operator] = "<="
                                 If [Operator] = "" And InStr(Condition, "<>") > 1 Then [Operator] = "<>"
-                                If [Operator] = "" And InStr(Condition, "!=") > 1 Then [Operator] = "<>"
+                                If [Operator] = "" And InStr(Condition, "!=") > 1 Then [Operator] = "<>" : Condition = Replace(Condition, "!=", "<>")
                                 If [Operator] = "" And InStr(Condition, "==") > 1 Then [Operator] = "="
                                 If [Operator] = "" And InStr(Condition, "=") > 1 Then [Operator] = "="
                                 If [Operator] = "" And InStr(Condition, ">") > 1 Then [Operator] = ">"
@@ -1062,7 +1062,10 @@ Partial Module Module1
 
                     ' The body chosen from the block according to ExistsReturn runs as a nested
                     ' macro. Any error inside it stops this level through Cancel.
+                    Macro.LeaveLoop = False
                     MacroLoaded = InterpretThisMacro(CommandIf, False, False, True)
+                    ' An EXIT FOR inside the body also ends the loop body around this IF.
+                    If Macro.LeaveLoop Then Return -1
                 End If
             End If
 

@@ -161,7 +161,7 @@ Partial Module Module1
         EndDay = GetSampleDateAndTime(StartAt, 6, vbTab)
         ' A target time earlier than the start time is taken to be on the day after EndDay.
         If GetSecondsFromTime(TimeString) < GetSecondsFromTime(StartDay) Then 'Assume rollover at midnight
-            ExportDate = DateAdd("d", 1, EndDay).ToString
+            ExportDate = Format(DateAdd("d", 1, EndDay), "yyyy/MM/dd")
         Else
             ExportDate = EndDay
         End If

@@ -130,7 +130,7 @@ Partial Public Module Module1
                 End If
                 ''''''''''''''''''''''''''''''
             Case "betweenmarkers", "between_markers"
-                Interpret_BetweenMarkers(a)
+                If Not Interpret_BetweenMarkers(a) Then Return False
             Case "criterion", "criterion_value"
                 Interpret_SelectCriterion(a)
             Case "change_right"

@@ -113,13 +113,13 @@ Partial Module Module1
                 tStr = ""
                 For i = 0 To UBound(Markers)
                     ' Each marker packs a label code times 1000000 plus its sample position. For
-                    ' example, 66000250 gives position 250 and code 66, which reads as "B". Codes
-                    ' outside 0 to 128 read as "?".
+                    ' example, 66000250 gives position 250 and code 66, which reads as "b", as the
+                    ' lower-cased command names it. Codes outside 0 to 128 read as "?".
                     LoopCount1 = Markers(i) Mod 1000000
                     SB = Markers(i) \ 1000000
 
                     If LoopCount1 >= i0 And LoopCount1 <= i3 Then
-                        If SB >= 0 And SB <= 128 Then tStr = Chr(SB) Else tStr = "?"
+                        If SB >= 0 And SB <= 128 Then tStr = LCase(Chr(SB)) Else tStr = "?"
                         If tStr = tLeft Then Exit For
                     End If
                 Next i
@@ -140,7 +140,7 @@ Partial Module Module1
                         ' The right marker must lie strictly after the left one and no later than
                         ' the end of the search range.
                         If LoopCount1 >= LeftAdr + 1 And LoopCount1 <= i3 Then
-                            If SE >= 0 And SE <= 128 Then tStr = Chr(SE) Else tStr = "?"
+                            If SE >= 0 And SE <= 128 Then tStr = LCase(Chr(SE)) Else tStr = "?"
                             If tStr = tRight Then Exit For
                         End If
                     Next i

@@ -82,7 +82,7 @@ Partial Public Module Module1
         'and the results used to calculate the slope and intercept
 
         Dim ArgumentCount As Integer
-        Dim xchan As Integer
+        Dim xchan As Integer = -1
         Dim i As Integer
         Dim sumx, sumy, sumxy As Double
         Dim x, y As Double
@@ -196,7 +196,7 @@ Partial Public Module Module1
             End Select
         Next i
 
-        If f = 0 And xchan = 0 Then
+        If f = 0 And xchan < 0 Then
             Return False
         End If
 
@@ -235,7 +235,7 @@ Partial Public Module Module1
         Dim xmean As Double = 0
         Dim ymean As Double = 0
         For Sample = FromSample To ToSample
-            If xchan > 0 Then
+            If xchan >= 0 Then
                 x = zData(xchan)(Sample)
             Else
                 If startzero Then
@@ -258,7 +258,7 @@ Partial Public Module Module1
         'Second pass through to calculate regression using 'centered' x and y values
         For Sample = FromSample To ToSample
 
-            If xchan > 0 Then
+            If xchan >= 0 Then
                 x = zData(xchan)(Sample)
             Else
                 If startzero Then
@@ -349,7 +349,7 @@ Partial Public Module Module1
 
         'finally stuff the xunit
         Dim xunit As String
-        If xchan > 0 Then
+        If xchan >= 0 Then
             xunit = ALVAREL.Units(xchan)
         Else
             ' The unit is recovered from the multiplier. 1000 is above 2 and gives millisec.
@@ -863,7 +863,7 @@ label11:
         If InStr(LCase(InputCopy), "speak") = 1 Then InteractMode = True
         If InStr(LCase(InputCopy), "announce") = 1 Then InteractMode = True
 
-        ' During log playback or batching nothing is shown and the function returns False.
+        ' During log playback or batching nothing is shown and the macro goes on.
         If Not Macro.LogPlayBack And Not Macro.Batching Then
 
             ' The prompt text is everything after the first space. A bare keyword shows the
@@ -916,6 +916,7 @@ label11:
             Return True
 
         End If
+        Return True
 
     End Function
 

@@ -114,6 +114,7 @@ Partial Module Module1
         If SkipEvery < 1 Then Return False
 
         If Right(myPath, 1) <> "\" Then myPath = myPath & "\"
+        If Not Directory.Exists(myPath) Then Return False
 
 
         If (myFileName = "") Then myFileName = ALVAREL.FileName
@@ -189,6 +190,7 @@ Partial Module Module1
 
             If zFrom = 0 And zTo = ALVAREL.Samples - 1 And SkipEvery = 1 Then
                 ALVAREL.FileName = myFileName
+                ALVAREL.PathName = myPath
                 FrmSplitALVAREL.ALVAREL_Write_Entire_Datafile()
                 ' The loaded file gets back its own name after the write.
                 If (myRevertToInputFilename) Then ALVAREL.FileName = myInputFileName
@@ -255,8 +257,8 @@ Partial Module Module1
                 If n > 0 Then
                     ALVAREL.Markers = ALVAREL.Markers + n
                     ReDim Preserve Markers(0 To ALVAREL.Markers + n + 20)
-                    For S As Integer = ALVAREL.Markers + 0 To ALVAREL.Markers + n
-                        Markers(S) = NewMarkers(S - ALVAREL.Markers)
+                    For S As Integer = ALVAREL.Markers - n To ALVAREL.Markers - 1
+                        Markers(S) = NewMarkers(S - ALVAREL.Markers + n + 1)
                     Next S
                     MarkerSort()
                 End If
@@ -270,7 +272,7 @@ Partial Module Module1
                     zData(ALVAREL.Active)(S) = -1
                 Next S
                 Dim yy As Integer
-                For n = 0 To UBound(Markers)
+                For n = 0 To ALVAREL.Markers - 1
                     yy = CInt(Markers(n) / 1000000)
                     Value = Markers(n) Mod 1000000
                     zData(ALVAREL.Active)(Value) = yy
@@ -344,8 +346,7 @@ Partial Module Module1
                     Case "create"
                         ALVAREL.Markers = ALVAREL.Markers + 1
                         ReDim Preserve Markers(0 To ALVAREL.Markers + 10)
-                        ' Slot 0 is never filled here. Markers are counted from index 1.
-                        Markers(ALVAREL.Markers) = Value + 1000000 * Asc(MarkerName)
+                        Markers(ALVAREL.Markers - 1) = Value + 1000000 * Asc(MarkerName)
                     Case "swap", "swop", "exchange"
                         Dim xx As String
                         For i = 0 To UBound(Markers)
@@ -376,7 +377,7 @@ Partial Module Module1
         If ALVAREL.Markers < 1 Then Exit Sub
         ALVAREL.StoredMarkers = ALVAREL.Markers
         ReDim StoredMarkers(0 To ALVAREL.StoredMarkers)
-        For i = 1 To ALVAREL.StoredMarkers
+        For i = 0 To ALVAREL.StoredMarkers - 1
             StoredMarkers(i) = Markers(i)
         Next i
 

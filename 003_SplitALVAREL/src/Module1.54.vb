@@ -186,7 +186,7 @@ Partial Module Module1
         End If
         Dim Daemon As New Process()
         Daemon.StartInfo.FileName = Macro.Daemon_Executable
-        Daemon.StartInfo.Arguments = """" & Macro.Daemon_Script & """ """ & Macro.Daemon_Instructions & """"
+        Daemon.StartInfo.Arguments = Replace("""" & Macro.Daemon_Script & """ """ & Macro.Daemon_Instructions & """", "\", Path.DirectorySeparatorChar)
         Daemon.StartInfo.UseShellExecute = False
         Try
             Daemon.Start()

@@ -407,7 +407,7 @@ Partial Public Module Module1
                                     End If
                                     If zDestination = "spreadsheet" Then
                                         If Spread_GetTitle(SpreadSheet.Col) <> "" Then SpreadSheet.Col += 1 ' the next criterion value gets the next column
-                                        FrmSplitALVAREL.DGV1.Columns(SpreadSheet.Col).Name = jCh
+                                        Spread_SetTitle(SpreadSheet.Col, jCh)
                                         ' Set to -1 so that the first increment writes the first
                                         ' value to row 0.
                                         SpreadSheet.Row = -1
@@ -434,7 +434,7 @@ Partial Public Module Module1
                                     iResult += 1
                                     If zDestination = "spreadsheet" Then
                                         If Spread_GetTitle(SpreadSheet.Col) <> "" Then SpreadSheet.Col += 1 ' the next criterion value gets the next column
-                                        FrmSplitALVAREL.DGV1.Columns(SpreadSheet.Col).Name = "Date_Time_" & Format(iCrita, "")
+                                        Spread_SetTitle(SpreadSheet.Col, "Date_Time_" & Format(iCrita, ""))
                                         SpreadSheet.Row = -1
                                     ElseIf zDestination = "clipboard" Then
                                         Are(0, iResult) = "Date_Time_" & Format(iCrita, "")
