@@ -12,7 +12,7 @@ Public Class MacroCollectionRunVisualizerTests
     ''' The shared message box closer is paused meanwhile, as closing a box answers Cancel.
     ''' </summary>
     Private Shared Sub Answer(ParamArray answers As String())
-        Dim closer = CType(GetType(TestSetup).GetField("__dismissTimer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Timer)
+        Dim closer = DismissTimer
         closer.Stop()
         Dim queue As New Queue(Of String)(answers)
         Dim tm As New Timer With {.Interval = 100}
@@ -80,8 +80,8 @@ Public Class MacroCollectionRunVisualizerTests
         f.TxtMacro.Text = ""
         LastMessage = ""
         f.SaveMacroCollectionToolStripMenuItem.PerformClick()
-        ' "No macro to save!" is shown and no file dialog.
-        Assert.AreEqual("OK", LastMessage)
+        ' No file dialog is shown.
+        Assert.AreEqual("No macro to save!", LastMessage)
         Assert.AreEqual("", MacroCollection)
 
         Dim loose = Path.Combine(WorkDir, "loose.mac")
@@ -104,8 +104,7 @@ Public Class MacroCollectionRunVisualizerTests
         File.WriteAllText(untagged, "active a")
         LastMessage = ""
         LoadCollection(untagged)
-        ' "Macro 1 not found."
-        Assert.AreEqual("OK", LastMessage)
+        StringAssert.Contains(LastMessage, "not found")
         Assert.AreEqual(0, FrmSplitALVAREL.CmbMacroNumber.Items.Count)
         Assert.AreEqual("", FrmSplitALVAREL.TxtMacro.Text)
     End Sub
@@ -136,8 +135,8 @@ Public Class MacroCollectionRunVisualizerTests
         Assert.IsTrue(stopOn)
         Assert.IsFalse(runOn)
         Assert.IsTrue(Channel(0)(0) > 0 AndAlso Channel(0)(0) < 100000)
-        ' "Exited from macro", and the buttons are back to Run.
-        Assert.AreEqual("OK", LastMessage)
+        ' The buttons are back to Run.
+        Assert.AreEqual("Exited from macro", LastMessage)
         Assert.IsTrue(f.BtnMacroRun.Enabled AndAlso Not f.BtnMacroStop.Enabled)
     End Sub
 

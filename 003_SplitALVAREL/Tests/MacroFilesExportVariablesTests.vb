@@ -20,7 +20,7 @@ Public Class MacroFilesExportVariablesTests
     ''' the shared closer answers Cancel; the closer is paused until then.
     ''' </summary>
     Private Shared Function AnswerMessageBox(button As String) As Func(Of String)
-        Dim closer = CType(GetType(TestSetup).GetField("__dismissTimer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Timer)
+        Dim closer = DismissTimer
         closer.Stop()
         Dim text As String = Nothing
         Dim tm As New Timer With {.Interval = 20}
@@ -29,7 +29,7 @@ Public Class MacroFilesExportVariablesTests
                                 If f Is Nothing Then Return
                                 tm.Dispose()
                                 closer.Start()
-                                text = CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                                text = MessageText(f)
                                 f.Controls.OfType(Of Button).First(Function(b) b.Text = button).PerformClick()
                             End Sub
         tm.Start()

@@ -62,7 +62,7 @@ Public Class MacroFlowChannelsSelectionMarkersTests
                    "sub tail:" & vbCrLf & "assign line sub" & vbCrLf & "end sub"
         MacroCollection = "[macro 1]" & vbCrLf & body & vbCrLf & "[/macro 1]" & vbCrLf & "[macro 2]" & vbCrLf & "assign line second" & vbCrLf & "[/macro 2]" & vbCrLf
         ' STOP asks whether to go on: OK is clicked (closing the box would answer Cancel).
-        Dim closer = CType(GetType(TestSetup).GetField("__dismissTimer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Timer)
+        Dim closer = DismissTimer
         closer.Stop()
         Dim clicker As New Timer With {.Interval = 100}
         AddHandler clicker.Tick, Sub()

@@ -1,4 +1,3 @@
-Imports System.Reflection
 
 ''' <summary>
 ''' The main form's jobs run from its menus: Open, Reopen, Save As, Import, the Tools splits and
@@ -14,14 +13,9 @@ Public Class MainFormJobsTests
     Private Shared Acting As Boolean
     Private Shared Waited As Integer
 
-    ''' <summary>The shared timer closes message boxes with Cancel, so it rests while Answerer answers.</summary>
-    Private Shared Function Dismisser() As Timer
-        Return CType(GetType(TestSetup).GetProperty("_dismissTimer", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Timer)
-    End Function
-
     <TestInitialize>
     Public Sub StartAnswering()
-        Dismisser().Stop()
+        DismissTimer.Stop()
         Steps.Clear()
         Acting = False
         Messages.Clear()
@@ -31,7 +25,7 @@ Public Class MainFormJobsTests
     <TestCleanup>
     Public Sub StopAnswering()
         Answerer.Stop()
-        Dismisser().Start()
+        DismissTimer.Start()
     End Sub
 
     ''' <summary>The next shown form whose type name or title is name gets act.</summary>
@@ -62,10 +56,6 @@ Public Class MainFormJobsTests
                                         f.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
                                     End Sub)
     End Sub
-
-    Private Shared Function MessageText(f As Form) As String
-        Return CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
-    End Function
 
     Private Shared Sub AnswerNext(sender As Object, e As EventArgs) Handles Answerer.Tick
         If Acting Then Return

@@ -8,31 +8,30 @@ Imports System.Drawing
 <TestClass>
 Public Class TestSetup
 
-    Private Shared WithEvents _dismissTimer As Timer
-
     <AssemblyInitialize>
     Public Shared Sub Init(context As TestContext)
         Environment.CurrentDirectory = Path.GetDirectoryName(GetType(TestSetup).Assembly.Location)
         WorkDir = Path.Combine(Path.GetTempPath(), "alvarel-tests-" & Process.GetCurrentProcess().Id)
         Directory.CreateDirectory(WorkDir)
-        _dismissTimer = New Timer With {.Interval = 200}
-        _dismissTimer.Start()
+        DismissTimer = New Timer With {.Interval = 200}
+        AddHandler DismissTimer.Tick, AddressOf DismissMessageBoxes
+        DismissTimer.Start()
         FrmSplitALVAREL.Show()
         Application.DoEvents()
     End Sub
 
     <AssemblyCleanup>
     Public Shared Sub Cleanup()
-        _dismissTimer.Stop()
+        DismissTimer.Stop()
         Macro.Cancel = False
         FrmSplitALVAREL.Close()
     End Sub
 
-    ''' <summary>Message boxes shown while a test runs are answered with their default button.</summary>
-    Private Shared Sub DismissMessageBoxes(sender As Object, e As EventArgs) Handles _dismissTimer.Tick
+    ''' <summary>Message boxes shown while a test runs are closed, which answers Cancel.</summary>
+    Private Shared Sub DismissMessageBoxes(sender As Object, e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.GetType().Name = "MessageBoxForm" Then
-                LastMessage = f.Controls.Cast(Of Control).Select(Function(c) c.Text).FirstOrDefault(Function(t) t <> "")
+                LastMessage = MessageText(f)
                 f.Close()
             End If
         Next
@@ -43,6 +42,9 @@ Public Module TestSupport
 
     Public WorkDir As String
 
+    ''' <summary>Closes message boxes; a test that answers them itself stops it meanwhile.</summary>
+    Public DismissTimer As Timer
+
     ''' <summary>The program's main form, its default instance as the modules use it.</summary>
     Public ReadOnly Property FrmSplitALVAREL As Global.SplitALVAREL.FrmSplitALVAREL
         Get
@@ -50,8 +52,13 @@ Public Module TestSupport
         End Get
     End Property
 
-    ''' <summary>Any text of the last message box that was dismissed.</summary>
+    ''' <summary>The text of the last message box that was closed.</summary>
     Public LastMessage As String
+
+    ''' <summary>The text a message box of Mono's shows.</summary>
+    Public Function MessageText(box As Form) As String
+        Return CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+    End Function
 
     ''' <summary>
     ''' Writes a data file of the given channels; value(channel, sample) gives each sample.
