@@ -165,6 +165,12 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_by_interval interval_sec 200 suffix_min 1 suffix_max 2 extract_sources :val_ mean destination string"))
         Assert.AreEqual("Animal" & vbTab & "val_M" & vbCrLf & "1" & vbTab & "0.5" & vbCrLf & "1" & vbTab & "1.5" & vbCrLf & "1" & vbTab & "2.5" & vbCrLf &
                         "2" & vbTab & "100" & vbCrLf & "2" & vbTab & "100.5" & vbCrLf & "2" & vbTab & "101" & vbCrLf, Macro.MacroString2)
+
+        ' More criterion values than the spreadsheet has columns: columns are added.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("extractwide", {"v", "k"}, 130, Function(c, s) s))
+        Spread_Delete()
+        Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 1 to 120"))
+        Assert.AreEqual("120", Cell(0, "v_120"))
     End Sub
 
     ''' <summary>
