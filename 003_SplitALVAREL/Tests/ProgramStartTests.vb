@@ -4,15 +4,20 @@ Public Class ProgramStartTests
     <TestMethod>
     Public Sub Start_OpensTheMainWindowAndClosingSavesTheConfig()
         Dim configFile = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ZalroRia", "config.txt")
+        Dim userConfig = If(File.Exists(configFile), File.ReadAllText(configFile), Nothing)
         File.Delete(configFile)
-        Dim form As New Global.SplitALVAREL.FrmSplitALVAREL()
-        form.Show()
-        Application.DoEvents()
-        StringAssert.StartsWith(form.Text, "ZalroRia Macro Interpreter v")
-        CollectionAssert.AreEqual({"Information", "Analysis", "Spreadsheet"}, form.TabControl1.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray())
-        Assert.AreEqual(1000, form.DGV1.RowCount)
-        form.Close()
-        StringAssert.Contains(File.ReadAllText(configFile), "LastMacroPath ")
+        Try
+            Dim form As New Global.SplitALVAREL.FrmSplitALVAREL()
+            form.Show()
+            Application.DoEvents()
+            StringAssert.StartsWith(form.Text, "ZalroRia Macro Interpreter v")
+            CollectionAssert.AreEqual({"Information", "Analysis", "Spreadsheet"}, form.TabControl1.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray())
+            Assert.AreEqual(1000, form.DGV1.RowCount)
+            form.Close()
+            StringAssert.Contains(File.ReadAllText(configFile), "LastMacroPath ")
+        Finally
+            If userConfig IsNot Nothing Then File.WriteAllText(configFile, userConfig)
+        End Try
     End Sub
 
     <TestMethod>
