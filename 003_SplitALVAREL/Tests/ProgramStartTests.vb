@@ -2,7 +2,7 @@
 Public Class ProgramStartTests
 
     <TestMethod>
-    Public Sub Start_OpensTheMainWindowAndClosingSavesTheConfig()
+    Public Sub Start_OpensTheMainWindowCreatesTheConfigAndClosingSavesIt()
         Dim configFile = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ZalroRia", "config.txt")
         Dim userConfig = If(File.Exists(configFile), File.ReadAllText(configFile), Nothing)
         File.Delete(configFile)
@@ -13,8 +13,9 @@ Public Class ProgramStartTests
             StringAssert.StartsWith(form.Text, "ZalroRia Macro Interpreter v")
             CollectionAssert.AreEqual({"Information", "Analysis", "Spreadsheet"}, form.TabControl1.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray())
             Assert.AreEqual(1000, form.DGV1.RowCount)
+            StringAssert.EndsWith(File.ReadAllText(configFile), "VizGroups ")
             form.Close()
-            StringAssert.Contains(File.ReadAllText(configFile), "LastMacroPath ")
+            StringAssert.Contains(File.ReadAllText(configFile), "VizGroups " & vbCrLf)
         Finally
             If userConfig IsNot Nothing Then File.WriteAllText(configFile, userConfig)
         End Try

@@ -135,7 +135,7 @@ Partial Public Class FrmSplitALVAREL
             SetupString = SetupString & "DaemonLocation " & vbNewLine
             SetupString = SetupString & "VizScriptName " & vbNewLine
             SetupString = SetupString & "VizGroups "
-
+            File.WriteAllText(SetupFilename, SetupString)
 
             ' The defaults are empty strings, matching the empty values in the default setup
             ' string.
