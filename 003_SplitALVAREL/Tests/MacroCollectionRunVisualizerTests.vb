@@ -44,8 +44,9 @@ Public Class MacroCollectionRunVisualizerTests
     <TestMethod>
     Public Sub MacroCollection_LoadPickAndSaveGiveTheSameMacrosBack()
         Dim two = Path.Combine(WorkDir, "two.mac")
-        File.WriteAllText(two, "[macro 1]" & vbCrLf & "' doubles a" & vbCrLf & "active a" & vbCrLf & "[/macro 1]" & vbCrLf &
-                               "[macro 2]" & vbCrLf & "' adds one to b" & vbCrLf & "active b" & vbCrLf & "[/macro 2]" & vbCrLf)
+        ' A collection written with LF line ends.
+        File.WriteAllText(two, "[macro 1]" & vbLf & "' doubles a" & vbLf & "active a" & vbLf & "[/macro 1]" & vbLf &
+                               "[macro 2]" & vbLf & "' adds one to b" & vbLf & "active b" & vbLf & "[/macro 2]" & vbLf)
         LoadCollection(two)
         Dim f = FrmSplitALVAREL
         CollectionAssert.AreEqual({"1", "2"}, f.CmbMacroNumber.Items.Cast(Of String).ToArray())
@@ -113,7 +114,8 @@ Public Class MacroCollectionRunVisualizerTests
     Public Sub RunButton_RunsTheMacroOnTheOpenData_StopCancelsALongOne()
         OpenDataFile(MakeDataFile("runstop", {"a"}, 10, Function(c, s) s))
         Dim f = FrmSplitALVAREL
-        f.TxtMacro.Text = "active a" & vbCrLf & "transform linear slope 2 intercept 0"
+        ' Typed lines end with LF alone.
+        f.TxtMacro.Text = "active a" & vbLf & "transform linear slope 2 intercept 0"
         f.TxtMacro.Tag = "1"
         f.TabControl1.SelectedIndex = 1
         f.BtnMacroRun.PerformClick()

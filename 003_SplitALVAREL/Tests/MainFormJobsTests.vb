@@ -344,11 +344,29 @@ Public Class MainFormJobsTests
         Assert.AreEqual("Mean", FrmSplitALVAREL.DGV1.Columns(2).Name)
         Assert.AreEqual("1.0000", FrmSplitALVAREL.DGV1.Rows(1).Cells(2).Value)
 
-        ' The Excel copy pastes through the clipboard; a failure would show a message.
+        ' The Excel copy pastes through the clipboard; the visible Excel shows the cells.
         Clipboard.Clear()
-        FrmSplitALVAREL.CopySpreradsheetToExcelToolStripMenuItem.PerformClick()
+        Dim shown As New StringWriter()
+        Dim out = Console.Out
+        Console.SetOut(shown)
+        Try
+            FrmSplitALVAREL.CopySpreradsheetToExcelToolStripMenuItem.PerformClick()
+        Finally
+            Console.SetOut(out)
+        End Try
         Assert.AreEqual(SpreadSheetToString(), Clipboard.GetText())
         Assert.AreEqual(0, Messages.Count, String.Join(" | ", Messages))
+        StringAssert.Contains(shown.ToString(), "Name" & vbTab & "Number" & vbTab & "Mean")
+    End Sub
+
+    <TestMethod>
+    Public Sub Spreadsheet_OpenRefusesABinaryFile()
+        Dim data = MakeDataFile("binarysheet", {"a"}, 110, Function(c, s) s * 1000)
+        Interpret_Clear_Spreadsheet("")
+        AnswerFile(data)
+        FrmSplitALVAREL.OpenSpreadsheetToolStripMenuItem.PerformClick()
+        StringAssert.StartsWith(Messages.Single(), "Binary content detected!")
+        Assert.IsNull(FrmSplitALVAREL.DGV1.Rows(0).Cells(0).Value)
     End Sub
 
     <TestMethod>

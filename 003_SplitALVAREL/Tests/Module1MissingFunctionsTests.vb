@@ -127,7 +127,8 @@ Public Class Module1MissingFunctionsTests
         Macro.Daemon_Destination = "run1_vis"
         Dim v As New FrmVisualizer()
         v.Show()
-        v.TxtGroup.Text = "1,2" & vbCrLf & "3, 4"
+        ' Typed lines end with LF alone.
+        v.TxtGroup.Text = "1,2" & vbLf & "3, 4"
         Application.DoEvents()
         v.BtnOK.PerformClick()
         Dim written = File.ReadAllText(Path.Combine(TestSupport.WorkDir, "viz.txt.out"))

@@ -97,11 +97,14 @@ Public Module TestSupport
         FrmSplitALVAREL.ReopenToolStripMenuItem.PerformClick()
     End Sub
 
-    ''' <summary>Runs macro text through the interpreter as Run does; returns its result.</summary>
+    ''' <summary>
+    ''' Runs macro text through the interpreter as Run does, its lines ending with LF alone as
+    ''' Mono's macro box gives them; returns its result.
+    ''' </summary>
     Public Function RunMacro(text As String) As Integer
         Macro.Cancel = False
         Macro.JumpToEnd = False
-        Return InterpretThisMacro(text.Replace(vbLf, vbCrLf).Replace(vbCr & vbCr, vbCr), True)
+        Return InterpretThisMacro(text, True)
     End Function
 
     ''' <summary>The samples of a channel of the open data.</summary>

@@ -91,7 +91,7 @@ Partial Public Class FrmSplitALVAREL
             ' Only the first tenth of the text is checked, e.g. the first 100 characters of a
             ' 1000-character file. Text shorter than 10 characters is never rejected.
             For i = 1 To Len(txt) \ 10
-                If Asc(Mid(txt, i, 1)) > 127 Then
+                If AscW(Mid(txt, i, 1)) > 127 Then
                     isbinary = True
                     Exit For
                 End If
@@ -228,7 +228,7 @@ Partial Public Class FrmSplitALVAREL
     Sub OpenMacroFile(ByVal filename As String)
         Dim objReader As StreamReader
         objReader = File.OpenText(filename)
-        MacroCollection = objReader.ReadToEnd
+        MacroCollection = Replace(Replace(objReader.ReadToEnd, vbCrLf, vbLf), vbLf, vbCrLf)
         objReader.Close()
 
         ' Loading a collection always selects macro 1.

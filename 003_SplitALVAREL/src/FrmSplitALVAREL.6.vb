@@ -287,7 +287,7 @@ Partial Public Class FrmSplitALVAREL
 
     Public Sub Execute_Macro(macroText As String)
 
-        Dim txt = macroText
+        Dim txt = Replace(Replace(macroText, vbCrLf, vbLf), vbLf, vbCrLf)
 
         If txt = "" Then Exit Sub
         ' Text without a leading "[macro 1]" block is wrapped in one, so the interpreter always

@@ -341,13 +341,13 @@ Public Class FrmVisualizer
 
         End If
 
-        Dim vg As String = TxtGroup.Text
+        Dim vg As String = Replace(TxtGroup.Text, vbCrLf, vbLf)
         ' Line breaks are stored as "|". Load reverses this when the dialog opens again.
-        vg = Replace(vg, vbCrLf, "|")
+        vg = Replace(vg, vbLf, "|")
         Setup.VizGroups = vg
 
         ' Split keeps empty entries. Blank lines are dropped below after spaces are removed.
-        Dim groups() As String = Split(TxtGroup.Text, vbCrLf) ' discard blank/empty lines
+        Dim groups() As String = Split(vg, "|") ' discard blank/empty lines
         Dim group As String
 
         For i = 0 To UBound(groups)

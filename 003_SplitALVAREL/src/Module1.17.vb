@@ -32,7 +32,8 @@ Partial Module Module1
 
         'first resolve any macro call within this macro
         'Recursive parameter replaces old code that used to search for external macro calls, now always true
-        MyMacro = Trim(MyMacro)
+        ' Typed or pasted text may end its lines with LF alone; each line ends with CRLF here.
+        MyMacro = Trim(Replace(Replace(MyMacro, vbCrLf, vbLf), vbLf, vbCrLf))
         ' An empty macro returns -1, the same as a completed one.
         If MyMacro = "" Then Return -1
         If Macro.JumpToEnd = True Then Return -1 'don't interpret if jump-to-end is called

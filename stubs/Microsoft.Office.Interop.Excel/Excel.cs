@@ -1,6 +1,7 @@
 // Stand-in for Excel's interop assembly (there is no Office and no COM here): it keeps workbooks,
 // named sheets and pasted cell text in memory, and Workbook.SaveAs writes them to the named file as
-// tab-separated text (per sheet: its name on one line, then one line per row, then a blank line).
+// tab-separated text (per sheet: its name on one line, then one line per row, then a blank line); made
+// visible, it writes the same text to standard output.
 // Only the members that 003_SplitALVAREL calls (Module1.13.vb, Module1.33.vb, Module1.40.vb).
 using System;
 using System.Collections;
@@ -17,7 +18,18 @@ namespace Microsoft.Office.Interop.Excel
     public class Application
     {
         public Workbooks Workbooks { get; } = new Workbooks();
-        public bool Visible { get; set; }
+
+        // There is no window here: made visible, Excel shows its workbooks on standard output as SaveAs writes them.
+        public bool Visible
+        {
+            get => visible;
+            set
+            {
+                visible = value;
+                if (value) foreach (Workbook book in Workbooks.open) Console.Write(book.Text());
+            }
+        }
+        bool visible;
         public bool DisplayAlerts { get; set; } = true;
 
         // Quitting closes every workbook; what was not saved is lost.
@@ -49,7 +61,9 @@ namespace Microsoft.Office.Interop.Excel
         public Sheets Worksheets => Sheets;
         public List<Style> Styles { get; }
 
-        public void SaveAs(string Filename)
+        public void SaveAs(string Filename) { File.WriteAllText(Filename, Text()); }
+
+        internal string Text()
         {
             var text = new StringBuilder();
             foreach (Worksheet sheet in Sheets)
@@ -64,7 +78,7 @@ namespace Microsoft.Office.Interop.Excel
                 }
                 text.AppendLine();
             }
-            File.WriteAllText(Filename, text.ToString());
+            return text.ToString();
         }
     }
 
