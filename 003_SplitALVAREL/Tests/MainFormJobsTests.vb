@@ -149,6 +149,26 @@ Public Class MainFormJobsTests
         CollectionAssert.AreEqual({"Temp", "Hum"}, ALVAREL.Units.Take(ALVAREL.Channels).ToArray())
         Assert.AreEqual(23, zData(0)(3))
         Assert.AreEqual(1.5, zData(1)(3), 0.0001)
+        ' Every data row is a sample.
+        Assert.AreEqual(60, ALVAREL.Samples)
+        Assert.AreEqual(79, zData(0)(59))
+
+        ' Without a final line break; the last row's time stamp is the end date.
+        IO.File.WriteAllText(file, "Time,Temp" & vbLf & String.Join(vbLf, Enumerable.Range(0, 55).Select(Function(i) $"2024/03/05 10:00:{i:00},{i}")))
+        AnswerFile(file)
+        AnswerInterval("1")
+        FrmSplitALVAREL.OpenToolStripMenuItem.PerformClick()
+        Assert.AreEqual(55, ALVAREL.Samples)
+        Assert.AreEqual(54, zData(1)(54))
+        Assert.AreEqual(New Date(2024, 3, 5, 10, 0, 54), ALVAREL.EndDate)
+
+        ' Without a header row.
+        IO.File.WriteAllLines(file, Enumerable.Range(0, 55).Select(Function(i) $"{i},{i}"))
+        AnswerFile(file)
+        AnswerInterval("1")
+        FrmSplitALVAREL.OpenToolStripMenuItem.PerformClick()
+        Assert.AreEqual(55, ALVAREL.Samples)
+        Assert.AreEqual(54, zData(0)(54))
     End Sub
 
     <TestMethod>
@@ -194,11 +214,22 @@ Public Class MainFormJobsTests
         AnswerInterval("3")
         FrmSplitALVAREL.ReopenToolStripMenuItem.PerformClick()
         Assert.AreEqual(3, ALVAREL.SInt)
+
+        ' The last file is gone: Reopen does nothing, however often it is clicked.
+        Dim gone = MakeDataFile("gone", {"a"}, 105, Function(c, s) s)
+        AnswerFile(gone)
+        FrmSplitALVAREL.OpenToolStripMenuItem.PerformClick()
+        File.Delete(gone)
+        ALVAREL.Name = ""
+        FrmSplitALVAREL.ReopenToolStripMenuItem.PerformClick()
+        FrmSplitALVAREL.ReopenToolStripMenuItem.PerformClick()
+        Assert.AreEqual(105, ALVAREL.Samples)
     End Sub
 
     <TestMethod>
     Public Sub SaveAs_WritesAFileThatReadsBack()
-        OpenDataFile(MakeDataFile("saveas", {"a", "b"}, 120, Function(c, s) c + s))
+        ' A marker with a note: its key is the note's number.
+        OpenDataFile(MakeDataFile("saveas", {"a", "b"}, 120, Function(c, s) c + s, {(30, ChrW(1))}, {"lights off"}))
         zData(1)(7) = 42
         Dim saved = Path.Combine(WorkDir, "saved.exp")
         AnswerFile(saved)
@@ -207,6 +238,9 @@ Public Class MainFormJobsTests
         CollectionAssert.AreEqual({"a", "b"}, back.Names)
         Assert.AreEqual(42, back.Samples(1)(7))
         Assert.AreEqual(9, back.Samples(1)(8))
+        Using data = ExpeDataFile.FromFile(saved)
+            Assert.AreEqual("lights off", data.Markers(0).Note.Trim())
+        End Using
         Assert.AreEqual("saved.exp", ALVAREL.FileName)
 
         File.Delete(saved)

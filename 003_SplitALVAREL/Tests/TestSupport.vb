@@ -62,11 +62,12 @@ Public Module TestSupport
 
     ''' <summary>
     ''' Writes a data file of the given channels; value(channel, sample) gives each sample.
-    ''' markers are (sample, key) pairs.
+    ''' markers are (sample, key) pairs; notes, where given, are the markers' notes in turn.
     ''' </summary>
     Public Function MakeDataFile(name As String, channels As String(), samples As Integer,
                                         value As Func(Of Integer, Integer, Single),
-                                        Optional markers As (Sample As Integer, Key As Char)() = Nothing) As String
+                                        Optional markers As (Sample As Integer, Key As Char)() = Nothing,
+                                        Optional notes As String() = Nothing) As String
         Dim file = Path.Combine(WorkDir, name & ".exp")
         Using writer As New ExpeDataWriter()
             writer.SetFileInfo(file)
@@ -82,8 +83,8 @@ Public Module TestSupport
                 Next
             Next
             If markers IsNot Nothing Then
-                For Each m In markers
-                    writer.WriteMarker(New Marker With {.Sample = CUInt(m.Sample), .Key = AscW(m.Key)})
+                For i = 0 To markers.Length - 1
+                    writer.WriteMarker(New Marker With {.Sample = CUInt(markers(i).Sample), .Key = AscW(markers(i).Key), .Note = notes?(i)})
                 Next
             End If
             writer.End()

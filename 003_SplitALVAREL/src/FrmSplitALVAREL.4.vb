@@ -96,7 +96,7 @@ Partial Public Class FrmSplitALVAREL
                             ' with a note. Key and sample stay separable only while the sample is
                             ' below 1000000.
                             Markers(mark) = ((CInt(currentMarker.Key) + 128) * 1000000 + CLng(currentMarker.Sample))
-                            ALVAREL.NoteMarker(currentMarker.Key) = currentMarker.Note
+                            ALVAREL.NoteMarker(currentMarker.Key - 1) = currentMarker.Note
                         Else
                             Markers(mark) = CInt(currentMarker.Key * 1000000 + currentMarker.Sample)
                         End If

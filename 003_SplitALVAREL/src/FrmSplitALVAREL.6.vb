@@ -19,7 +19,7 @@ Partial Public Class FrmSplitALVAREL
                 ALVAREL.Name &= "\"
             End If
             ALVAREL.Name &= Setup.LastFileName
-            If Not File.Exists(ALVAREL.Name) Then Exit Sub
+            If Not File.Exists(ALVAREL.Name) Then ALVAREL.Name = "" : Exit Sub
         End If
 
         TxtInfo.Text = ""

@@ -97,7 +97,7 @@ Partial Public Class FrmSplitALVAREL
                 sString = Replace(sString, " ", "")
             End If
         End If
-        sString = Trim(sString) 'cleanup some more
+        sString = Trim(sString).TrimEnd(ControlChars.Cr, ControlChars.Lf) 'cleanup some more, final line breaks too
         ToolStripStatusLabel1.Text = "Parsing file into samples (rows)..."
         Application.DoEvents()
         sRows = Split(sString, vbCrLf)
@@ -108,9 +108,9 @@ Partial Public Class FrmSplitALVAREL
             ReDim lSt(0)
             lSt(0) = sRows(0)
         End If
-        ' UBound is the last row index, so this is the row count minus two. For example, 102 rows
-        ' give UBound 101 and Samples 100, and the loop below then reads rows up to index 99.
-        Samples = UBound(sRows) - 1
+        ' UBound is the last row index, so this is the row count. For example, 102 rows give
+        ' UBound 101 and Samples 102.
+        Samples = UBound(sRows) + 1
         ' This check runs before any header row is subtracted, so a file with a header can still
         ' pass with 49 data rows.
         If Samples < 50 Then
@@ -174,9 +174,8 @@ Partial Public Class FrmSplitALVAREL
         Dim sEndDate As Date
         Dim sYMD As String
         Dim StartDate As Date
-        ' Row Samples - 1 is the last row the data loop reads. Only its first field is tried as a
-        ' date.
-        sFields = Split(sRows(ALVAREL.Samples - 1), ",")
+        ' Row Samples - 1 + k is the last data row. Only its first field is tried as a date.
+        sFields = Split(sRows(ALVAREL.Samples - 1 + k), ",")
         sString = sFields(0)
         If IsDate(sString) Then
             sDate = CDate(sString)
@@ -210,7 +209,7 @@ Partial Public Class FrmSplitALVAREL
         ToolStripProgressBar1.Maximum = 100
         ToolStripProgressBar1.Value = 0
         ToolStripProgressBar1.Visible = True
-        For j = k To ALVAREL.Samples - 1
+        For j = k To ALVAREL.Samples - 1 + k
             sFields = Split(sRows(j), ",")
             lens = UBound(sFields)
             For i = 0 To ALVAREL.Channels - 1

@@ -58,6 +58,7 @@ Partial Module Module1
         Dim myStripExtension As Boolean = False
         Dim myRevertToInputFilename As Boolean = False
         Dim myInputFileName As String = ALVAREL.FileName
+        Dim myInputPathName As String = ALVAREL.PathName
 
 
         For Counter = 1 To n
@@ -192,8 +193,8 @@ Partial Module Module1
                 ALVAREL.FileName = myFileName
                 ALVAREL.PathName = myPath
                 FrmSplitALVAREL.ALVAREL_Write_Entire_Datafile()
-                ' The loaded file gets back its own name after the write.
-                If (myRevertToInputFilename) Then ALVAREL.FileName = myInputFileName
+                ' The loaded file gets back its own name and folder after the write.
+                If (myRevertToInputFilename) Then ALVAREL.FileName = myInputFileName : ALVAREL.PathName = myInputPathName
                 Return True
             End If
 
