@@ -205,6 +205,64 @@ Public Class GraphAnalyzeJobsTests
         Graph.Close()
     End Sub
 
+    ''' <summary>The graph's grey cursor band, as (start, width).</summary>
+    Private Shared Function CursorBand(chart As ExpeDataChart) As (Double, Double)
+        chart.UpdateChart()
+        Dim band = chart.ChartAreas(0).AxisX.StripLines.Single(Function(s) s.BackColor = Color.LightGray)
+        Return (band.IntervalOffset, band.StripWidth)
+    End Function
+
+    <TestMethod>
+    Public Sub GraphOpens_OnTheActiveChannelAndSelection_AZoomKeepsTheSelection()
+        ' Alpha comes first in the graph's sorted channel list, Zeta first in the file.
+        OpenDataFile(MakeDataFile("graphjoin", {"Zeta", "Alpha", "Temp_12", "Temp_7"}, 200, Function(c, s) c * 1000 + s))
+        Assert.AreEqual(-1, RunMacro("active channel Alpha" & vbLf & "select data from 39 to 91"))
+        FrmSplitALVAREL.GraphToolStripMenuItem.PerformClick()
+        Application.DoEvents()
+        Dim chart = Graph.Controls.OfType(Of ExpeDataChart)().First()
+        Assert.AreEqual("Alpha", chart.Series.Single().Name)
+        Assert.AreEqual("Alpha", CType(Graph.Controls.Find("listChannels", True)(0), ListBox).SelectedItem)
+        Assert.AreEqual(1, ALVAREL.Active)
+        Assert.AreEqual((39.0, 52.0), CursorBand(chart))
+
+        Item(Graph, "Edit.Selection Mode.Zoom").PerformClick()
+        chart.SampleSelectionChange(100, 150)
+        Assert.AreEqual((39, 91), (zCursor.FromSample, zCursor.ToSample))
+        Graph.Close()
+    End Sub
+
+    <TestMethod>
+    Public Sub SelectMacro_MovesTheGraphsCursor()
+        Dim chart = OpenGraph("graphselect", {"A"}, Function(c, s) s, {(50, "A"c), (120, "B"c)})
+        Assert.AreEqual(-1, RunMacro("select between_markers all_samples marker1 A marker2 B"))
+        Assert.AreEqual((CDbl(zCursor.FromSample), CDbl(zCursor.ToSample - zCursor.FromSample)), CursorBand(chart))
+        Assert.AreEqual(50, zCursor.FromSample)
+        Graph.Close()
+    End Sub
+
+    <TestMethod>
+    Public Sub RecordedRegressionCommands_ReplayLineByLine()
+        Dim chart = OpenGraph("graphrec", {"Lin", "Decay"}, Function(c, s) If(c = 0, 3 * s + 2, 2 + 10 * Math.Exp(-s / 20)))
+        chart.SampleSelectionChange(10, 109)
+        Dim extract = Item(Application.OpenForms.OfType(Of DlgAnalyze)().Last(), "Extract.Regression")
+        FrmSplitALVAREL.TxtMacro.Text = ""
+        FrmSplitALVAREL.ChkRecMacro.Checked = True
+        Answer(Of DlgSlopeOptions)(Sub(f) Return)
+        Answer(Of DlgRegLinear)(Sub(f) f.BtnExecute.PerformClick())
+        extract.PerformClick()
+        Answer(Of DlgSlopeOptions)(Sub(f) f.RadAsymptote.Checked = True)
+        Answer(Of DlgRegAsymptote)(Sub(f) f.BtnExecute.PerformClick())
+        extract.PerformClick()
+        FrmSplitALVAREL.ChkRecMacro.Checked = False
+        Graph.Close()
+
+        Dim recorded = FrmSplitALVAREL.TxtMacro.Text
+        CollectionAssert.IsSubsetOf({"getstats linear_regression timebase seconds", "getstats find_asymptote"}, Split(recorded, vbCrLf))
+        StatsStuff(0).Description = ""
+        Assert.AreEqual(-1, RunMacro(recorded))
+        Assert.AreEqual("Asymptote", StatsStuff(0).Description)
+    End Sub
+
     <TestMethod>
     Public Sub GraphTimes_FollowTheSamplingIntervalOfTheFile()
         OpenDataFile(MakeDataFile("graphtimes", {"A"}, 100, Function(c, s) s))

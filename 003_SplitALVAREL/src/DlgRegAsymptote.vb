@@ -34,7 +34,7 @@ Public Class DlgRegAsymptote
     Private Sub BtnExecute_Click(sender As Object, e As EventArgs) Handles BtnExecute.Click
 
         TxtOutput.Text = GetStatisticsOutput(List1)
-        Dim str As String = "getstats find_asymptote"
+        Dim str As String = "getstats find_asymptote" & vbNewLine
         ExecuteInteractiveMacro(str)
 
         str = ExtractWriteMacroCommands(List1, CmbDestination, CmbKNum)

@@ -38,7 +38,7 @@ Public Class DlgRegLinear
         TxtOutput.Text = GetStatisticsOutput(List1)
         ' Replays the getstats command saved at load before the write commands are built, so those
         ' commands follow a fresh regression run.
-        ExecuteInteractiveMacro(Scratch.JustAString)
+        ExecuteInteractiveMacro(Scratch.JustAString & vbNewLine)
         Cmd = ExtractWriteMacroCommands(List1, CmbDestination, CmbKNum)
         ExecuteInteractiveMacro(Cmd)
     End Sub

@@ -166,6 +166,9 @@ Partial Public Class FrmSplitALVAREL
         If LiveMacros Then BindLiveMacros()
 
         Graph.Show()
+        ' The graph shows and selects what the program has active and selected.
+        Graph.SetChannel(ALVAREL.Active)
+        If zCursor.Selected Then Graph.SetSelection(zCursor.FromSample, zCursor.ToSample)
     End Sub
 
     Private Sub BindLiveMacros()

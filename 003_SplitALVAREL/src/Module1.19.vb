@@ -199,7 +199,7 @@ Partial Public Module Module1
         End Select
 
         If Graph IsNot Nothing Then
-            Graph.SetSelection(B, B2)
+            Graph.SetSelection(zCursor.FromSample, zCursor.ToSample)
         End If
         Return True
     End Function

@@ -39,7 +39,7 @@ namespace LibExpeDataUI
     #region Setup
     /// <summary>
     /// Order matters here. The chart needs the reader before channels are listed. The selected list
-    /// must hold channel 0 before SetActiveChannel looks it up. Setting listChannels.SelectedIndex
+    /// must hold channel 0 before SetActiveChannel looks it up. The list highlights the plotted channel; setting it
     /// before the handle exists is ignored by the handler's IsHandleCreated check.
     /// </summary>
     private void Initialize()
@@ -59,7 +59,7 @@ namespace LibExpeDataUI
       // sorted.
       this._selectedChannels.Add(new ExpeDataChart.GraphChannel() { Index = 0, Name = channels.FirstOrDefault(), Unit = "", Axis = ExpeDataChart.Axis.Primary });
       SetActiveChannel(channels.FirstOrDefault());
-      listChannels.SelectedIndex = 0;
+      listChannels.SelectedItem = channels.FirstOrDefault();
       chartData.UpdateChart(_selectedChannels, 0, chartData.SampleCount);
 
       _cursorStart = 0;
