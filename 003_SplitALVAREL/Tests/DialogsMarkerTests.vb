@@ -84,14 +84,14 @@ Public Class DialogsMarkerTests
         Assert.AreEqual("20", FrmSplitALVAREL.DGV1.Rows(0).Cells(col).Value.ToString())
 
         ' The run 100..109 of criterion 1 (up to the first other sample, 110) becomes a ramp from
-        ' the mean of samples 97..99 (98) toward that of 111..113 (112).
+        ' the mean of samples 97..99 (98) to that of 111..113 (112).
         Dim i As New DlgInterpolate()
         i.Show()
         Assert.AreEqual("Sig", i.CmbChannel.Text)
         i.CmbCriterion.Text = "Crit"
         Assert.IsTrue(Interpret(i.Read()))
         i.Close()
-        Assert.AreEqual(98 + 5 * 14 / 11, TestSupport.Channel(0)(105), 0.001)
+        Assert.AreEqual(98 + 5 * 14 / 10, TestSupport.Channel(0)(105), 0.001)
     End Sub
 
     <TestMethod>

@@ -178,7 +178,7 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         RunMacro("select marker_anchor C 20 samples left search_all_samples")
         AssertSelection(130, 150, "anchor")
         RunMacro("select all" & vbLf & "findwindow zenith samples 10")
-        AssertSelection(188, 197, "zenith of a")
+        AssertSelection(190, 199, "zenith of a")
         RunMacro("select data from 10 to 50" & vbLf & "findsection nadir samples 5")
         AssertSelection(10, 50, "find_section keeps the selection")
         Assert.AreEqual(-1, RunMacro("select all" & vbLf & "findwindow between_markers marker1 A marker2 B samples 5"))
@@ -213,6 +213,16 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         ' Events shorter than 11 samples get no markers; 12:00:00 is 1800 samples before the end.
         Assert.AreEqual("p20 q39 p100 q139 K20 L100 M200 S10 E50 H2199", MarkerList())
         Assert.IsFalse(Exists_Marker("C"))
+    End Sub
+
+    <TestMethod>
+    Public Sub EventMarkers_MarkEachEventOnce()
+        ' p is 1 on 300..309 and 400..419. An event starts two samples before its first sample
+        ' and ends three after the first sample of its false period.
+        OpenDataFile(MakeDataFile("events", {"p"}, 600, Function(c, s) If((s >= 300 And s < 310) Or (s >= 400 And s < 420), 1, 0)))
+        Assert.AreEqual(-1, RunMacro("assign no_markers" & vbLf & "active p" & vbLf &
+                                     "assign event_markers start_event > 0.5 end_event_false_sec 5 start_marker S end_marker E"))
+        Assert.AreEqual("S298 E313 S398 E423", MarkerList())
     End Sub
 
     <TestMethod>

@@ -208,17 +208,22 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Dim budget = Clipboard.GetText().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.AreEqual(3, budget.Length)
         StringAssert.StartsWith(budget(0), "Animal" & vbTab & "EfodA" & vbTab & "TfodA")
+        ' Of each animal's 1998 s: eating 55, in the habitat 291, lounging 397 + 547 + 708.
+        CollectionAssert.AreEqual({"1", "2.75", "14.56", "82.68"}, budget(1).Split(vbTab(0)).Where(Function(v) v <> "0.00").ToArray())
 
-        ' Meters walked while eating: 60 samples of 10 cm back and forth.
+        ' Meters walked while eating: 60 samples of 10 cm back and forth; while lounging, 3.9 +
+        ' 5.4 + 7.0 m.
         Macro.MacroString2 = ""
         Assert.AreEqual(-1, TestSupport.RunMacro("make_ethoscan_locobudget destination string meters start_animal 1 end_animal 2"))
-        StringAssert.StartsWith(Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None)(1), "1" & vbTab & "0.60" & vbTab)
+        CollectionAssert.AreEqual({"1", "0.60", "16.30"}, Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None)(1).Split(vbTab(0)).Where(Function(v) v <> "0.00").ToArray())
 
         ' Both animals go from eating to a long lounge, so the mean over cages is 100 %.
         Macro.MacroString2 = ""
         Assert.AreEqual(-1, TestSupport.RunMacro("make_ethoscan_btm destination string means start_animal 1 end_animal 2"))
         Dim afterEating = Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None).First(Function(l) l.StartsWith("efoda" & vbTab)).Split(vbTab(0))
         Assert.AreEqual("100.00", afterEating(8))
+        ' 13 values under the 13 headings, then the sum.
+        Assert.AreEqual("sum:100%", afterEating(14))
     End Sub
 
     <TestMethod>

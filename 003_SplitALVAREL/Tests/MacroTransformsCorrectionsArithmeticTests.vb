@@ -86,6 +86,36 @@ Public Class MacroTransformsCorrectionsArithmeticTests
     End Sub
 
     <TestMethod>
+    Public Sub BaselineCriterion_SubtractsTheMeanOfEachCriterionSection()
+        ' y is 0 where k is 1 (the first 10 of every 20 samples) and 10 elsewhere, without drift.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("drift", {"y", "k"}, 200,
+            Function(c, s) If(s Mod 20 < 10, c, 10 * (1 - c))))
+        Assert.AreEqual(-1, TestSupport.RunMacro("active channel y" & vbLf & "correction baseline_criterion_channel criterion_channel k criterion_value 1"))
+        Assert.AreEqual(10.0F, Ch("y")(115), 0.0001)
+        Assert.AreEqual(0.0F, Ch("y")(105), 0.0001)
+    End Sub
+
+    <TestMethod>
+    Public Sub InterpolateAcrossCriterion_RampsOverTheRunAndKeepsTheRest()
+        ' y is the sample number, with 1000 where k is 1 (20..29); the run ends at the first
+        ' other sample, 30.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("across", {"y", "k"}, 100,
+            Function(c, s) If(s >= 20 And s < 30, If(c = 0, 1000, 1), If(c = 0, s, 0))))
+        Assert.AreEqual(-1, TestSupport.RunMacro("interpolate_across_criterion channel y criterion_channel k criterion_value 1"))
+        ' A ramp from the mean of 17..19 (18) at 20 to the mean of 31..33 (32) at 30.
+        CollectionAssert.AreEqual({19.0F, 25, 32, 31, 99}, {19, 25, 30, 31, 99}.Select(Function(s) Ch("y")(s)).ToArray())
+    End Sub
+
+    <TestMethod>
+    Public Sub DoZ_ShowsZAndTheMacroGoesOn()
+        ' No criterion change after sample 1000, so no breath is fitted and Z is 0.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("doz", {"o2", "valve"}, 100, Function(c, s) 0))
+        TestSupport.LastMessage = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("do z gas_channel o2 criterion_channel valve"))
+        Assert.AreEqual("O2 Z =  0", TestSupport.LastMessage)
+    End Sub
+
+    <TestMethod>
     Public Sub ChannelArithmetic_GasExchangeEnergyAndChannelTools()
         ' bp reads 200 (out of range) at sample 3; cnt counts up, msk holds 1 at 20..29;
         ' wheel_1 turns once a sample at 60..69; xp, yp step 3 and 4 a sample; ramp has a glitch.
@@ -146,8 +176,8 @@ Public Class MacroTransformsCorrectionsArithmeticTests
         ' One bout from sample 60: 11 samples, 10 revolutions, no pause, 3.59 m.
         StringAssert.Contains(Macro.MacroString2, "1" & vbTab & "000060" & vbTab)
         StringAssert.Contains(Macro.MacroString2, vbTab & "11" & vbTab & "10" & vbTab & "0" & vbTab & "3.59" & vbTab)
-        ' The selection becomes a ramp from sample 40's value in steps of (50 - 40) / 11.
-        Assert.AreEqual(40 + 5 * 10 / 11.0F, Ch("ramp")(45), 0.001)
+        ' The selection becomes a ramp from sample 40's value to sample 50's, in steps of 1.
+        CollectionAssert.AreEqual({44.0F, 45, 50, 51}, {44, 45, 50, 51}.Select(Function(s) Ch("ramp")(s)).ToArray())
     End Sub
 
     <TestMethod>

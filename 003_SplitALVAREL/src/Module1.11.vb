@@ -1711,9 +1711,6 @@ Partial Public Module Module1
                     ' extend end sample beyond last true sample to keep track of cases in which
                     ' the condition barely becomes false and then again true
                     If eventEnd > ALVAREL.Samples - 1 Then eventEnd = ALVAREL.Samples - 1
-                    ' The extra word no_macro is not read by the marker action.
-                    Interpret_Assign("assign marker" & Str(eventStart) & " " & Chr(startCode) & " no_macro")
-                    Interpret_Assign("assign marker" & Str(eventEnd) & " " & Chr(endCode) & " no_macro")
                     ALVAREL.Markers += 1
                     ReDim Preserve Markers(ALVAREL.Markers + 10)
                     idx = eventStart + startCode * 1000000

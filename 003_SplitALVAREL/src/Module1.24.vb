@@ -207,8 +207,8 @@ Partial Public Module Module1
             done = False
             For k = k0 + 1 To ALVAREL.Samples - 1
                 ' The end index is the first sample that no longer holds the criterion value, or
-                ' the last sample. The section therefore includes that one extra sample, and the
-                ' next search starts after it.
+                ' the last sample. The section ends before that first sample, and the next search
+                ' starts after it.
                 If Not (zData(criterionChannel)(k) = FFCP) Or k = ALVAREL.Samples - 1 Then done = True
                 If done Then Exit For
             Next
@@ -222,7 +222,7 @@ Partial Public Module Module1
 
             kLast = k
 
-            baseMeanTime(ss) = kLast
+            baseMeanTime(ss) = If(zData(criterionChannel)(kLast) = FFCP, kLast, kLast - 1)
 
 
             UpdateProgressBar(100.0# * (kLast / ALVAREL.Samples))

@@ -196,17 +196,17 @@ Partial Module Module1
         fSB = 1.0E+32
         IAt = StartAt
         If Channel < 0 Then Channel = ALVAREL.Active
-        ' Each window holds Samples + 1 values, i to i + Samples. The last start is EndAt -
-        ' Samples - 1, so no window reaches EndAt. If the range is too short the loop is skipped
-        ' and StartAt is returned.
-        For i = StartAt To EndAt - Samples - 1
+        ' Each window holds Samples values, i to i + Samples - 1. The last start is EndAt -
+        ' Samples + 1, so the last window ends at EndAt. If the range is too short the loop is
+        ' skipped and StartAt is returned.
+        For i = StartAt To EndAt - Samples + 1
             mean1 = 0.0# : fMaxValue = 0.0#
-            For j = i To i + Samples
+            For j = i To i + Samples - 1
                 d = zData(Channel)(j)
                 mean1 = mean1 + d
             Next j
-            mean1 = mean1 / (Samples + 1)
-            For j = i To i + Samples
+            mean1 = mean1 / Samples
+            For j = i To i + Samples - 1
                 d = zData(Channel)(j)
                 ' This is the sum of squared deviations, not divided by the count. Every window
                 ' has the same count, so the ranking is unchanged. The strict comparison keeps the
@@ -235,9 +235,9 @@ Partial Module Module1
         fSB = -1.0E+32 : IAt = StartAt
         If Samples < 1 Then Return -1
         If Channel < 0 Then Channel = ALVAREL.Active
-        For i = StartAt To EndAt - Samples - 1
+        For i = StartAt To EndAt - Samples + 1
             mean1 = 0.0#
-            For j = i To i + Samples
+            For j = i To i + Samples - 1
                 d = zData(Channel)(j)
                 mean1 = mean1 + d
             Next j
@@ -264,9 +264,9 @@ Partial Module Module1
         fSB = 1.0E+32 : IAt = StartAt
         If Samples < 1 Then Return -1
         If Channel < 0 Then Channel = ALVAREL.Active
-        For i = StartAt To EndAt - Samples - 1
+        For i = StartAt To EndAt - Samples + 1
             mean1 = 0.0#
-            For j = i To i + Samples
+            For j = i To i + Samples - 1
                 d = zData(Channel)(j)
                 mean1 = mean1 + d
             Next j

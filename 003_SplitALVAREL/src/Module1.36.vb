@@ -334,7 +334,7 @@ Partial Public Module Module1
                 Dim LineCount() As String = Split(zList, vbCrLf)
                 Dim [cType] = 0
                 If Mid(LCase(LineCount(0)), 1, 3) = "ani" Then [cType] = 1
-                For j = 1 To UBound(LineCount)
+                For j = [cType] To UBound(LineCount)
                     Dim Args() As String = Split(LineCount(j), vbTab)
                     If UBound(Args) > 10 Then 'need 11 args in LineCount file
                         Dim etToken = LCase(Args(6))

@@ -398,7 +398,7 @@ Partial Module Module1
                 mindom = 0
                 If Mid(LCase(fullCsvRecord(0)), 1, 3) = "ani" Then mindom = 1
 
-                For j = 1 To UBound(fullCsvRecord)
+                For j = mindom To UBound(fullCsvRecord)
                     items = Split(fullCsvRecord(j), vbTab)
                     ' Only records with at least 12 fields are counted, so blank or short lines
                     ' are skipped.

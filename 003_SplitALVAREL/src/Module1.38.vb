@@ -692,7 +692,6 @@ Partial Public Module Module1
                 For I = 1 To 13
                     tempStr = tempStr & Format(Weighted_Average(jj, I), "#0.00") & TMS
                 Next
-                tempStr = tempStr & Format(Weighted_Average(jj, 13), "#0.00") & TMS
                 str = str & tempStr & "sum:100%" & vbCrLf
             Next
             If opt_draw_ethoscan Then

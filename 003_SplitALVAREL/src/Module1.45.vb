@@ -391,23 +391,15 @@ Partial Module Module1
                     If dv_m = 0 Then m1 = m2
                     If dv_post = 0 Then m2 = m1
 
-                    ' The ramp starts at m1 and steps by (m2 - m1) / (length). Example: m1 = 10,
-                    ' m2 = 20 over samples 100..104 gives 10, 12, 14, 16, 18, so it stops one step
-                    ' short of m2.
-                    m = (m2 - m1) / (i2 - i1 + 1)
+                    ' The ramp runs from m1 at i1 to m2 at i2. Example: m1 = 10, m2 = 20 over
+                    ' samples 100..104 gives 10, 12.5, 15, 17.5, 20.
+                    m = (m2 - m1) / (i2 - i1)
 
                     For j = i1 To i2
                         zData(Target_Channel_Number)(j) = m1 + m * (j - i1)
                     Next
                 End If
 
-            Next
-
-
-            ' From the end of the last widened run to the end of the record, the value at i2 is
-            ' held.
-            For i = i2 To ALVAREL.Samples - 1
-                zData(Target_Channel_Number)(i) = zData(Target_Channel_Number)(i2) - delta
             Next
 
         Else
@@ -431,10 +423,6 @@ Partial Module Module1
                 For j = i1 To i2
                     zData(Target_Channel_Number)(j) = zData(Source_Channel_Number)(j)
                 Next
-            Next
-
-            For i = i2 To ALVAREL.Samples - 1
-                zData(Target_Channel_Number)(i) = zData(Source_Channel_Number)(i2)
             Next
 
         End If

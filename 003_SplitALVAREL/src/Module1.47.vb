@@ -236,9 +236,9 @@ Partial Public Module Module1
                 ' fitted breaths shift it little.
                 MaxAmp = QuickMedian(Increments, 0)
 
-                ' Z is only shown to the user; nothing is written to a channel, and this branch
-                ' ends at the final Return False.
+                ' Z is only shown to the user; nothing is written to a channel.
                 MsgBox("O2 Z = " + Str(MaxAmp))
+                Return True
             Case "bp_correct"
                 If Pars(1) < 0 Then
                     MsgBox("DO command " & T(1) & " - Gas channel not specified!")

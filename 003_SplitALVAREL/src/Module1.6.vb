@@ -353,9 +353,9 @@ Partial Public Module Module1
                 If FromAt < 0 Then FromAt = 0
                 ToAt = ToAt + ToSD / 2
                 If ToAt > ALVAREL.Samples - 1 Then ToAt = ALVAREL.Samples - 1
-                ' The step divides by the sample count, so 98..202 spans 105 samples and the last
-                ' sample gets FromMean plus 104/105 of the difference.
-                ChangePerSample = (ToMean - FromMean) / ((ToAt - FromAt) + 1)
+                ' The difference is spread over ToAt - FromAt steps, so over 98..202 the last
+                ' sample gets ToMean.
+                ChangePerSample = (ToMean - FromMean) / (ToAt - FromAt)
                 For i = FromAt To ToAt
                     zData(ALVAREL.Active)(i) = FromBase + ChangePerSample * (i - FromAt)
                 Next i
