@@ -107,6 +107,21 @@ Public Class MacroTransformsCorrectionsArithmeticTests
     End Sub
 
     <TestMethod>
+    Public Sub EqualizeChannels_ValueSectionWindowsStayInsideTheSection()
+        ' c marks 20..39 and 60..79; a jumps to 1000 on the first sample after each. At 100 %
+        ' the only window is the whole section, so zenith and level take the same one.
+        Dim file = TestSupport.MakeDataFile("equalwin", {"a", "b", "c"}, 120,
+            Function(ch, s) If(ch = 2, If(s Mod 40 >= 20, 1, 0), If(ch = 0 AndAlso s Mod 40 = 0, 1000, 10 + ch)))
+        Dim results As New List(Of Single())
+        For Each selection In {"zenith", "level"}
+            TestSupport.OpenDataFile(file)
+            Assert.AreEqual(-1, TestSupport.RunMacro("equalize_channels channel_1 a channel_2 b value_channel c = 1 selection " & selection & " percent 100 interpolation linear"))
+            results.Add(Ch("a").Concat(Ch("b")).ToArray())
+        Next
+        CollectionAssert.AreEqual(results(0), results(1))
+    End Sub
+
+    <TestMethod>
     Public Sub DoZ_ShowsZAndTheMacroGoesOn()
         ' No criterion change after sample 1000, so no breath is fitted and Z is 0.
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("doz", {"o2", "valve"}, 100, Function(c, s) 0))

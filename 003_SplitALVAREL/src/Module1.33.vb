@@ -261,15 +261,15 @@ Partial Module Module1
                 ' on the first pass.
                 Select Case LCase(sS1)
                     Case "most_level", "level"
-                        CL2 = FindLevelSection(MarkerX1, MarkerX2, MarkerA, CL1)
+                        CL2 = FindLevelSection(MarkerX1, MarkerX2 - 1, MarkerA, CL1)
                         CL3 = CL2 + MarkerA - 1
                         If CL3 > ALVAREL.Samples - 1 Then CL3 = ALVAREL.Samples - 1
                     Case "zenith", "highest"
-                        CL2 = FindZenithSection(MarkerX1, MarkerX2, MarkerA, CL1)
+                        CL2 = FindZenithSection(MarkerX1, MarkerX2 - 1, MarkerA, CL1)
                         CL3 = CL2 + MarkerA - 1
                         If CL3 > ALVAREL.Samples - 1 Then CL3 = ALVAREL.Samples - 1
                     Case "nadir", "lowest"
-                        CL2 = FindNadirSection(MarkerX1, MarkerX2, MarkerA, CL1)
+                        CL2 = FindNadirSection(MarkerX1, MarkerX2 - 1, MarkerA, CL1)
                         CL3 = CL2 + MarkerA - 1
                         If CL3 > ALVAREL.Samples - 1 Then CL3 = ALVAREL.Samples - 1
                     Case "middle"
