@@ -290,7 +290,7 @@ Partial Public Class FrmSplitALVAREL
 
     Public Sub Execute_Macro(macroText As String)
 
-        Dim txt = Replace(Replace(macroText, vbCrLf, vbLf), vbLf, vbCrLf)
+        Dim txt = macroText
 
         If txt = "" Then Exit Sub
         ' Text without a leading "[macro 1]" block is wrapped in one, so the interpreter always
@@ -300,7 +300,7 @@ Partial Public Class FrmSplitALVAREL
         End If
 
         ' An existing MacroCollection is kept, and the run text only fills it when it is empty.
-        If MacroCollection = "" Then MacroCollection = txt
+        If MacroCollection = "" Then MacroCollection = Replace(Replace(txt, vbCrLf, vbLf), vbLf, vbCrLf)
         ' revert to normal status..
         Macro.Cancel = False
         Macro.Running = True
