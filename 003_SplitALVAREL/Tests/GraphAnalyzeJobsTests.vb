@@ -205,9 +205,8 @@ Public Class GraphAnalyzeJobsTests
         Graph.Close()
     End Sub
 
-    ''' <summary>The graph's grey cursor band, as (start, width).</summary>
+    ''' <summary>The graph's grey cursor band as the chart last drew it, as (start, width).</summary>
     Private Shared Function CursorBand(chart As ExpeDataChart) As (Double, Double)
-        chart.UpdateChart()
         Dim band = chart.ChartAreas(0).AxisX.StripLines.Single(Function(s) s.BackColor = Color.LightGray)
         Return (band.IntervalOffset, band.StripWidth)
     End Function

@@ -62,10 +62,12 @@ Public Class MacroFilesExportVariablesTests
         OpenAB("saveto")
         Dim folder = Path.Combine(TestSupport.WorkDir, "out")
         Directory.CreateDirectory(folder)
-        ' With revert the loaded file keeps its own folder: the next save_csv goes beside it.
-        Assert.AreEqual(-1, TestSupport.RunMacro("save suffix _r revert path " & TestSupport.WorkDir & "\out" & vbLf & "save_csv suffix _next"))
-        Assert.IsTrue(File.Exists(Path.Combine(folder, "saveto_r.exp")))
+        ' With revert the loaded file keeps its own folder and name: the next save_csv goes beside
+        ' it, and "reload original" rereads it.
+        Assert.AreEqual(-1, TestSupport.RunMacro("save suffix _m revert path " & TestSupport.WorkDir & "\out" & vbLf & "save_csv suffix _next" & vbLf & "reload original"))
+        Assert.IsTrue(File.Exists(Path.Combine(folder, "saveto_m.exp")))
         Assert.IsTrue(File.Exists(Path.Combine(TestSupport.WorkDir, "saveto_next.csv")))
+        Assert.AreEqual("saveto.exp", ALVAREL.FileName)
         Assert.AreEqual(-1, TestSupport.RunMacro("save suffix _c path " & TestSupport.WorkDir & "\out"))
         Assert.IsTrue(File.Exists(Path.Combine(folder, "saveto_c.exp")))
         Assert.AreEqual(0, TestSupport.RunMacro("save path " & TestSupport.WorkDir & "\nosuch" & vbLf & "assign line after"))

@@ -96,6 +96,16 @@ Public Class MacroTransformsCorrectionsArithmeticTests
     End Sub
 
     <TestMethod>
+    Public Sub BaselineCriterionZenith_AveragesTheBestWindowAtTheSectionsEnd()
+        ' k marks 10..29 and 50..69, where y rises from 10 to 29; 25 % is 5 samples, and the
+        ' highest window is 25..29 (mean 27) in both sections, so the baseline is flat at 27.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("zenith", {"y", "k"}, 100,
+            Function(c, s) If(c = 0, s Mod 40, If(s < 80 And s Mod 40 >= 10 And s Mod 40 < 30, 1, 0))))
+        Assert.AreEqual(-1, TestSupport.RunMacro("active channel y" & vbLf & "correction baseline_criterion_channel criterion_channel k criterion_value 1 search_type zenith search_percent 25"))
+        Assert.AreEqual(-27.0F, Ch("y")(0), 0.0001)
+    End Sub
+
+    <TestMethod>
     Public Sub InterpolateAcrossCriterion_RampsOverTheRunAndKeepsTheRest()
         ' y is the sample number, with 1000 where k is 1 (20..29); the run ends at the first
         ' other sample, 30.

@@ -359,6 +359,10 @@ Public Class MainFormJobsTests
         Assert.AreEqual("a", FrmSplitALVAREL.DGV1.Rows(0).Cells(0).Value)
         Assert.AreEqual("11.0000", FrmSplitALVAREL.DGV1.Rows(0).Cells(2).Value)
         Assert.AreEqual("b", FrmSplitALVAREL.DGV1.Rows(1).Cells(0).Value)
+        ' The file ends with a line break; saving it again gives back just its rows.
+        AnswerFile(sheet & ".txt")
+        FrmSplitALVAREL.SaveSpreadsheetToolStripMenuItem.PerformClick()
+        Assert.AreEqual(File.ReadAllText(sheet), File.ReadAllText(sheet & ".txt"))
 
         Scratch.IntVar1 = 0
         FrmSplitALVAREL.DeleteRowToolStripMenuItem.PerformClick()

@@ -524,7 +524,7 @@ Done:
         Dim StartRow As Integer
         Dim HasHeader As Boolean
 
-        a = Trim(a)
+        a = Trim(a).TrimEnd(ControlChars.Cr, ControlChars.Lf) ' final line breaks too
         If a = "" Then Return False
 
         If Append Then

@@ -24,8 +24,8 @@ Partial Public Module Module1
     End Sub
 
     ''' <summary>
-    ''' Returns the start of the flattest window of Samples + 1 points, or StartAt if no window
-    ''' fits. Returns -1 if an index falls outside zData.
+    ''' Returns the start of the flattest window of Samples points ending before EndAt, or StartAt
+    ''' if no window fits. Returns -1 if an index falls outside zData.
     ''' </summary>
     Public Function FindLevelSection1(ByVal Channel As Integer, ByVal StartAt As Integer, ByVal EndAt As Integer, ByVal Samples As Integer) As Integer
         Try
@@ -38,15 +38,15 @@ Partial Public Module Module1
             Dim BestStdev As Double
             BestStdev = 1.0E+32
             BestAt = StartAt
-            For I = StartAt To EndAt - Samples - 1
+            For I = StartAt To EndAt - Samples
                 Mean = 0
                 Stdev = 0
-                For J = I To I + Samples
+                For J = I To I + Samples - 1
                     SampleValue = zData(Channel)(J)
                     Mean = Mean + SampleValue
                 Next J
-                Mean = Mean / (Samples + 1)
-                For J = I To (I + Samples)
+                Mean = Mean / Samples
+                For J = I To (I + Samples - 1)
                     SampleValue = zData(Channel)(J)
                     ' This is the sum of squared deviations. All windows have the same length, so
                     ' ranking by it matches ranking by variance.
@@ -64,8 +64,8 @@ Partial Public Module Module1
     End Function
 
     ''' <summary>
-    ''' Returns the start of the window of Samples + 1 points with the highest mean, or StartAt if
-    ''' no window fits.
+    ''' Returns the start of the window of Samples points ending before EndAt with the highest mean,
+    ''' or StartAt if no window fits.
     ''' </summary>
     Public Function FindZenithSection1(ByVal Channel As Integer, ByVal StartAt As Integer, ByVal EndAt As Integer, ByVal Samples As Integer) As Integer
         Dim I As Integer
@@ -79,9 +79,9 @@ Partial Public Module Module1
         If Samples < 1 Then
             Return -1
         End If
-        For I = StartAt To EndAt - Samples - 1
+        For I = StartAt To EndAt - Samples
             Mean = 0
-            For J = I To I + Samples
+            For J = I To I + Samples - 1
                 SampleValue = zData(Channel)(J)
                 Mean = Mean + SampleValue
             Next J
@@ -110,9 +110,9 @@ Partial Public Module Module1
         If Samples < 1 Then
             Return -1
         End If
-        For I = StartAt To EndAt - Samples - 1
+        For I = StartAt To EndAt - Samples
             Mean = 0
-            For J = I To I + Samples
+            For J = I To I + Samples - 1
                 SampleValue = zData(Channel)(J)
                 Mean = Mean + SampleValue
             Next J

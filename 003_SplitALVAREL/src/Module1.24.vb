@@ -267,11 +267,11 @@ Partial Public Module Module1
                 ' search_type zenith, nadir, level EXACT!
                 Select Case c
                     Case -1
-                        start = FindZenithSection1(channel, start, finish, Length)
+                        start = FindZenithSection1(channel, start, finish + 1, Length)
                     Case 0
-                        start = FindNadirSection1(channel, start, finish, Length)
+                        start = FindNadirSection1(channel, start, finish + 1, Length)
                     Case 1
-                        start = FindLevelSection1(channel, start, finish, Length)
+                        start = FindLevelSection1(channel, start, finish + 1, Length)
 
                 End Select
                 ' With c = 2 this line is skipped, so the whole section from start to finish is

@@ -59,6 +59,7 @@ Partial Module Module1
         Dim myRevertToInputFilename As Boolean = False
         Dim myInputFileName As String = ALVAREL.FileName
         Dim myInputPathName As String = ALVAREL.PathName
+        Dim myInputName As String = ALVAREL.Name
 
 
         For Counter = 1 To n
@@ -193,8 +194,8 @@ Partial Module Module1
                 ALVAREL.FileName = myFileName
                 ALVAREL.PathName = myPath
                 FrmSplitALVAREL.ALVAREL_Write_Entire_Datafile()
-                ' The loaded file gets back its own name and folder after the write.
-                If (myRevertToInputFilename) Then ALVAREL.FileName = myInputFileName : ALVAREL.PathName = myInputPathName
+                ' The loaded file gets back its own name, folder and full name after the write.
+                If (myRevertToInputFilename) Then ALVAREL.FileName = myInputFileName : ALVAREL.PathName = myInputPathName : ALVAREL.Name = myInputName
                 Return True
             End If
 

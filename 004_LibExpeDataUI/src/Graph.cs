@@ -450,6 +450,7 @@ namespace LibExpeDataUI
     public void SetSelection(long start, long end)
     {
       SetCursor(start, end);
+      chartData.UpdateChart();
       if (_dlgAnalyze != null && !_dlgAnalyze.IsDisposed) _dlgAnalyze.SetSelection(_cursorStart, _cursorEnd);
     }
     #endregion
