@@ -25,39 +25,12 @@ Partial Public Module Module1
 
     ''' <summary>
     ''' Returns the start of the flattest window of Samples points ending before EndAt, or StartAt
-    ''' if no window fits. Returns -1 if an index falls outside zData.
+    ''' if no window fits. Returns -1 if an index falls outside zData. The search is
+    ''' FindLevelSection's, whose end is the last sample a window may reach.
     ''' </summary>
     Public Function FindLevelSection1(ByVal Channel As Integer, ByVal StartAt As Integer, ByVal EndAt As Integer, ByVal Samples As Integer) As Integer
         Try
-            Dim I As Integer
-            Dim J As Integer
-            Dim BestAt As Integer
-            Dim SampleValue As Single
-            Dim Mean As Double
-            Dim Stdev As Double
-            Dim BestStdev As Double
-            BestStdev = 1.0E+32
-            BestAt = StartAt
-            For I = StartAt To EndAt - Samples
-                Mean = 0
-                Stdev = 0
-                For J = I To I + Samples - 1
-                    SampleValue = zData(Channel)(J)
-                    Mean = Mean + SampleValue
-                Next J
-                Mean = Mean / Samples
-                For J = I To (I + Samples - 1)
-                    SampleValue = zData(Channel)(J)
-                    ' This is the sum of squared deviations. All windows have the same length, so
-                    ' ranking by it matches ranking by variance.
-                    Stdev = Stdev + ((SampleValue - Mean) ^ 2)
-                Next J
-                If Stdev < BestStdev Then
-                    BestStdev = Stdev
-                    BestAt = I
-                End If
-            Next I
-            Return BestAt
+            Return FindLevelSection(StartAt, EndAt - 1, Samples, Channel)
         Catch Ex As Exception
             Return -1
         End Try
@@ -65,64 +38,17 @@ Partial Public Module Module1
 
     ''' <summary>
     ''' Returns the start of the window of Samples points ending before EndAt with the highest mean,
-    ''' or StartAt if no window fits.
+    ''' or StartAt if no window fits: FindZenithSection up to EndAt - 1.
     ''' </summary>
     Public Function FindZenithSection1(ByVal Channel As Integer, ByVal StartAt As Integer, ByVal EndAt As Integer, ByVal Samples As Integer) As Integer
-        Dim I As Integer
-        Dim J As Integer
-        Dim BestAt As Integer
-        Dim SampleValue As Single
-        Dim Mean As Double
-        Dim BestMean As Double
-        BestMean = -1.0E+32
-        BestAt = StartAt
-        If Samples < 1 Then
-            Return -1
-        End If
-        For I = StartAt To EndAt - Samples
-            Mean = 0
-            For J = I To I + Samples - 1
-                SampleValue = zData(Channel)(J)
-                Mean = Mean + SampleValue
-            Next J
-            ' Every window is divided by the same Samples, so the ranking is unaffected.
-            Mean = Mean / Samples
-            If Mean > BestMean Then
-                BestMean = Mean
-                BestAt = I
-            End If
-        Next I
-        Return BestAt
+        Return FindZenithSection(StartAt, EndAt - 1, Samples, Channel)
     End Function
 
     ''' <summary>
     ''' Same as FindZenithSection1, but for the lowest mean.
     ''' </summary>
     Public Function FindNadirSection1(ByVal Channel As Integer, ByVal StartAt As Integer, ByVal EndAt As Integer, ByVal Samples As Integer) As Integer
-        Dim I As Integer
-        Dim J As Integer
-        Dim BestAt As Integer
-        Dim SampleValue As Single
-        Dim Mean As Double
-        Dim BestMean As Double
-        BestMean = 1.0E+32
-        BestAt = StartAt
-        If Samples < 1 Then
-            Return -1
-        End If
-        For I = StartAt To EndAt - Samples
-            Mean = 0
-            For J = I To I + Samples - 1
-                SampleValue = zData(Channel)(J)
-                Mean = Mean + SampleValue
-            Next J
-            Mean = Mean / Samples
-            If Mean < BestMean Then
-                BestMean = Mean
-                BestAt = I
-            End If
-        Next I
-        Return BestAt
+        Return FindNadirSection(StartAt, EndAt - 1, Samples, Channel)
     End Function
 
     ''' <summary>
