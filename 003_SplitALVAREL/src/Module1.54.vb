@@ -122,29 +122,33 @@ Partial Module Module1
             Return False
         End If
 
-        Dim v As Single
-        Dim Test As Boolean
+        ' The same test as the criterion filter of getstats mean.
         For j As Integer = 0 To ALVAREL.Samples - 1
-            v = zData(Src)(j)
-            Test = False
-            Select Case Op
-                Case "=", "=="
-                    ' The same 1e-7 tolerance as the criterion filter of getstats mean.
-                    If Math.Abs(v - Limit) < 0.0000001 Then Test = True
-                Case "<>", "!="
-                    If Math.Abs(v - Limit) > 0.0000001 Then Test = True
-                Case ">"
-                    If v > Limit Then Test = True
-                Case "<"
-                    If v < Limit Then Test = True
-                Case ">="
-                    If v >= Limit Then Test = True
-                Case "<="
-                    If v <= Limit Then Test = True
-            End Select
-            If Test Then zData(Crit)(j) = Value Else zData(Crit)(j) = 0
+            If MeetsCriterion(zData(Src)(j), Op, Limit) Then zData(Crit)(j) = Value Else zData(Crit)(j) = 0
         Next
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Whether Value passes the test Op (=, ==, &lt;&gt;, !=, &gt;, &lt;, &gt;=, &lt;=) against Limit.
+    ''' Equality uses a 1e-7 tolerance; an unrecognised operator passes nothing.
+    ''' </summary>
+    Public Function MeetsCriterion(ByVal Value As Double, ByVal Op As String, ByVal Limit As Single) As Boolean
+        Select Case Op
+            Case "=", "=="
+                Return Math.Abs(Value - Limit) < 0.0000001
+            Case "<>", "!="
+                Return Math.Abs(Value - Limit) > 0.0000001
+            Case ">"
+                Return Value > Limit
+            Case "<"
+                Return Value < Limit
+            Case ">="
+                Return Value >= Limit
+            Case "<="
+                Return Value <= Limit
+        End Select
+        Return False
     End Function
 
     ''' <summary>

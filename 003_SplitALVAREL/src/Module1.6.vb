@@ -508,24 +508,10 @@ Partial Public Module Module1
             N = ToSample + 1 - FromSample
         Else
             For i = FromSample To ToSample
-                Test = False
                 Value = zData(s)(i)
-                Select Case Criterion
-                    Case "=", "=="
-                        ' Equality uses a 1e-7 tolerance. An unrecognised operator selects no
-                        ' samples, so the output becomes "." placeholders.
-                        If Math.Abs(Value - LimitValue) < 0.0000001 Then Test = True
-                    Case "<>", "!="
-                        If Math.Abs(Value - LimitValue) > 0.0000001 Then Test = True
-                    Case ">"
-                        If Value > LimitValue Then Test = True
-                    Case "<"
-                        If Value < LimitValue Then Test = True
-                    Case ">="
-                        If Value >= LimitValue Then Test = True
-                    Case "<="
-                        If Value <= LimitValue Then Test = True
-                End Select
+                ' An unrecognised operator selects no samples, so the output becomes "."
+                ' placeholders.
+                Test = MeetsCriterion(Value, Criterion, LimitValue)
                 If Test = True Then
                     Value = zData(ChannelNumber)(i)
                     If Value > Max Then Max = Value
