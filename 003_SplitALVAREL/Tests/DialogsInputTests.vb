@@ -6,19 +6,6 @@
 <TestClass>
 Public Class DialogsInputTests
 
-    ''' <summary>When a T is shown, lets fill set its controls and then clicks its OK button.</summary>
-    Private Shared Sub Answer(Of T As Form)(fill As Action(Of T))
-        Dim tm As New Timer With {.Interval = 100}
-        AddHandler tm.Tick, Sub()
-                                Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
-                                If f Is Nothing Then Return
-                                tm.Dispose()
-                                fill(f)
-                                CType(f.Controls.Find("OK_Button", True)(0), Button).PerformClick()
-                            End Sub
-        tm.Start()
-    End Sub
-
     <TestMethod>
     Public Sub SimpleInputAndCombos_ValuesBecomeCommandsTheInterpreterRuns()
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("dlginput", {"A", "B"}, 20, Function(c, s) (c * 9 + 1) * s))

@@ -10,19 +10,6 @@ Imports LibExpeDataUI
 <TestClass>
 Public Class GraphAnalyzeJobsTests
 
-    ''' <summary>When a T (of the named type, if given) is shown, lets fill set its controls and clicks the button.</summary>
-    Private Shared Sub Answer(Of T As Form)(fill As Action(Of T), Optional button As String = "OK_Button", Optional type As String = Nothing)
-        Dim tm As New Timer With {.Interval = 100}
-        AddHandler tm.Tick, Sub()
-                                Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible AndAlso (type Is Nothing OrElse x.GetType().Name = type))
-                                If f Is Nothing Then Return
-                                tm.Dispose()
-                                fill(f)
-                                CType(f.Controls.Find(button, True)(0), Button).PerformClick()
-                            End Sub
-        tm.Start()
-    End Sub
-
     ''' <summary>The menu item at a dotted path of a form's menu.</summary>
     Private Shared Function Item(form As Form, path As String) As ToolStripMenuItem
         Dim items = form.Controls.OfType(Of MenuStrip)().First().Items

@@ -55,6 +55,19 @@ Public Module TestSupport
     ''' <summary>The text of the last message box that was closed.</summary>
     Public LastMessage As String
 
+    ''' <summary>When a T (of the named type, if given) is shown, lets fill set its controls and clicks the button.</summary>
+    Public Sub Answer(Of T As Form)(fill As Action(Of T), Optional button As String = "OK_Button", Optional type As String = Nothing)
+        Dim tm As New Timer With {.Interval = 100}
+        AddHandler tm.Tick, Sub()
+                                Dim f = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible AndAlso (type Is Nothing OrElse x.GetType().Name = type))
+                                If f Is Nothing Then Return
+                                tm.Dispose()
+                                fill(f)
+                                CType(f.Controls.Find(button, True)(0), Button).PerformClick()
+                            End Sub
+        tm.Start()
+    End Sub
+
     ''' <summary>The text a message box of Mono's shows.</summary>
     Public Function MessageText(box As Form) As String
         Return CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
