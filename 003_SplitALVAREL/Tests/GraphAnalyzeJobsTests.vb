@@ -223,6 +223,12 @@ Public Class GraphAnalyzeJobsTests
         Assert.AreEqual(-1, RunMacro("select between_markers all_samples marker1 A marker2 B"))
         Assert.AreEqual((CDbl(zCursor.FromSample), CDbl(zCursor.ToSample - zCursor.FromSample)), CursorBand(chart))
         Assert.AreEqual(50, zCursor.FromSample)
+        ' A band from sample 0 gives way to the next; one starting left of a zoomed view still shows.
+        Assert.AreEqual(-1, RunMacro("select data from 0 to 50" & vbLf & "select data from 20 to 60"))
+        Assert.AreEqual((20.0, 40.0), CursorBand(chart))
+        Item(Graph, "Edit.Selection Mode.Zoom").PerformClick()
+        chart.SampleSelectionChange(40, 108)
+        Assert.AreEqual((20.0, 40.0), CursorBand(chart))
         Graph.Close()
     End Sub
 

@@ -428,8 +428,9 @@ namespace LibExpeDataUI
 
         private void UpdateSelection()
         {
-            // Highlight keys are queried between one-sample intervals at the view's start and end.
-            HighlightKey[] hlKeys = _highlights.Keys(new HighlightKey(FocalStart, FocalStart + 1), new HighlightKey(FocalEnd, FocalEnd + 1)).ToArray();
+            // Highlights starting from the first sample up to the view's end are queried, so one that
+            // starts left of the view still shows; the chart clips a strip line to its plot area.
+            HighlightKey[] hlKeys = _highlights.Keys(new HighlightKey(0, 1), new HighlightKey(FocalEnd, FocalEnd + 1)).ToArray();
             foreach (var key in hlKeys) {
                 var hlVal = _highlights.Get(key);
 
@@ -776,9 +777,8 @@ namespace LibExpeDataUI
 
         public void ClearHighlight(Color c)
         {
-            // Deletion runs from sample 1 to SampleCount, so a highlight that starts at sample 0
-            // may be excluded from the query.
-            foreach (var key in _highlights.Keys(1, SampleCount, c)) {
+            // Deletion runs from the first sample to SampleCount.
+            foreach (var key in _highlights.Keys(0, SampleCount, c)) {
                 _highlights.Delete(key);
             }
 
