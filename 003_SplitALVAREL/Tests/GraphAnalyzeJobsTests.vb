@@ -42,6 +42,10 @@ Public Class GraphAnalyzeJobsTests
         Assert.AreEqual("Alpha", chart.Series(0).Name)
         Assert.AreEqual(3, chart.Series(0).Points(23).YValues(0))
         Assert.IsTrue(chart.Annotations.Any(Function(a) a.Text = "A" AndAlso a.AnchorX = 50))
+        ' Only the markers in use are drawn, not the array's spare slots; a macro's letters are lower case.
+        Assert.AreEqual(-1, RunMacro("marker B create at 100"))
+        chart.UpdateChart()
+        CollectionAssert.AreEqual({"A 50", "b 100"}, chart.Annotations.Select(Function(a) a.Text & " " & a.AnchorX).ToArray())
 
         Item(Graph, "View.Selected Data").PerformClick()
         Assert.AreEqual("200", Stats()("Samples"))
@@ -74,6 +78,10 @@ Public Class GraphAnalyzeJobsTests
         chart.SampleSelectionChange(110, 120)
         chart.UpdateChart()     ' as the mouse-up after the drag does
         Assert.IsTrue(chart.ChartAreas(0).AxisX.StripLines.Any(Function(s) s.BackColor = Color.Yellow AndAlso s.IntervalOffset = 110 AndAlso s.StripWidth = 10))
+        ' As an Alt drag does: the erased range is cut out of the highlight.
+        chart.RemoveHighlight(112, 115, Color.Yellow)
+        chart.UpdateChart()
+        CollectionAssert.AreEqual({"110 2", "115 5"}, chart.ChartAreas(0).AxisX.StripLines.Where(Function(s) s.BackColor = Color.Yellow).Select(Function(s) s.IntervalOffset & " " & s.StripWidth).ToArray())
 
         ' Multi-channel mode: Alpha kept on the primary axis, Beta added on the secondary one.
         Item(Graph, "View.Multi-Channel Mode").PerformClick()

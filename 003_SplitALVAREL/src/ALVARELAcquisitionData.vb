@@ -53,7 +53,9 @@ Public Class ALVARELAcquisitionData
     Public Function ReadMarkers() As List(Of Marker) Implements IAcquisitionData.ReadMarkers
         Dim ret As New List(Of Marker)
         If Markers Is Nothing Then Return ret
-        For Each m In Markers
+        ' The array keeps spare slots; ALVAREL.Markers counts the entries in use.
+        For i = 0 To ALVAREL.Markers - 1
+            Dim m = Markers(i)
             Dim mm As New Marker
             ' Each marker is stored as key code * 1000000 + sample. 'A' (65) at sample 1234 is
             ' 65001234, so samples must stay below 1000000 to round-trip.

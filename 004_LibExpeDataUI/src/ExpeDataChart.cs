@@ -760,6 +760,14 @@ namespace LibExpeDataUI
 
         public void RemoveHighlight(long start, long end, Color color)
         {
+            // Keys compare by start only, so every same-color highlight starting up to end is looked
+            // at; one reaching past start loses the part inside the range and keeps the rest.
+            foreach (var key in _highlights.Keys(0, end, color)) {
+                if (key.End <= start || key.Start >= end) continue;
+                _highlights.Delete(key);
+                if (key.Start < start) _highlights.Put(new HighlightKey(key.Start, start), new HighlightValue(color));
+                if (key.End > end) _highlights.Put(new HighlightKey(end, key.End), new HighlightValue(color));
+            }
         }
 
         public void SetHighlightEnable(Color c, bool state)
