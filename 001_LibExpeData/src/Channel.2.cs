@@ -31,7 +31,7 @@ namespace LibExpeData
 
             // The record totals 268 bytes: name 24 at offset 0, units 16 at offset 24, instrument
             // 32 at offset 40, and 196 extra bytes at offset 72.
-            byte[] output = new byte[16 + 12 + 24 + 32 + 196];
+            byte[] output = new byte[24 + 16 + 32 + 196];
 
             // ASCII encoding gives one byte per character, so the padded strings fill their fields
             // exactly. Any non-ASCII character becomes '?'.
