@@ -51,6 +51,7 @@ namespace LibExpeData.Tests
                 Assert.IsTrue(Math.Abs((data.Date - written).TotalSeconds) < 5, "date " + data.Date);
                 var markers = data.ReadMarkers();
                 CollectionAssert.AreEqual(new uint[] { 3, 7 }, markers.Select(m => m.Sample).ToArray());
+                Assert.AreEqual("roundtrip.exp", data.OriginalFileName);
             }
             using (var reader = ExpeDataReader.FromFile(file))
             {
@@ -64,6 +65,23 @@ namespace LibExpeData.Tests
             {
                 Assert.AreEqual(10u, incomplete.ReadSampleCount());
                 Assert.AreEqual(3f, incomplete.ReadSample(1, 6));
+            }
+            using (var data = ExpeDataFile.FromFile(file))
+            {
+                // A sample edited twice keeps the later value; an appended sample makes Save
+                // rewrite the file over itself.
+                data.WriteSample(0, 4, 1.5);
+                data.WriteSample(0, 4, 2.5);
+                data.WriteSample(0, 30.0);
+                data.WriteSample(1, 31.0);
+                data.IncrementSample();
+                data.Save();
+            }
+            using (var saved = ExpeDataFile.FromFile(file))
+            {
+                Assert.AreEqual(11u, saved.SampleCount);
+                Assert.AreEqual(2.5f, saved.ReadSample(0, 4));
+                Assert.AreEqual(31f, saved.ReadSample(1, 10));
             }
         }
 

@@ -289,8 +289,8 @@ namespace LibExpeData
         /// <returns>The start offset as a long.</returns>
         protected long StartOfExtendedRemarks()
         {
-            // The path field is a fixed 128 bytes. The 4-byte extended remark length sits just
-            // before this offset, and the text starts here.
+            // The path field is a fixed 128 bytes. The 4-byte extended remark length sits at this
+            // offset, and the text follows it.
             return StartOfFilePath() + 128;
         }
 

@@ -85,9 +85,9 @@ namespace LibExpeData
         /// </remarks>
         private void OpenStreams()
         {
-            // The map name includes the file name, so two instances mapping the same file name at
-            // once can conflict on the name.
-            _mem = MemoryMappedFile.CreateFromFile(FilePath + Path.DirectorySeparatorChar + FileName, FileMode.Open, "alvarel-" + FileName, 0, MemoryMappedFileAccess.ReadWrite);
+            // The map is left unnamed, so instances mapping files of the same name do not
+            // conflict.
+            _mem = MemoryMappedFile.CreateFromFile(FilePath + Path.DirectorySeparatorChar + FileName, FileMode.Open, null, 0, MemoryMappedFileAccess.ReadWrite);
             _mmvs = _mem.CreateViewStream(0, 0, MemoryMappedFileAccess.ReadWrite);
             _inStream = new BinaryReader(_mmvs);
             // The reader and the writer share one view stream, so every read or write has to seek
@@ -270,7 +270,9 @@ namespace LibExpeData
                 // the extended remarks.
                 if (footerStream.BaseStream.Position < footerStream.BaseStream.Length)
                 {
-                    OriginalFileName = footerStream.ReadString();
+                    int originalNameLength = footerStream.ReadInt32();
+                    EnsureAvailable(footerStream, originalNameLength);
+                    OriginalFileName = new string(footerStream.ReadChars(originalNameLength));
                 }
 
             }
@@ -453,11 +455,11 @@ namespace LibExpeData
         {
             string buffer = string.Empty;
 
-            // The StartOfExtendedRemarks skips the spot where we have the size of the extended remarks
-            _mmvs.Seek(StartOfExtendedRemarks() - 4, SeekOrigin.Begin);
+            // The size of the extended remarks is stored at StartOfExtendedRemarks, before their text
+            _mmvs.Seek(StartOfExtendedRemarks(), SeekOrigin.Begin);
             try
             {
-                float remarkSize = _inStream.ReadSingle();
+                int remarkSize = _inStream.ReadInt32();
                 if (remarkSize > 0 && remarkSize <= _mmvs.Length - _mmvs.Position)
                 {
                     buffer = new string(_inStream.ReadChars((int)remarkSize));
@@ -524,9 +526,8 @@ namespace LibExpeData
                 // is 40 bytes per channel.
                 exdFileStream.BaseStream.Seek(StartOfDate() - StartOfAncillary(), SeekOrigin.Begin);
                 ReadFooter(exdFileStream);
-                // This adds SampleCount / SampleInterval seconds, which equals the duration only
-                // when the interval is 1.
-                Date = Date.AddSeconds((double)(SampleCount / SampleInterval));
+                // This adds the recording duration, SampleCount * SampleInterval seconds.
+                Date = Date.AddSeconds((double)SampleCount * SampleInterval);
             }
         }
         #endregion
@@ -580,8 +581,8 @@ namespace LibExpeData
             {
                 _modifiedSamples.Add(channel, new Dictionary<long, float>());
             }
-            // Dictionary.Add throws if this sample was already written since the last save.
-            _modifiedSamples[channel].Add(sample, (float)value);
+            // A sample written again since the last save replaces the pending value.
+            _modifiedSamples[channel][sample] = (float)value;
         }
 
         /// <summary>
@@ -637,7 +638,8 @@ namespace LibExpeData
             newFileStream.Close();
 
             ReleaseStreams();
-            // File.Move fails if the target exists, which includes the file currently open.
+            // File.Move fails if the target exists, so an existing target is removed first.
+            if (File.Exists(newFileName)) File.Delete(newFileName);
             File.Move(Path.ChangeExtension(newFileName, ".expp"), newFileName);
             OpenStreams();
         }
@@ -688,11 +690,12 @@ namespace LibExpeData
         private byte[] GenerateSampleData(long sample)
         {
             List<byte> data = new List<byte>();
+            int channelIndex = 0;
             foreach (Channel c in Channels)
             {
-                // The index comes from a name lookup, so channels with duplicate names all read
-                // the first one's data.
-                data.AddRange(BitConverter.GetBytes(ReadSample(GetChannelByName(c.Name), sample)));
+                // The index follows the channel's position, so channels with duplicate names each
+                // read their own data.
+                data.AddRange(BitConverter.GetBytes(ReadSample(channelIndex++, sample)));
             }
             return data.ToArray();
         }

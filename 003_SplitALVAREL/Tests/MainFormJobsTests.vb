@@ -117,6 +117,7 @@ Public Class MainFormJobsTests
         ALVAREL.PathName = WorkDir & "/"
         ALVAREL.FileName = "undated.exp"
         ALVAREL.Day = 0
+        ALVAREL.Remarks = New String("r"c, 240) & " cage 7"
         FrmSplitALVAREL.ALVAREL_Write_Entire_Datafile()
         OpenDataFile(MakeDataFile("other", {"a", "b"}, 130, Function(c, s) s))
 
@@ -134,6 +135,7 @@ Public Class MainFormJobsTests
         FrmSplitALVAREL.OpenToolStripMenuItem.PerformClick()
         Assert.AreEqual(120, ALVAREL.Samples)
         Assert.AreEqual(New Date(2024, 3, 5, 10, 20, 30), New Date(ALVAREL.Year, ALVAREL.Month, ALVAREL.Day, ALVAREL.Hour, ALVAREL.Minute, ALVAREL.Second))
+        Assert.AreEqual(New String("r"c, 240) & " cage 7", ALVAREL.Remarks)
         Assert.IsFalse(FrmSplitALVAREL.SaveToolStripMenuItem.Enabled)
     End Sub
 
