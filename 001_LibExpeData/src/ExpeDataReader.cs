@@ -43,6 +43,12 @@ namespace LibExpeData
         /// <param name="filename"></param>
         protected virtual void ReadHeader(string filename)
         {
+            _stream?.Dispose();
+            _mem?.Dispose();
+            _fileStream?.Dispose();
+            Channels.Clear();
+            Markers.Clear();
+            Date = default(DateTime);
             // FileShare.ReadWrite lets the file be opened while a writer still holds it for
             // writing.
             _fileStream = new FileStream(filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite);
@@ -71,7 +77,7 @@ namespace LibExpeData
             }
             // A header holding -1 casts to a huge unsigned value, and IncompleteExpeDataReader
             // checks for that to detect an unfinished recording.
-            _sampleCount = (uint)_stream.ReadSingle();
+            _sampleCount = unchecked((uint)(long)_stream.ReadSingle());
             SampleInterval = _stream.ReadSingle();
         }
         /// <summary>

@@ -126,7 +126,7 @@ namespace LibExpeData
             {
                 Channels.Add(new Channel());
             }
-            _sampleCount = (uint)_stream.ReadSingle();
+            _sampleCount = unchecked((uint)(long)_stream.ReadSingle());
             SampleInterval = _stream.ReadSingle();
         }
         void ReadBackup(string filename)
