@@ -219,8 +219,8 @@ namespace LibExpeData
             if (string.IsNullOrEmpty(FileName)) return;
             if (IsOpen) return;
 
-            IsOpen = true;
             initialize();
+            IsOpen = true;
 
         }
         private void initialize()
@@ -230,6 +230,13 @@ namespace LibExpeData
             Date = DateTime.Now;
             // Read handles from LoadFromFile are released first, so they do not hold the file that
             // FileMode.Create is about to truncate.
+            if (_stream != null)
+            {
+                _markerCount = 0;
+                _noteCount = 0;
+                _sampleCount = 0;
+                Markers.Clear();
+            }
             ReleaseReadStreams();
 
             var filePath = Path.ChangeExtension(Path.Combine(FilePath, FileName), ".exp");
@@ -254,15 +261,18 @@ namespace LibExpeData
         /// <param name="ClearChannels"><see langword="true"/> will clear channels downloaded from previous sesssion for <see cref="ExpeDataWriter"/>.</param>
         public void End(bool ClearChannels = true)
         {
-            if (!IsOpen) return;
-            IsOpen = false;
-            // end() writes the footer from Remarks and Channels, so they are cleared only after it
-            // returns.
-            end();
-            if (ClearChannels)
+            lock (_lock)
             {
-                Remarks = string.Empty;
-                Channels.Clear();
+                if (!IsOpen) return;
+                IsOpen = false;
+                // end() writes the footer from Remarks and Channels, so they are cleared only after it
+                // returns.
+                end();
+                if (ClearChannels)
+                {
+                    Remarks = string.Empty;
+                    Channels.Clear();
+                }
             }
         }
         private void end()
