@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Globalization;
 using System.Windows.Forms;
 
 namespace LibExpeDataUI
@@ -114,10 +115,10 @@ namespace LibExpeDataUI
                 }
 
                 //DateTime Parsing checks
-                StartDate = DateTime.Parse(tbStartX.Text);
-                // Incomplete masked text makes Parse throw FormatException, which is shown as a
+                StartDate = DateTime.ParseExact(tbStartX.Text, "MM/dd/yyyy H:mm:ss", CultureInfo.CurrentCulture, DateTimeStyles.AllowWhiteSpaces);
+                // Incomplete masked text makes ParseExact throw FormatException, which is shown as a
                 // format error.
-                EndDate = DateTime.Parse(tbEndX.Text);
+                EndDate = DateTime.ParseExact(tbEndX.Text, "MM/dd/yyyy H:mm:ss", CultureInfo.CurrentCulture, DateTimeStyles.AllowWhiteSpaces);
                 if (!(StartDate.CompareTo(EndDate) < 0))
                 {
                     throw new ArgumentOutOfRangeException("StartDate value cannot be greater or equal to EndDate.");
