@@ -20,10 +20,10 @@ namespace LibExpeDataUI
         private long _step;
 
         /// <summary>
-        /// This is one less than ReadSampleCount, so it is the last valid sample index and the
+        /// This is one less than ReadSampleCount (or 0 when there are no samples), so it is the last valid sample index and the
         /// maximum for FocalEnd.
         /// </summary>
-        public uint SampleCount { get { return _acquisitionData.ReadSampleCount()-1; } }
+        public uint SampleCount { get { var count = _acquisitionData.ReadSampleCount(); return count == 0 ? 0 : count-1; } }
         public DateTime StartDate { get { return _acquisitionData.SampleToDateTime(0); } }
         public DateTime FocalStartDate { get { return _acquisitionData.SampleToDateTime(FocalStart); } }
         public DateTime FocalEndDate { get { return _acquisitionData.SampleToDateTime(FocalEnd); } }
@@ -580,7 +580,7 @@ namespace LibExpeDataUI
                 return;
             _chartState = ChartState.StateNormal;
             Cursor = Cursors.Default;
-            UpdateChart(_selectedChannels, FocalStart, FocalEnd);
+            UpdateChart(SelectedChannels, FocalStart, FocalEnd);
         }
 
         public void SampleDoubleClick(object sender, MouseEventArgs e)
@@ -627,7 +627,7 @@ namespace LibExpeDataUI
 
             _chartState = ChartState.StateNormal;
             Cursor = Cursors.Hand;
-            UpdateChart(_selectedChannels, FocalStart, FocalEnd);
+            UpdateChart(SelectedChannels, FocalStart, FocalEnd);
         }
 
         public void SampleMouseEnter(object sender, EventArgs e)
@@ -677,9 +677,8 @@ namespace LibExpeDataUI
         {
             if (_chartState == ChartState.StateDisabled)
                 return;
-            // FocalStart - FocalEnd is never positive, so this test does not stop zooming out at
-            // the full range.
-            if (!(FocalStart - FocalEnd < SampleCount))
+            // Zooming out stops once the view already spans the full range.
+            if (!(FocalEnd - FocalStart < SampleCount))
                 return;
             // Forces a full reload, because the view can grow on both sides at once.
             _sampleStart = -1;

@@ -42,6 +42,11 @@ namespace LibExpeDataUI.Tests {
                 chart.SetHighlightEnable(Color.Yellow, true);
                 chart.ClearHighlight(Color.Red);
                 CollectionAssert.AreEqual(new[] { "Yellow 5+15" }, strips());
+
+                // A narrower chart draws every 4th sample; the mouse leaving it rebuilds the line.
+                chart.Width = 20;
+                chart.SampleMouseLeave(chart, System.EventArgs.Empty);
+                CollectionAssert.AreEqual(new[] { "A" }, chart.Series.Select(s => s.Name).ToArray());
             }
         }
     }
