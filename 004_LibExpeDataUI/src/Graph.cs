@@ -358,7 +358,8 @@ namespace LibExpeDataUI
       {
         _dlgAnalyze.Dispose();
       }
-      // Uses the first selected channel. An empty selection list would throw here.
+      // Uses the first selected channel. With an empty selection list no dialog is shown.
+      if (this._selectedChannels.Count == 0) return;
       _dlgAnalyze = new DlgAnalyze(_reader, this._selectedChannels[0].Index, _cursorStart, _cursorEnd, 
         this.chartData.Titles[0].Text);
       foreach (KeyValuePair<string, Action<object, GraphEventArgs>> item in _analyzeMenuItems)
