@@ -16,12 +16,12 @@ namespace LibExpeDataUI {
             if (x == null) return;
             int cmplo = lo.CompareTo(x.Key);
             int cmphi = hi.CompareTo(x.Key);
-            // Descends left only when lo is strictly below this key, so a duplicate start placed
-            // left of an equal key is not reached here.
-            if (cmplo < 0) Keys(x.Left, queue, lo, hi);
+            // Descends left when lo is at or below this key, so a duplicate start placed
+            // left of an equal key is reached here.
+            if (cmplo <= 0) Keys(x.Left, queue, lo, hi);
             // Inclusive at both ends: a key whose Start equals lo or hi is returned.
             if (cmplo <= 0 && cmphi >= 0) queue.Enqueue(x.Key);
-            if (cmphi > 0) Keys(x.Right, queue, lo, hi);
+            if (cmphi >= 0) Keys(x.Right, queue, lo, hi);
         }
 
         /// <summary>

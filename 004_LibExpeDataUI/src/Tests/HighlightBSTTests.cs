@@ -19,6 +19,8 @@ namespace LibExpeDataUI.Tests {
             CollectionAssert.AreEqual(new long[] { 10, 30, 50, 50 }, keys.Select(k => k.Start).ToArray());
             // The colour filter keeps only the yellow highlights of the range.
             CollectionAssert.AreEqual(new long[] { 10, 30, 50 }, tree.Keys(0, 60, Color.Yellow).Select(k => k.Start).ToArray());
+            // A range ending on a shared start holds every highlight of that start.
+            CollectionAssert.AreEqual(new long[] { 50 }, tree.Keys(0, 50, Color.Red).Select(k => k.Start).ToArray());
         }
 
         [TestMethod]
