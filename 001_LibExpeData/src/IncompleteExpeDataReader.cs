@@ -139,7 +139,7 @@ namespace LibExpeData
 
             // The .exd file holds only the footer, so every absolute footer offset is shifted back
             // by the start of the footer section.
-            long oldandhandsome = StartOfAncillary();
+            long ancOffset = StartOfAncillary();
 
             // Skips the zeroed 40-bytes-per-channel block that starts the footer.
             _streamBak.ReadBytes(40 * ChannelCount);
@@ -159,14 +159,14 @@ namespace LibExpeData
             for (int i = 0; i < _markerCount; i++) Markers.Add(new Marker());
 
 
-            _streamBak.BaseStream.Seek(StartOfNoteCount() - oldandhandsome, SeekOrigin.Begin);
+            _streamBak.BaseStream.Seek(StartOfNoteCount() - ancOffset, SeekOrigin.Begin);
 
             _noteCount = (int)_streamBak.ReadUInt32();
 
             for (int i = 0; i < MarkerCount; i++)
             {
                 var marker = Markers[i];
-                _streamBak.BaseStream.Seek(StartOfMarker(i) - oldandhandsome, SeekOrigin.Begin);
+                _streamBak.BaseStream.Seek(StartOfMarker(i) - ancOffset, SeekOrigin.Begin);
                 uint mark = _streamBak.ReadUInt32();
                 marker.Sample = (uint)(mark % 1000000);
                 int key = (int)(mark / 1000000);
@@ -179,27 +179,27 @@ namespace LibExpeData
                 long notePos = StartOfMarkerNote(marker.Key - 1);
                 // Note slots are found by key - 1, as in ReadFooter, and then shifted into
                 // backup-file coordinates.
-                _streamBak.BaseStream.Seek(notePos - oldandhandsome, SeekOrigin.Begin);
+                _streamBak.BaseStream.Seek(notePos - ancOffset, SeekOrigin.Begin);
                 char[] chars = _streamBak.ReadChars(256);
                 marker.Note = new string(chars);
             }
 
             for (int i = 0; i < Channels.Count; i++)
             {
-                _streamBak.BaseStream.Seek(StartOfChannelDetails(i) - oldandhandsome, SeekOrigin.Begin);
+                _streamBak.BaseStream.Seek(StartOfChannelDetails(i) - ancOffset, SeekOrigin.Begin);
                 Channels[i].Name = Encoding.ASCII.GetString(_streamBak.ReadBytes(24)).Trim();
                 Channels[i].Units = Encoding.ASCII.GetString(_streamBak.ReadBytes(16)).Trim();
                 Channels[i].Instrument = Encoding.ASCII.GetString(_streamBak.ReadBytes(32)).Trim();
                 Channels[i].Extra = _streamBak.ReadBytes(196);
             }
 
-            _streamBak.BaseStream.Seek(StartOfVariableLength() - oldandhandsome, SeekOrigin.Begin);
+            _streamBak.BaseStream.Seek(StartOfVariableLength() - ancOffset, SeekOrigin.Begin);
             VariableLength = _streamBak.ReadInt32();
 
-            _streamBak.BaseStream.Seek(StartOfFileName() - oldandhandsome, SeekOrigin.Begin);
+            _streamBak.BaseStream.Seek(StartOfFileName() - ancOffset, SeekOrigin.Begin);
             FileName = new string(_streamBak.ReadChars(64));
 
-            _streamBak.BaseStream.Seek(StartOfFilePath() - oldandhandsome, SeekOrigin.Begin);
+            _streamBak.BaseStream.Seek(StartOfFilePath() - ancOffset, SeekOrigin.Begin);
             FilePath = new string(_streamBak.ReadChars(128));
 
             int i1 = _streamBak.ReadInt32();
