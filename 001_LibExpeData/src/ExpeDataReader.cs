@@ -156,11 +156,11 @@ namespace LibExpeData
             FileName = new string(_stream.ReadChars(64));
             _stream.BaseStream.Seek(StartOfFilePath(), SeekOrigin.Begin);
             FilePath = new string(_stream.ReadChars(128));
-            int i1 = _stream.ReadInt32();
+            int extraSize = _stream.ReadInt32();
 
             // The stored length is capped at the bytes that remain, so a bad length cannot read
             // past the end of the mapped view.
-            Remarks += new string(_stream.ReadChars((int)Math.Min(i1, _stream.BaseStream.Length - _stream.BaseStream.Position)));
+            Remarks += new string(_stream.ReadChars((int)Math.Min(extraSize, _stream.BaseStream.Length - _stream.BaseStream.Position)));
         }
 
         /// <summary>

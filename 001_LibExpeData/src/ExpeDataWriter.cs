@@ -162,8 +162,8 @@ namespace LibExpeData
             // Unlike the reader, this jumps straight to the extended remarks and skips the stored
             // file name and path, so FileName and FilePath keep the values set by SetFileInfo.
             _stream.BaseStream.Seek(StartOfExtendedRemarks(), SeekOrigin.Begin);
-            int i1 = _stream.ReadInt32();
-            Remarks += new string(_stream.ReadChars((int)Math.Min(i1, _stream.BaseStream.Length - _stream.BaseStream.Position)));
+            int extraSize = _stream.ReadInt32();
+            Remarks += new string(_stream.ReadChars((int)Math.Min(extraSize, _stream.BaseStream.Length - _stream.BaseStream.Position)));
         }
 
         /// <summary>

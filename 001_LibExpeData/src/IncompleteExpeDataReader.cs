@@ -202,9 +202,9 @@ namespace LibExpeData
             _streamBak.BaseStream.Seek(StartOfFilePath() - ancOffset, SeekOrigin.Begin);
             FilePath = new string(_streamBak.ReadChars(128));
 
-            int i1 = _streamBak.ReadInt32();
+            int extraSize = _streamBak.ReadInt32();
             // The length is capped at the bytes that remain in the backup file.
-            Remarks += new string(_streamBak.ReadChars((int)Math.Min(i1, _streamBak.BaseStream.Length - _streamBak.BaseStream.Position)));
+            Remarks += new string(_streamBak.ReadChars((int)Math.Min(extraSize, _streamBak.BaseStream.Length - _streamBak.BaseStream.Position)));
         }
 
         /// <summary>
