@@ -462,7 +462,7 @@ namespace LibExpeData
                 int remarkSize = _inStream.ReadInt32();
                 if (remarkSize > 0 && remarkSize <= _mmvs.Length - _mmvs.Position)
                 {
-                    buffer = new string(_inStream.ReadChars((int)remarkSize));
+                    buffer = new string(_inStream.ReadChars(remarkSize));
                 }
             }
             catch (ArgumentException)
