@@ -587,8 +587,6 @@ namespace LibExpeDataUI
     /// </summary>
     private void fixedAxesToolStripMenuItem_Click(object sender, EventArgs e)
     {
-      long startDate = chartData.FocalStart;
-
       ExpeDataChart.GraphFixedAxis initialValues = new ExpeDataChart.GraphFixedAxis() {
         MinPrimaryY = chartData.ChartAreas[0].AxisY.Minimum, MaxPrimaryY = chartData.ChartAreas[0].AxisY.Maximum, 
         MinSecondaryY = chartData.ChartAreas[0].AxisY2.Minimum, MaxSecondaryY = chartData.ChartAreas[0].AxisY2.Maximum, 
@@ -716,13 +714,13 @@ namespace LibExpeDataUI
       // With no underscore there is no suffix to pad, and the name is used as its own key.
       if (splitString.Length == 1) return original;
       int toNormalize = splitString.Length - 1;
-      if (IsAlphaSequence(splitString[toNormalize]))
+      if (IsDigitSequence(splitString[toNormalize]))
       {
         // PadLeft never truncates, so suffixes of four or more digits stay as they are and compare
         // as plain strings.
         splitString[toNormalize] = splitString[toNormalize].PadLeft(4, '0');
       }
-      else if (IsNumericSequence(splitString[toNormalize]))
+      else if (IsSingleUpperCaseLetter(splitString[toNormalize]))
       {
         splitString[toNormalize] = splitString[toNormalize].PadLeft(4, 'A');
       }
@@ -732,7 +730,7 @@ namespace LibExpeDataUI
     /// <summary>
     /// True only when the whole string is one or more digits 0-9.
     /// </summary>
-    private static bool IsAlphaSequence(string sequence)
+    private static bool IsDigitSequence(string sequence)
     {
       Regex regex = new Regex(@"^[0-9]+$");
       Match match = regex.Match(sequence);
@@ -742,7 +740,7 @@ namespace LibExpeDataUI
     /// <summary>
     /// True only for exactly one character in A-Z. Lower-case letters and longer runs do not match.
     /// </summary>
-    private static bool IsNumericSequence(string sequence)
+    private static bool IsSingleUpperCaseLetter(string sequence)
     {
       Regex regex = new Regex(@"^[A-Z]$");
       Match match = regex.Match(sequence);
@@ -865,11 +863,11 @@ namespace LibExpeDataUI
     /// <summary>
     /// The tag is read from the sender when it has one. A menu item with no tag falls back to its
     /// context menu's tag, which SetAxesContextMenuTag sets on mouse enter so that one Remove item
-    /// serves both axis lists. cleanCast is returned for any other kind of sender.
+    /// serves both axis lists. defaultTag is returned for any other kind of sender.
     /// </summary>
-    private string GetTagFromControl(object sender, string cleanCast = "")
+    private string GetTagFromControl(object sender, string defaultTag = "")
     {
-      string tag = cleanCast;
+      string tag = defaultTag;
       if (sender is ToolStripMenuItem)
       {
         tag = (string)((ToolStripMenuItem)sender).Tag;
@@ -930,8 +928,7 @@ namespace LibExpeDataUI
 
     private void SetAxesContextMenuTag(object sender, EventArgs e)
     {
-      string tag = GetTagFromControl(sender);
-      contextAxes.Tag = tag;
+      contextAxes.Tag = GetTagFromControl(sender);
     }
 
     /// <summary>
