@@ -16,7 +16,7 @@ namespace LibExpeData
         /// <summary>
         /// True once a file has been loaded; the channel list can no longer be modified
         /// </summary>
-        private bool _hasBeenWrittenTo = false;
+        private bool _isLoaded = false;
         /// <summary>
         /// Tracks if there are any new samples written to this file, which changes how to save them
         /// </summary>
@@ -216,16 +216,16 @@ namespace LibExpeData
                     // A marker packs its data into one uint as key * 1,000,000 + sample. For
                     // example, 130000042 means key 130 and sample 42.
                     curMarker.Sample = (uint)(markInfo % 1e6);
-                    int markNote = (int)(markInfo / 1e6);
+                    int key = (int)(markInfo / 1e6);
                     // A key of 128 or more flags an attached note numbered key - 128. Values that
                     // are too large fall back to a plain key.
-                    if (markNote < 128 || markNote - 128 > _noteCount)
+                    if (key < 128 || key - 128 > _noteCount)
                     {
-                        curMarker.Key = markNote;
+                        curMarker.Key = key;
                     }
                     else
                     {
-                        curMarker.Key = markNote - 128;
+                        curMarker.Key = key - 128;
                         // Note numbers are 1-based, hence the -1 when the offset is computed.
                         long markNoteStart = StartOfMarkerNote(curMarker.Key - 1);
                         footerStream.BaseStream.Seek(markNoteStart, SeekOrigin.Begin);
@@ -288,7 +288,7 @@ namespace LibExpeData
             SetFileName(filename);
             // This is set before the read, so channels can no longer be added even if loading
             // fails.
-            _hasBeenWrittenTo = true;
+            _isLoaded = true;
 
             try
             {
@@ -660,7 +660,7 @@ namespace LibExpeData
             byte[] header = new byte[20];
 
             BitConverter.GetBytes(1003.0f).CopyTo(header, 0);
-            BitConverter.GetBytes((float)Version).CopyTo(header, 4);
+            BitConverter.GetBytes(Version).CopyTo(header, 4);
             BitConverter.GetBytes((float)ChannelCount).CopyTo(header, 8);
             // The default -1 would mark the file as truncated when it is read back.
             BitConverter.GetBytes((float)sampleCount).CopyTo(header, 12);
@@ -887,7 +887,7 @@ namespace LibExpeData
         {
             // Channels are fixed once a file has been loaded, because sample offsets depend on the
             // channel count.
-            if (_hasBeenWrittenTo)
+            if (_isLoaded)
             {
                 throw new ExpeDataException("Cannot modify channel list after ExpeDataWriter has been initialized.");
             }
