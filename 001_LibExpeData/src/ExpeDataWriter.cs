@@ -460,7 +460,7 @@ namespace LibExpeData
         {
             byte[] header = new byte[20];
             BitConverter.GetBytes(1003f).CopyTo(header, 0);
-            BitConverter.GetBytes((float)Version).CopyTo(header, 4);
+            BitConverter.GetBytes(Version).CopyTo(header, 4);
             BitConverter.GetBytes((float)ChannelCount).CopyTo(header, 8);
             // -1 marks an unfinished recording, and UpdateSampleCount overwrites it when the
             // recording ends.

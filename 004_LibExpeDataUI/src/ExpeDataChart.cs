@@ -479,9 +479,9 @@ namespace LibExpeDataUI
                 for (var i = 0; i < Series.Count; i++) {
                     // The axis type is compared by its string form. A series that is neither
                     // primary nor secondary contributes nothing.
-                    if (Convert.ToString(Series[i].YAxisType) == AxisType.Primary.ToString()) {
+                    if (Series[i].YAxisType == AxisType.Primary) {
                         allPrimaryValues.AddRange(Series[i].Points.Where(point => (point.XValue >= FocalStart) && (point.XValue <= FocalEnd)).Select(point => point.YValues[0]));
-                    } else if (Convert.ToString(Series[i].YAxisType) == AxisType.Secondary.ToString()) {
+                    } else if (Series[i].YAxisType == AxisType.Secondary) {
                         allSecondaryValues.AddRange(Series[i].Points.Where(point => (point.XValue >= FocalStart) && (point.XValue <= FocalEnd)).Select(point => point.YValues[0]));
                     }
                 }

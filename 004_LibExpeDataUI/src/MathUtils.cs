@@ -21,9 +21,7 @@ namespace LibExpeDataUI {
         public static double OrderOfMagnitude(double value) {
             // Log10 of zero or a negative value gives -infinity or NaN, so value must be positive.
             int exp = (int)Math.Floor(Math.Log10(value));
-            double magnitude = Math.Pow(10, exp);
-
-            return magnitude;
+            return Math.Pow(10, exp);
         }
 
         private static double AdjustToPrecision(double input, double precision, Func<double, double> adjuster) {
