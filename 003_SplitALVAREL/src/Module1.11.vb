@@ -136,7 +136,6 @@ Partial Public Module Module1
                 Return True
 
             Case "macro_string"
-                ' part 3: macro_string #641
                 Dim replacement As String
                 ' a is lowercased only to match the sub-keyword. The texts stored below come
                 ' from words() and keep their original case.
@@ -210,7 +209,6 @@ Partial Public Module Module1
                         Loop
                 End Select
                 Return True
-                ' end part 3
 
             Case "sampling_interval"
                 value = GetValue(words(2), 0)
@@ -792,7 +790,6 @@ Partial Public Module Module1
                 Return True
 
             Case "circadian_markers", "circadian_criterion"
-                ' part 4 158, find single marker #441
                 Dim levels(ALVAREL.Samples - 1) As Single
                 Dim dayValue, nightValue As Single
                 Dim useMarkers, pulsed As Boolean
@@ -1192,7 +1189,6 @@ Partial Public Module Module1
             Case "listed_data_markers"
                 ' assign listed_data_markers selected > 12.1 jump 2 markers + - ++ --
 
-                ' part 4 211, data triggered markers
                 Dim channel, comparison, fromSample, toSample, markerCount, markerIndex, sample As Integer
                 Dim threshold, sampleValue As Single
                 Dim onlySelected, isMet As Boolean
@@ -1230,7 +1226,6 @@ Partial Public Module Module1
                     Case Else
                         Return False
                 End Select
-                ' end part 4 211
                 idx += 1
                 If words(idx) <> "" Then
                     threshold = GetValue(words(idx), 0)
@@ -1251,7 +1246,6 @@ Partial Public Module Module1
                     Return False
                 End If
 
-                ' part 4 217, data triggered markers
                 Do
                     ' Scans forward for the "markers" keyword; the names after it run until
                     ' the first empty word.
@@ -1278,7 +1272,6 @@ Partial Public Module Module1
                 ReDim Preserve markerNames(markerCount)
                 isMet = False
                 markerIndex = 0
-                ' end part 4 217
                 For sample = fromSample To toSample
                     sampleValue = zData(channel)(sample)
                     Select Case comparison
@@ -1555,7 +1548,6 @@ Partial Public Module Module1
                 Return True
 
             Case "event_markers"
-                ' 195 event markers
                 ' assign event_markers start_event > 40.0 end_event_false_sec = 60 start_marker = n(1) end_marker = n(2)
                 Dim comparisonText As String
                 Dim threshold, minFalseSeconds, sampleValue As Single
@@ -1797,9 +1789,8 @@ Partial Public Module Module1
                 Dim zeroChannel As Boolean
                 ' end_channel and last_channel mean the highest channel index.
                 If LCase(words(2)) = "end_channel" Or LCase(words(2)) = "last_channel" Then
-                    ' part 4: add ability to directly reference last_channel # 762
                     channel = ALVAREL.Channels - 1
-                Else ' end of part 4/last_channel reference
+                Else
                     channel = GetChannelNumber(words(2))
                     ' A number above the last channel is clamped to it.
                     If channel < 0 And IsNumeric(words(2)) Then
@@ -1830,7 +1821,6 @@ Partial Public Module Module1
                     End If
                 End If
 
-                ' Part 2 #163
                 ' zeroes the channel if ZERO_CHANNEL is found in the line
                 zeroChannel = False
                 ' idx is still 0 here, so the scan runs from the first word up to the first
@@ -1855,7 +1845,6 @@ Partial Public Module Module1
                 Return True
 
             Case "constant_value", "user_constant_value", "userconstantvalue", "user_constant", "user_variable"
-                'part 3: constants section # 641
                 Dim constantIndex As Integer
                 If words(2) = "" Then Return False
                 ' Val reads leading digits only, so "3x" is 3 and a non-number is 0, which the
