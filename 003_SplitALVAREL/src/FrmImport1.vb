@@ -28,11 +28,10 @@ Public Class FrmImport1
         Me.OpenFileDialog1.ShowDialog()
         Dim Afile As String = Me.OpenFileDialog1.FileName
         If Afile = "" Then Exit Sub   ' bail out if no filename selected
-        Dim Importednames As Integer = FreeFile()
         Dim M1 As String
         Dim LL() As String
-        Dim Target, P, Colcount, Ncols As Integer
-        Dim dataline As String
+        Dim Target, P, firstDataCol, Ncols As Integer
+        Dim channelName As String
         Dim Ln() As String
 
         ' Read in the .csv as a stream
@@ -113,13 +112,13 @@ Public Class FrmImport1
                     ' Ensure date and time are both valid values
                     Ln = Split(M1, Delimit)      ' use temporary buffer to get date_stamps
                     M1 = Ln(0)
-                    ' Colcount is the 1-based number of the first data column. It is 2 when date
+                    ' firstDataCol is the 1-based number of the first data column. It is 2 when date
                     ' and time share column 1, and 3 when they are split.
-                    Colcount = 2     ' first column holding data
+                    firstDataCol = 2     ' first column holding data
                     If InStr(M1, ":") < 1 Then
                         ' Date is separated from the time
                         M1 = M1 & " " & Ln(1)
-                        Colcount = 3
+                        firstDataCol = 3
                     End If
                     ' Strip any fractional seconds
                     N = InStr(M1, ".")
@@ -232,7 +231,7 @@ Public Class FrmImport1
         If Mid(Me.CmbImport.Text, 1, 1) = "A" Then
             ' import ALL columns after the date_stamp
             ' Import each successive column in turn
-            For P = Colcount To Ncols  ' from the first column containing data
+            For P = firstDataCol To Ncols  ' from the first column containing data
                 ' L1 = 1 means exactly one line comes before the data, so it is read as the header
                 ' row. With no leading line, or with several, generated names are used.
                 If L1 = 1 Then
@@ -240,20 +239,20 @@ Public Class FrmImport1
                     Ln = Split(LL(0), Delimit)
                     ' Label the lowest data column with the import file name or channel name
                     If P <= UBound(Ln) + 1 Then
-                        dataline = Ln(P - 1)
+                        channelName = Ln(P - 1)
                         ' For example, an existing "Temp" in column 4 yields "Temp_4". Format(P,
                         ' "") gives the bare number.
-                        If GetChannelNumber(dataline) >= 0 Then dataline = dataline & "_" & Format(P, "")  ' Use the channel name & avoid identical channel name
+                        If GetChannelNumber(channelName) >= 0 Then channelName = channelName & "_" & Format(P, "")  ' Use the channel name & avoid identical channel name
                     Else
-                        dataline = TxtTitle.Text & "_" & Format(P, "")
+                        channelName = TxtTitle.Text & "_" & Format(P, "")
                     End If
                 Else
                     ' No channel names in the import data file
                     ' Label the lowest data column with the import file name.
-                    dataline = TxtTitle.Text & "_" & Format(P, "")
+                    channelName = TxtTitle.Text & "_" & Format(P, "")
                 End If
                 ' Now do the import for the Pth column of data
-                Sloop = ImportChannelFromDatestamped(LL, P, dataline, L1, Delimit)
+                Sloop = ImportChannelFromDatestamped(LL, P, channelName, L1, Delimit)
                 ' The loop stops at the first failed column. Columns imported before it are not
                 ' removed here.
                 If Not Sloop Then Exit For ' Error: abort the import
@@ -269,18 +268,18 @@ Public Class FrmImport1
                 Ln = Split(LL(0), Delimit)
                 ' Label the column with the import file name or channel name
                 If P <= UBound(Ln) + 1 Then
-                    dataline = Ln(P - 1)
-                    If GetChannelNumber(dataline) >= 0 Then dataline = dataline & "_" & Format(P, "")  ' Use the channel name & avoid identical channel name
+                    channelName = Ln(P - 1)
+                    If GetChannelNumber(channelName) >= 0 Then channelName = channelName & "_" & Format(P, "")  ' Use the channel name & avoid identical channel name
                 Else
-                    dataline = TxtTitle.Text & "_" & Format(P, "")
+                    channelName = TxtTitle.Text & "_" & Format(P, "")
                 End If
             Else
                 ' No channel names in the import data file
                 ' Label the lowest data column with the import file name.
-                dataline = TxtTitle.Text & "_" & Format(P, "")
+                channelName = TxtTitle.Text & "_" & Format(P, "")
             End If
             ' Now do the import for the Pth column of data
-            Sloop = ImportChannelFromDatestamped(LL, P, dataline, L1, Delimit)
+            Sloop = ImportChannelFromDatestamped(LL, P, channelName, L1, Delimit)
         End If
         ' Sloop holds the result of the last import call. Channel info is refreshed only on
         ' success.

@@ -52,7 +52,7 @@ Public Class FrmSelectChannels
     ''' Unlike the other group buttons, this one sets every item and so unticks anything that is not
     ''' a behaviour channel. InStr(...) = 1 means the name starts with that text.
     ''' </summary>
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles BtnBehavior.Click
+    Private Sub BtnBehavior_Click(sender As Object, e As EventArgs) Handles BtnBehavior.Click
         Dim bl As Boolean
         Dim unit As String
         For i = 0 To CheckedListBox1.Items.Count - 1

@@ -142,10 +142,9 @@ Partial Public Class FrmSplitALVAREL
         End If
 
         'CHANNELS
-        cs = ALVAREL.Channels
         ' This Integer channel count and the Single in the header both come from ALVAREL.Channels, so
         ' they always agree.
-        bwriter.Write(cs)
+        bwriter.Write(ALVAREL.Channels)
         For cs = 0 To ALVAREL.Channels - 1
             ProcruString(ALVAREL.Units(cs), 24, mb) 'Write UNITS1 to binary file
             bwriter.Write(mb)
@@ -163,8 +162,7 @@ Partial Public Class FrmSplitALVAREL
             sample = 0  'Write BASE to binary file
             bwriter.Write(sample)
 
-            sample = ALVAREL.GraphColor(cs)  'Write GRAPHCOLOR to binary file
-            bwriter.Write(sample)
+            bwriter.Write(ALVAREL.GraphColor(cs))  'Write GRAPHCOLOR to binary file
 
             ' There are 21 channel variables (indices 0 to 20), followed by 10 zero Singles. That
             ' makes 31 Singles after the two Integers of each channel record.
@@ -301,15 +299,15 @@ Partial Public Class FrmSplitALVAREL
         Else
             Dim expdata As ExpeMetaData
             Dim fstream As System.IO.FileStream
-            Dim bwriter As System.IO.BinaryReader
+            Dim breader As System.IO.BinaryReader
             Dim idSingle As Single
             Dim result As Boolean
             fstream = New System.IO.FileStream(ALVAREL.Name, System.IO.FileMode.Open)
-            bwriter = New System.IO.BinaryReader(fstream)
+            breader = New System.IO.BinaryReader(fstream)
             ' Only the first 4 bytes are read to identify the format. A file shorter than that
             ' makes ReadSingle throw.
-            idSingle = bwriter.ReadSingle
-            bwriter.Close()
+            idSingle = breader.ReadSingle
+            breader.Close()
 
             ' The exact comparison holds because 1003.0 is exactly representable as a Single and
             ' the save routines write it as is.
@@ -360,7 +358,7 @@ Partial Public Class FrmSplitALVAREL
         Dim CageVO2num As Integer
         Dim CageVCO2num As Integer
         Dim CageRQnum As Integer
-        Dim VCO2dataend As Integer
+        Dim RQnum As Integer
         Dim firstcage As Integer
         Dim lastcage As Integer
         Dim VH2Odestnum As Integer
@@ -479,10 +477,10 @@ Partial Public Class FrmSplitALVAREL
                 ' The same slot becomes the RQ destination passed to Do_RQ.
                 Do_Rename("FiCO2" & cagestr, "RQ" & cagestr)
 
-                VCO2dataend = FiCO2destnum
+                RQnum = FiCO2destnum
 
                 ToolStripStatusLabel1.Text = "Calculating RQ" & cagestr & "..."
-                Do_RQ(FiO2num, FiCO2num, VCO2dataend)
+                Do_RQ(FiO2num, FiCO2num, RQnum)
 
                 ' Each multiplexer letter serves eight cages: "_A" gives cages 1–8, "_B" gives
                 ' 9–16 and "_C" gives 17–24.
@@ -498,19 +496,19 @@ Partial Public Class FrmSplitALVAREL
                     CageVO2num = GetChannelNumber("VO2_" & Format$(thiscagenum, ""))
 
                     ToolStripStatusLabel1.Text = "Creating interpolated cage" & Str(thiscagenum) & " VO2 data..."
-                    Do_Create_Interpolated(CageVO2num, Cagenum, thiscagenum, "=", FiO2num, VCO2dataend, "level", 25.0!)
+                    Do_Create_Interpolated(CageVO2num, Cagenum, thiscagenum, "=", FiO2num, RQnum, "level", 25.0!)
 
                     Do_Rename("RT_VCO2_" & Format$(thiscagenum, ""), "VCO2_" & Format$(thiscagenum, ""))
                     CageVCO2num = GetChannelNumber("VCO2_" & Format$(thiscagenum, ""))
 
                     ToolStripStatusLabel1.Text = "Creating interpolated cage" & Str(thiscagenum) & " VCO2 data..."
-                    Do_Create_Interpolated(CageVCO2num, Cagenum, thiscagenum, "=", FiCO2num, VCO2dataend, "level", 25.0!)
+                    Do_Create_Interpolated(CageVCO2num, Cagenum, thiscagenum, "=", FiCO2num, RQnum, "level", 25.0!)
 
                     Do_Rename("RT_RQ_" & Format$(thiscagenum, ""), "RQ_" & Format$(thiscagenum, ""))
                     CageRQnum = GetChannelNumber("RQ_" & Format$(thiscagenum, ""))
 
                     ToolStripStatusLabel1.Text = "Creating interpolated cage" & Str(thiscagenum) & " RQ data..."
-                    Do_Create_Interpolated(CageRQnum, Cagenum, thiscagenum, "=", VCO2dataend, VCO2dataend, "level", 25.0!)
+                    Do_Create_Interpolated(CageRQnum, Cagenum, thiscagenum, "=", RQnum, RQnum, "level", 25.0!)
 
                     ' Cage_FRSet_n and Cage_FR_n are overwritten as VH2O_n and kcal_hr_n. Those
                     ' two channels no longer exist under their old names after the transform.
@@ -698,9 +696,8 @@ Partial Public Class FrmSplitALVAREL
         End If
 
         'CHANNELS
-        nmarkers = chancount
         ' This count equals the Single channel count in the header, since both are chancount.
-        bwriter.Write(nmarkers)
+        bwriter.Write(chancount)
         For cs = 0 To ALVAREL.Channels - 1
             If WriteThis(cs) = True Then
                 'Write UNITS1 to binary file
@@ -728,8 +725,7 @@ Partial Public Class FrmSplitALVAREL
                 bwriter.Write(sample)
 
                 'Write GRAPHCOLOR to binary file
-                sample = ALVAREL.GraphColor(cs)
-                bwriter.Write(sample)
+                bwriter.Write(ALVAREL.GraphColor(cs))
 
                 'Write CHANVARS to binary file
                 For sample = 0 To 20

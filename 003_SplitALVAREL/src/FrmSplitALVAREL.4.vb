@@ -10,7 +10,6 @@ Partial Public Class FrmSplitALVAREL
 
         Dim channel, sample As Integer
         Dim ip, i As Integer
-        Dim value As Single
         Dim sdt As String
         Dim mark As Integer
 
@@ -34,7 +33,7 @@ Partial Public Class FrmSplitALVAREL
                 ALVAREL.Version = dataFile.Version
                 TxtInfo.Text = "ALVAREL file verified, version" & Str(ALVAREL.Version) & vbCrLf
                 ToolStripStatusLabel1.Text = "Opening file..."
-                ALVAREL.Channels = CInt(dataFile.ChannelCount)
+                ALVAREL.Channels = dataFile.ChannelCount
                 ' Leaves spare channel slots beyond those in the file. For example, 20 channels
                 ' gives 1.1 * 20 - 1 = 21, so slots run from 0 to 21.
                 ALVAREL.MaxChannels = CInt(1.1 * ALVAREL.Channels - 1)
@@ -75,8 +74,7 @@ Partial Public Class FrmSplitALVAREL
                 ALVAREL.EndDate = d
                 ' The start time is the file's end time minus Samples * SInt seconds. For example,
                 ' 3600 samples at 0.5 s puts the start 1800 s before the end.
-                Dim startDateValue As Date = DateAdd(DateInterval.Second, -ALVAREL.Samples * ALVAREL.SInt, d)
-                ALVAREL.StartDate = startDateValue
+                ALVAREL.StartDate = DateAdd(DateInterval.Second, -ALVAREL.Samples * ALVAREL.SInt, d)
                 Application.DoEvents()
 
                 ALVAREL.Remarks = dataFile.Remarks
@@ -95,7 +93,7 @@ Partial Public Class FrmSplitALVAREL
                             ' 128 to the key. Key 3 at sample 4500 gives 3004500, or 131004500
                             ' with a note. Key and sample stay separable only while the sample is
                             ' below 1000000.
-                            Markers(mark) = ((CInt(currentMarker.Key) + 128) * 1000000 + CLng(currentMarker.Sample))
+                            Markers(mark) = ((currentMarker.Key + 128) * 1000000 + CLng(currentMarker.Sample))
                             ALVAREL.NoteMarker(currentMarker.Key - 1) = currentMarker.Note
                         Else
                             Markers(mark) = CInt(currentMarker.Key * 1000000 + currentMarker.Sample)
@@ -105,7 +103,7 @@ Partial Public Class FrmSplitALVAREL
                     ReDim Markers(1)
                 End If
 
-                ALVAREL.Channels = CInt(dataFile.ChannelCount)
+                ALVAREL.Channels = dataFile.ChannelCount
                 For ip = 0 To ALVAREL.Channels - 1
                     ALVAREL.Units(ip) = dataFile.Channels(ip).Name
                     ALVAREL.Units2(ip) = dataFile.Channels(ip).Units
@@ -115,8 +113,7 @@ Partial Public Class FrmSplitALVAREL
                     For i = 0 To 20
                         ' Reads 21 Int32 values from Extra at offsets 72, 76, up to 152, and
                         ' stores each one as a Single.
-                        value = BitConverter.ToInt32(dataFile.Channels(ip).Extra, 72 + 4 * i)
-                        ALVAREL.ChannelVars(ip, i) = value
+                        ALVAREL.ChannelVars(ip, i) = BitConverter.ToInt32(dataFile.Channels(ip).Extra, 72 + 4 * i)
                     Next i
                 Next ip
                 If dataFile.UserVars IsNot Nothing Then
@@ -156,7 +153,7 @@ Partial Public Class FrmSplitALVAREL
                             ' The progress bar is updated only on every 1000th sample, which keeps
                             ' the DoEvents calls from slowing the read.
                             If sample Mod 1000 = 0 Then
-                                ToolStripProgressBar1.Value = CInt(100 * (CDbl(sample) / CDbl(ALVAREL.Samples)))
+                                ToolStripProgressBar1.Value = CInt(100 * (sample / ALVAREL.Samples))
                                 Application.DoEvents()
                             End If
                         Next channel

@@ -148,7 +148,7 @@ Partial Public Class FrmSplitALVAREL
     Private Sub DelimiterIsTabToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DelimiterIsTabToolStripMenuItem.Click
 
         MsgBox(sender.ToString)
-        sender = CStr("&Delimiter is Comma")
+        sender = "&Delimiter is Comma"
     End Sub
 
     Private Sub SpreadsheetToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SpreadsheetToolStripMenuItem.Click
@@ -245,7 +245,7 @@ Partial Public Class FrmSplitALVAREL
         Dim Mac As Integer = CInt(Val(CmbMacroNumber.Text))
         'I extract the required macro from the collection.
         TxtMacro.Text = ExtractMacroFromCollection(Mac, False)
-        TxtMacro.Tag = CStr(Mac.ToString)
+        TxtMacro.Tag = Mac.ToString
     End Sub
 
     Private Sub BtnMacroRun_Click(sender As Object, e As EventArgs) Handles BtnMacroRun.Click

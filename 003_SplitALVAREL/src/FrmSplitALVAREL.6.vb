@@ -75,7 +75,7 @@ Partial Public Class FrmSplitALVAREL
 
     Private Sub BtnMacros_Click(sender As Object, e As EventArgs) Handles BtnMacros.Click
         ' extract the user-defined macros to the user screen
-        Dim icount As Integer, temp As String, MacroInfo As String, NoOfLines As Integer, LoadedMacros As String
+        Dim icount As Integer, temp As String, MacroInfo As String, lineIndex As Integer, LoadedMacros As String
         Dim Txt() As String
         MacroInfo = ""
         ' At most 200 macros are listed, stopping at the first one whose text is shorter than 2
@@ -93,10 +93,10 @@ Partial Public Class FrmSplitALVAREL
             temp = ""
             ' Lines starting with an apostrophe are shown as the description and lines starting
             ' with "[" are skipped. The first line of any other kind ends that macro's listing.
-            For NoOfLines = 0 To UBound(Txt)
+            For lineIndex = 0 To UBound(Txt)
                 ' Appending vbCrLf keeps the line breaks in MacroInfo. It also means the length
                 ' test below always passes.
-                temp = Txt(NoOfLines) & vbCrLf
+                temp = Txt(lineIndex) & vbCrLf
                 If Len(temp) > 0 Then
                     If Mid(temp, 1, 1) = "'" Then
                         MacroInfo &= " " & Mid(temp, 2, Len(temp))
@@ -105,7 +105,7 @@ Partial Public Class FrmSplitALVAREL
                         Exit For
                     End If
                 End If
-            Next NoOfLines
+            Next lineIndex
         Next icount
         ' Each listed macro adds a header, so "None loaded" only shows when the first lookup
         ' returned nothing.
@@ -459,7 +459,7 @@ Partial Public Class FrmSplitALVAREL
     End Sub
 
     Sub UpdateInfo()
-        Dim timerstring As String, newtime As Date, EndTime As Date, tempstr As String
+        Dim timerstring As String, StartTime As Date, EndTime As Date, tempstr As String
 
         TxtInfo.Text = ALVAREL.FileName & vbCrLf
         TxtInfo.Text &= "Channels:" & Str(ALVAREL.Channels) & ", samples:" & Str(ALVAREL.Samples) & vbCrLf
@@ -473,10 +473,10 @@ Partial Public Class FrmSplitALVAREL
             ALVAREL.EndDate = EndTime
             ' The start time is the end time minus Samples × SInt seconds. For example, 3600
             ' samples at 0.5 s ending at 12:30:00 began at 12:00:00.
-            newtime = DateAdd(DateInterval.Second, -ALVAREL.Samples * ALVAREL.SInt, EndTime)
-            TxtInfo.Text &= "File began: " & Format(newtime, "yyyy/MM/dd HH:mm:ss") & vbCrLf
+            StartTime = DateAdd(DateInterval.Second, -ALVAREL.Samples * ALVAREL.SInt, EndTime)
+            TxtInfo.Text &= "File began: " & Format(StartTime, "yyyy/MM/dd HH:mm:ss") & vbCrLf
             TxtInfo.Text &= "File ended: " & Format(EndTime, "yyyy/MM/dd HH:mm:ss") & vbCrLf
-            ALVAREL.StartDate = newtime
+            ALVAREL.StartDate = StartTime
         End If
         TxtInfo.Text &= "Markers:" & Str(ALVAREL.Markers) & vbCrLf
         If Len(ALVAREL.SetupFile) > 0 Then TxtInfo.Text &= "Setup file: " & ALVAREL.SetupFile & vbCrLf
@@ -503,7 +503,7 @@ Partial Public Class FrmSplitALVAREL
 
     Private Function GetSetupParameter(p As String) As String
         Dim startpoint As Integer, endpoint As Integer
-        Dim setupText As String, retstring As String
+        Dim setupText As String
 
         setupText = Setup.SetupString
         ' The key is matched case-insensitively anywhere in the setup text. The value runs from
@@ -518,8 +518,7 @@ Partial Public Class FrmSplitALVAREL
         ' A last line without a CRLF yields "". SaveSetup ends every line with vbCrLf for this
         ' reason.
         If endpoint <= startpoint Then Return ""       ' no CRLF found to separate from the folder name
-        retstring = Trim(Mid(setupText, startpoint, endpoint - startpoint))
-        Return retstring
+        Return Trim(Mid(setupText, startpoint, endpoint - startpoint))
     End Function
 
 

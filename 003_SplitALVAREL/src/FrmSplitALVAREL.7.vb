@@ -8,7 +8,7 @@ Partial Public Class FrmSplitALVAREL
         '----------------------------------------
         ' read an ASCII file
         '----------------------------------------
-        Dim cols, lens As Integer
+        Dim percentDone, lens As Integer
         Dim sString As String
         Dim sRows() As String
         Dim sFields() As String
@@ -223,9 +223,9 @@ Partial Public Class FrmSplitALVAREL
             If j Mod 100 = 0 Then 'every 100 samples
                 ' Percent done is worked out from the row index. For example, j = 500 of 1000
                 ' gives 50.
-                cols = CInt(Int(100 * (j / ALVAREL.Samples))) 'calc the % completed
-                If cols > 100 Then cols = 100
-                ToolStripProgressBar1.Value = cols
+                percentDone = CInt(Int(100 * (j / ALVAREL.Samples))) 'calc the % completed
+                If percentDone > 100 Then percentDone = 100
+                ToolStripProgressBar1.Value = percentDone
                 Application.DoEvents()
             End If
         Next
