@@ -111,7 +111,7 @@ Public Class FrmVisualizer
     ''' <param name="e"></param>
     Private Sub BtnLocateScript_Click(sender As Object, e As EventArgs) Handles BtnLocateScript.Click
         Dim scriptPath As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\ZalroRia"
-        Dim scriptfile, script_name, locale As String
+        Dim scriptfile, script_name, scriptFolder As String
         Dim i As Integer
         If Setup.VizScriptName <> "" Then    ' app.config
             ' Only the file name part of the stored script is looked for in the ZalroRia folder,
@@ -142,10 +142,10 @@ Public Class FrmVisualizer
         End If
         scriptfile = OpenFileDialog1.FileName
         i = InStrRev(Replace(scriptfile, "/", "\"), "\")
-        locale = Mid(scriptfile, 1, i - 1)
+        scriptFolder = Mid(scriptfile, 1, i - 1)
         ' This is a case-insensitive substring test. Any folder whose path appears inside
         ' scriptPath counts as already in place, and nothing is copied.
-        If InStr(LCase(scriptPath), LCase(locale)) < 1 Then      'not in the scriptpath, copy to it
+        If InStr(LCase(scriptPath), LCase(scriptFolder)) < 1 Then      'not in the scriptpath, copy to it
             Dim sr As StreamReader = File.OpenText(scriptfile)
             Dim script As String = sr.ReadToEnd
             sr.Close()
@@ -226,7 +226,7 @@ Public Class FrmVisualizer
         Dim locn As String = Macro.Daemon_Source_Data
         Dim i As Integer
         Dim foldername As String
-        Dim bonus_file As String
+        Dim chosenFolderName As String
         Dim problems As Integer
         Dim response As MsgBoxResult
 
@@ -242,22 +242,22 @@ Public Class FrmVisualizer
         foldername = Replace(foldername, " ", "_")
         Do While True
             problems = 0
-            bonus_file = foldername
+            chosenFolderName = foldername
             '
             ' get user feedback on folder name - can change it if desired
             '
-            bonus_file = InputBox("Name of visualization folder:",
-                            "Folder name", bonus_file)
-            If InStr(bonus_file, " ") > 0 Then problems += 1    ' check the name
-            If InStr(bonus_file, "\") > 0 Then problems += 1    ' no slash
-            If InStr(bonus_file, "/") > 0 Then problems += 1    ' no slash
-            If InStr(bonus_file, "?") > 0 Then problems += 1    ' check the name
-            If InStr(bonus_file, "*") > 0 Then problems += 1    ' no wildcard chars for filenames!
-            If InStr(bonus_file, ":") > 0 Then problems += 1
-            If InStr(bonus_file, ">") > 0 Then problems += 1    ' no < or >
-            If InStr(bonus_file, "<") > 0 Then problems += 1
-            If InStr(bonus_file, "|") > 0 Then problems += 1
-            If InStr(bonus_file, Chr(34)) > 0 Then problems += 1    ' no " in name
+            chosenFolderName = InputBox("Name of visualization folder:",
+                            "Folder name", chosenFolderName)
+            If InStr(chosenFolderName, " ") > 0 Then problems += 1    ' check the name
+            If InStr(chosenFolderName, "\") > 0 Then problems += 1    ' no slash
+            If InStr(chosenFolderName, "/") > 0 Then problems += 1    ' no slash
+            If InStr(chosenFolderName, "?") > 0 Then problems += 1    ' check the name
+            If InStr(chosenFolderName, "*") > 0 Then problems += 1    ' no wildcard chars for filenames!
+            If InStr(chosenFolderName, ":") > 0 Then problems += 1
+            If InStr(chosenFolderName, ">") > 0 Then problems += 1    ' no < or >
+            If InStr(chosenFolderName, "<") > 0 Then problems += 1
+            If InStr(chosenFolderName, "|") > 0 Then problems += 1
+            If InStr(chosenFolderName, Chr(34)) > 0 Then problems += 1    ' no " in name
 
             If problems > 0 Then
                 response = MsgBox(" The following characters are not allowed:space, *, ?, \, /, >, <, " & Chr(34) & ", | and :" & vbCrLf &
@@ -271,7 +271,7 @@ Public Class FrmVisualizer
                 Exit Do
             End If
         Loop
-        Macro.Daemon_Destination = bonus_file
+        Macro.Daemon_Destination = chosenFolderName
         TxtGroup.Enabled = True
     End Sub
 
@@ -409,7 +409,7 @@ Public Class FrmVisualizer
             }
 
         ' This starts one Python process per import line (12 for this list), one after another.
-        failedPackages = CountFailedPackages(requiredPackages)
+        failedPackages = GetFailedPackages(requiredPackages)
         If failedPackages.Count > 0 Then
             MsgBox("Failed to load the following packages: " & String.Join(",", failedPackages) & vbCrLf &
                    "You will need to go to the command prompt for that version" & vbCrLf &
@@ -436,7 +436,7 @@ Public Class FrmVisualizer
     End Sub
 
     ' a list of names of packages in the list which failed to load
-    Private Shared Function CountFailedPackages(requiredPackages As Dictionary(Of String, String())) As List(Of String)
+    Private Shared Function GetFailedPackages(requiredPackages As Dictionary(Of String, String())) As List(Of String)
         Dim names As New List(Of String)()
         ' The print line runs only if the import before it succeeded. $cmd becomes the package
         ' key, e.g. "python-docx".

@@ -47,7 +47,7 @@ Partial Module Module1
 
         Dim Channel As Integer = ALVAREL.Active
         Dim Dest As Integer = ALVAREL.Target
-        Dim SampleChanged As Single
+        Dim sourceValue As Single
         u = GetStringParameterString(a, "slope")
         p.Slope = GetValue(u, 0)
         u = GetStringParameterString(a, "intercept")
@@ -56,7 +56,7 @@ Partial Module Module1
         p.Conditional = ""
         p.Type = ""
         Dim t As Integer
-        Dim m As Single = Missing, l As Single = Missing
+        Dim l As Single = Missing
         ' Words 0 and 1 are never read as keywords. Each keyword advances i past the values it
         ' consumes.
         For i = 2 To z - 1
@@ -160,29 +160,28 @@ Partial Module Module1
         Select Case p.Type
             Case "data"
                 For i = j To k
-                    SampleChanged = zData(Channel)(i)
-                    m = Missing : l = Missing
+                    sourceValue = zData(Channel)(i)
+                    l = Missing
                     c = False
                     Select Case p.Conditional
                         Case ">"
-                            If SampleChanged > p.TestFloat Then c = True
+                            If sourceValue > p.TestFloat Then c = True
                         Case ">="
-                            If SampleChanged >= p.TestFloat Then c = True
+                            If sourceValue >= p.TestFloat Then c = True
                         Case "<"
-                            If SampleChanged < p.TestFloat Then c = True
+                            If sourceValue < p.TestFloat Then c = True
                         Case "<="
-                            If SampleChanged <= p.TestFloat Then c = True
+                            If sourceValue <= p.TestFloat Then c = True
                         Case "=", "=="
                             ' Equality uses an absolute tolerance of 0.000001.
-                            If Math.Abs(SampleChanged - p.TestFloat) < 0.000001 Then c = True
+                            If Math.Abs(sourceValue - p.TestFloat) < 0.000001 Then c = True
                         Case Else
-                            If Math.Abs(SampleChanged - p.TestFloat) > 0.000001 Then c = True
+                            If Math.Abs(sourceValue - p.TestFloat) > 0.000001 Then c = True
                     End Select
                     ' Samples that fail the test leave the target unchanged. With slope 2 and
                     ' intercept 1, a value of 3 becomes 7.
                     If c = True Then
-                        m = (SampleChanged * p.Slope) + p.Intercept
-                        zData(Dest)(i) = m
+                        zData(Dest)(i) = (sourceValue * p.Slope) + p.Intercept
                     End If
                 Next i
             Case "sample"

@@ -300,16 +300,16 @@ NoVar:
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim m As Integer
-        Dim Code As Integer
-        Dim Code2 As Integer
+        Dim markerCode As Integer
+        Dim sampleIndex As Integer
+        Dim otherSampleIndex As Integer
         Dim tmpData(,) As Integer
         Dim Step0 As Integer
         Dim [Step] As Integer
         Dim TotOutOfFile As Integer
-        Dim TotMarkers As Integer
+        Dim CodeCol As Integer
         Dim DataInd As Integer
-        Dim MarkerInd As Integer
+        Dim SampleCol As Integer
 
         N = ALVAREL.Markers
         ' With fewer than two markers nothing is removed, filtered or sorted.
@@ -320,12 +320,12 @@ NoVar:
         For i = 0 To N - 1
             ' Each marker packs two numbers: the remainder by 1000000 is the sample index and the
             ' quotient is the marker value, so 2000150 means sample 150 with value 2.
-            Code = Markers(i) Mod 1000000
-            m = Markers(i) \ 1000000
+            sampleIndex = Markers(i) Mod 1000000
+            markerCode = Markers(i) \ 1000000
             For j = i + 1 To N - 1
-                Code2 = Markers(j) Mod 1000000
+                otherSampleIndex = Markers(j) Mod 1000000
                 k = Markers(j) \ 1000000
-                If Code2 = Code Then
+                If otherSampleIndex = sampleIndex Then
                     ' When two markers share a sample, the earlier one is moved to Samples + 2 so
                     ' the range filter below drops it, and only the last marker at that sample is
                     ' kept.
@@ -337,15 +337,15 @@ NoVar:
         'Erase markers outside of file
         TotOutOfFile = 0
         DataInd = 0
-        MarkerInd = 0
-        TotMarkers = 1
+        SampleCol = 0
+        CodeCol = 1
         For i = 0 To N - 1
-            Code = Markers(i) Mod 1000000
-            m = Markers(i) \ 1000000
-            Select Case Code
+            sampleIndex = Markers(i) Mod 1000000
+            markerCode = Markers(i) \ 1000000
+            Select Case sampleIndex
                 Case 0 To ALVAREL.Samples - 1
-                    tmpData(DataInd, MarkerInd) = Code
-                    tmpData(DataInd, TotMarkers) = m
+                    tmpData(DataInd, SampleCol) = sampleIndex
+                    tmpData(DataInd, CodeCol) = markerCode
                     DataInd = DataInd + 1
                 Case Else
                     TotOutOfFile = TotOutOfFile + 1
@@ -366,13 +366,13 @@ NoVar:
 BCL1:
             j = 0
             For i = 0 To Step0 - 1
-                If tmpData(i, MarkerInd) > tmpData(i + [Step], MarkerInd) Then
-                    Code = tmpData(i, MarkerInd)
-                    m = tmpData(i, TotMarkers)
-                    tmpData(i, MarkerInd) = tmpData(i + [Step], MarkerInd)
-                    tmpData(i, TotMarkers) = tmpData(i + [Step], TotMarkers)
-                    tmpData(i + [Step], MarkerInd) = Code
-                    tmpData(i + [Step], TotMarkers) = m
+                If tmpData(i, SampleCol) > tmpData(i + [Step], SampleCol) Then
+                    sampleIndex = tmpData(i, SampleCol)
+                    markerCode = tmpData(i, CodeCol)
+                    tmpData(i, SampleCol) = tmpData(i + [Step], SampleCol)
+                    tmpData(i, CodeCol) = tmpData(i + [Step], CodeCol)
+                    tmpData(i + [Step], SampleCol) = sampleIndex
+                    tmpData(i + [Step], CodeCol) = markerCode
                     j = i
                 End If
             Next i
@@ -382,9 +382,9 @@ BCL1:
         Loop
 
         For i = 0 To N - 1
-            Code = tmpData(i, MarkerInd)
-            m = tmpData(i, TotMarkers)
-            Markers(i) = Code + 1000000 * m
+            sampleIndex = tmpData(i, SampleCol)
+            markerCode = tmpData(i, CodeCol)
+            Markers(i) = sampleIndex + 1000000 * markerCode
         Next i
 
         tmpData = Nothing
@@ -405,9 +405,9 @@ SmallFile:
     Public Function GetSecondsFromTime(TimeString As String) As Integer
         Dim colon As Integer
         Dim txt As String
-        Dim HourCode As Integer = 0
-        Dim MinCode As Integer = 0
-        Dim secCode As Integer = 0
+        Dim hourSeconds As Integer = 0
+        Dim minuteSeconds As Integer = 0
+        Dim seconds As Integer = 0
 
         colon = InStr(TimeString, ":")
         If colon <= 1 Then
@@ -417,15 +417,15 @@ SmallFile:
         End If
 
         txt = Mid(TimeString, 1, colon - 1)
-        HourCode = CInt(Val(txt)) * 3600
+        hourSeconds = CInt(Val(txt)) * 3600
         ' Any "p" adds 12 hours: "1:30 pm" gives 48600.
         If InStr(LCase(TimeString), "p") > 0 Then
-            HourCode = HourCode + 12 * 3600
+            hourSeconds = hourSeconds + 12 * 3600
         End If
         If colon < Len(TimeString) Then
             ' Val stops at the next colon, so "30:15" reads as 30 minutes.
             txt = Mid(TimeString, colon + 1, Len(TimeString))
-            MinCode = CInt(Val(txt)) * 60
+            minuteSeconds = CInt(Val(txt)) * 60
         End If
         If colon = Len(TimeString) Then
             GoTo Done
@@ -437,18 +437,18 @@ SmallFile:
         End If
         If colon < Len(TimeString) Then
             txt = Mid(TimeString, colon + 1, Len(TimeString))
-            secCode = CInt(Val(txt))
+            seconds = CInt(Val(txt))
         End If
 
 
 Done:
-        Return (HourCode + MinCode + secCode)
+        Return (hourSeconds + minuteSeconds + seconds)
     End Function
 
     Public Function SpreadSheetToString() As String
         Dim i As Integer
         Dim j As Integer
-        Dim maxx As Integer
+        Dim lastRow As Integer
         Dim MaxCol As Integer
 
 
@@ -469,11 +469,11 @@ Done:
             If j >= FrmSplitALVAREL.DGV1.RowCount Then Exit Do
             If FrmSplitALVAREL.DGV1.Rows(j).Cells(0).Value Is Nothing Then Exit Do
         Loop Until FrmSplitALVAREL.DGV1.Rows(j).Cells(0).Value Is Nothing
-        maxx = j - 1
+        lastRow = j - 1
 
 
         ' Both a single-row and a single-column grid return an empty string.
-        If maxx < 1 And MaxCol < 1 Then Return ""
+        If lastRow < 1 And MaxCol < 1 Then Return ""
 
         Dim e As New StringBuilder("")
 
@@ -494,7 +494,7 @@ Done:
         End If
 
 
-        For j = 0 To maxx
+        For j = 0 To lastRow
             For i = 0 To MaxCol - 1
                 If FrmSplitALVAREL.DGV1.Rows(j).Cells(i).Value IsNot Nothing Then
                     e.Append(FrmSplitALVAREL.DGV1.Rows(j).Cells(i).Value.ToString() & ALVAREL.Delimiter)
@@ -520,7 +520,7 @@ Done:
         Dim j As Integer
         Dim k As Integer
         Dim MaxDelimCount As Integer
-        Dim code As String = ""
+        Dim delimiter As String = ""
         Dim StartRow As Integer
         Dim HasHeader As Boolean
 
@@ -541,15 +541,15 @@ Done:
 
         'Find delim
         If InStr(a, vbTab) > 0 Then
-            code = vbTab
+            delimiter = vbTab
         ElseIf InStr(a, ",") > 0 Then
-            code = ","
+            delimiter = ","
         ElseIf InStr(a, " ") > 0 Then
-            code = " "
+            delimiter = " "
         End If
 
         'Check to see if strings have appropriate format
-        If code = "" Then Return False
+        If delimiter = "" Then Return False
 
         'Read Line
         ReDim newline(1)
@@ -569,7 +569,7 @@ Done:
         ReDim newrow(1)
         j = 0
         HasHeader = True
-        newrow = Split(newline(0), code)
+        newrow = Split(newline(0), delimiter)
         If newrow Is Nothing Then Return False
         For i = 0 To UBound(newrow)
             ' The first line is taken as a header when its first field is not numeric.
@@ -598,7 +598,7 @@ Done:
             If k >= FrmSplitALVAREL.DGV1.RowCount - 5 Then
                 FrmSplitALVAREL.DGV1.Rows.Add(100)
             End If
-            newrow = Split(newline(k), code)
+            newrow = Split(newline(k), delimiter)
             If newrow Is Nothing Then Exit For
             For i = 0 To UBound(newrow)
                 If i >= FrmSplitALVAREL.DGV1.ColumnCount - 5 Then

@@ -7,8 +7,8 @@ Partial Module Module1
   Public Function StringToExcel(a As String, Optional Name As String = "") As Boolean
     Dim i As Integer
     Dim aParse(1) As String
-    Dim aRemark(1) As String
-    Dim bNumericString(1000) As Integer
+    Dim fields(1) As String
+    Dim dateColumns(1000) As Integer
     Dim bDateString As Boolean
 
     Try
@@ -23,19 +23,19 @@ Partial Module Module1
         ' Type detection needs at least four lines and looks only at the third, split on tabs.
         If UBound(aParse) > 2 Then
           If InStr(aParse(2), vbTab) > 0 Then
-            aRemark = Split(aParse(2), vbTab)
-            If UBound(aRemark) > 0 Then
+            fields = Split(aParse(2), vbTab)
+            If UBound(fields) > 0 Then
               ' Slots beyond the fields stay 0. That matches only at index 0, and the loop always
               ' sets that slot.
-              ReDim bNumericString(UBound(aRemark) + 5)
-              For i = 0 To UBound(aRemark)
+              ReDim dateColumns(UBound(fields) + 5)
+              For i = 0 To UBound(fields)
                 ' A field holding both "/" and ":" marks its column as a date. Other columns get
                 ' -1.
-                If InStr(aRemark(i), "/") > 0 And InStr(aRemark(i), ":") > 0 Then
-                  bNumericString(i) = i
+                If InStr(fields(i), "/") > 0 And InStr(fields(i), ":") > 0 Then
+                  dateColumns(i) = i
                   bDateString = True
                 Else
-                  bNumericString(i) = -1
+                  dateColumns(i) = -1
                 End If
               Next
             End If
@@ -52,8 +52,8 @@ Partial Module Module1
       wb.Worksheets(1).Range("A1").Select()
       wb.Worksheets(1).Paste()
       If bDateString Then
-        For i = 0 To UBound(bNumericString)
-          If bNumericString(i) = i Then
+        For i = 0 To UBound(dateColumns)
+          If dateColumns(i) = i Then
             ' a is no longer needed after the paste, so it is reused for the column letter.
             a = GetExcelColumnFromNumber(i)
             wb.Worksheets(1).Columns(a).NumberFormat = "mm/dd/yyyy hh:mm:ss"

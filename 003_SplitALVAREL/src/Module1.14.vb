@@ -59,11 +59,11 @@ Partial Public Module Module1
                 End If
             Next j
 
-            ' During macro playback the channel is created without asking. Style 33 is OK/Cancel
-            ' with a question icon, and any answer but OK (1) cancels.
+            ' During macro playback the channel is created without asking. Any answer but OK
+            ' cancels.
             If Macro.PlayingBack = False Then
-                j = MsgBox("Create channel """ & zCh_Name & """?", 33)
-                If j <> 1 Then
+                j = MsgBox("Create channel """ & zCh_Name & """?", MsgBoxStyle.OkCancel Or MsgBoxStyle.Question)
+                If j <> MsgBoxResult.Ok Then
                     Scratch.ErrorMessage = "cancel"
                     Return False
                 End If

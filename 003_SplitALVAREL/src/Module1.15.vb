@@ -381,7 +381,6 @@ Partial Public Module Module1
         ' values instead of an index error.
         ReDim Preserve main_array(nargs * 2)
 
-        Dim hit As Boolean = True
         Dim param As Integer
         Dim play, ischannelfound As Boolean
 
@@ -581,7 +580,7 @@ Partial Public Module Module1
                 Return True
         End Select
         ' Command words not listed above also return True.
-        Return hit
+        Return True
 
 #End Region
 

@@ -11,11 +11,11 @@ Partial Public Module Module1
 
         'Format:  "Active Variable-name" or "Active channel Cnnnnn"
 
-        Dim i As Integer, j As Integer
+        Dim i As Integer, previousActive As Integer
         Dim s As String
 
 
-        j = ALVAREL.Active
+        previousActive = ALVAREL.Active
 
         i = InStr(LCase(InputString), "channel")
         If i > 1 And i < Len(InputString) Then
@@ -68,7 +68,7 @@ Partial Public Module Module1
         If Graph IsNot Nothing Then Graph.SetChannel(i)
         If Graph IsNot Nothing Then Graph.SetChannel(i)
         ' Undo is cleared only when the active channel actually changed.
-        If j <> i Then ALVAREL.CanUndo = False
+        If previousActive <> i Then ALVAREL.CanUndo = False
 
 
         Return True
