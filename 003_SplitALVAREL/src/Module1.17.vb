@@ -183,7 +183,7 @@ Partial Module Module1
 
                     Dim Index As Single
                     Dim SingleMacro As String
-                    Dim DeltaT As Single
+                    Dim EndValue As Single
                     Dim Start As Single
 
                     'look for end value
@@ -247,21 +247,21 @@ Partial Module Module1
                         CharEnd = Trim(Strings.Mid(CurrentLine, y + 3, Len(CurrentLine)))
                     End If
                     Start = GetValue(CharStart, 0)
-                    DeltaT = GetValue(CharEnd, 0)
+                    EndValue = GetValue(CharEnd, 0)
                     ' If either bound is not numeric, both are taken as single characters. For
                     ' example, 'a to e' loops over 97..101 and substitutes the letter. With '1 to
-                    ' c', the start becomes 49, the code of '1'. DeltaT holds the end value here.
-                    If Start = Missing Or DeltaT = Missing Then 'numeric values not provided, check for letter or number amd convert to(ascii)
+                    ' c', the start becomes 49, the code of '1'.
+                    If Start = Missing Or EndValue = Missing Then 'numeric values not provided, check for letter or number amd convert to(ascii)
                         If Len(CharStart) > 1 Or Len(CharEnd) > 1 Then 'not valid
                             Macro.Cancel = True
                             MsgBox("FOR " & ForVariable & ": improper variables.", vbCritical)
                             Exit For
                         End If
                         Start = Strings.Asc(CharStart)
-                        DeltaT = Strings.Asc(CharEnd) 'convert letters and numbers to numeric  'but also check that the start is actually a CHR in regular usage
+                        EndValue = Strings.Asc(CharEnd) 'convert letters and numbers to numeric  'but also check that the start is actually a CHR in regular usage
                         ' Only the end character is range-checked. It must be at most 'z' and
                         ' outside the codes between 'Z' and 'a'.
-                        If DeltaT > 122 Or (DeltaT > 90 And DeltaT < Strings.Asc("a")) Then
+                        If EndValue > 122 Or (EndValue > 90 And EndValue < Strings.Asc("a")) Then
                             Macro.Cancel = True
                             MsgBox("FOR " & ForVariable & ": improper variables.", vbCritical)
                             Exit For
@@ -301,7 +301,7 @@ Partial Module Module1
 
                     ' Index is Single and counts down with a negative step. There are no passes
                     ' when the start is already past the end in the step direction.
-                    For Index = Start To DeltaT Step StepSize
+                    For Index = Start To EndValue Step StepSize
                         Macro.LeaveLoop = False
                         ' LoopString is overwritten, so calls replaced here stay replaced for
                         ' later passes.

@@ -148,27 +148,27 @@ Partial Module Module1
     Public Function GetSampleFromTime(ByVal StartAt As Integer, ByVal TimeString As String) As Integer
         'TimeString must be in the time format of the spreadsheet, 'hh:mm:ss xx', where xx=AM/PM
 
-        Dim EndDate As Date
-        Dim Cdate1 As String
-        Dim StartDay As String
-        Dim EndDay As String
-        Dim ExportTime As String
-        Dim ExportDate As String
+        Dim StartDateTime As Date
+        Dim StartDateTimeText As String
+        Dim StartTimeText As String
+        Dim StartDateText As String
+        Dim TargetDateTimeText As String
+        Dim TargetDateText As String
 
 
-        Cdate1 = GetSampleDateAndTime(StartAt, 5, vbTab)
-        StartDay = GetSampleDateAndTime(StartAt, 2, vbTab) 'This allows times without dates
-        EndDay = GetSampleDateAndTime(StartAt, 6, vbTab)
-        ' A target time earlier than the start time is taken to be on the day after EndDay.
-        If GetSecondsFromTime(TimeString) < GetSecondsFromTime(StartDay) Then 'Assume rollover at midnight
-            ExportDate = Format(DateAdd("d", 1, EndDay), "yyyy/MM/dd")
+        StartDateTimeText = GetSampleDateAndTime(StartAt, 5, vbTab)
+        StartTimeText = GetSampleDateAndTime(StartAt, 2, vbTab) 'This allows times without dates
+        StartDateText = GetSampleDateAndTime(StartAt, 6, vbTab)
+        ' A target time earlier than the start time is taken to be on the day after StartDateText.
+        If GetSecondsFromTime(TimeString) < GetSecondsFromTime(StartTimeText) Then 'Assume rollover at midnight
+            TargetDateText = Format(DateAdd("d", 1, StartDateText), "yyyy/MM/dd")
         Else
-            ExportDate = EndDay
+            TargetDateText = StartDateText
         End If
-        ExportTime = TimeString & " " & ExportDate
-        EndDate = CDate(Cdate1)
-        Dim Enddate2 As Date = CDate(ExportTime)
-        Dim Offset As Double = DateDiff("s", EndDate, Enddate2)
+        TargetDateTimeText = TimeString & " " & TargetDateText
+        StartDateTime = CDate(StartDateTimeText)
+        Dim TargetDateTime As Date = CDate(TargetDateTimeText)
+        Dim Offset As Double = DateDiff("s", StartDateTime, TargetDateTime)
         ' CInt rounds half to even. For example, 5 s at SInt 2 gives 2 samples, not 3.
         Dim Temp As Integer = CInt(Offset / ALVAREL.SInt)
         ' The result is -1 when the time lies past the last sample.
@@ -422,7 +422,7 @@ Partial Module Module1
         Dim Q As Integer
         Dim QQ As Integer
         Dim Q1 As Integer
-        Dim TargetCommandLeng As Single
+        Dim Result As Single
         Dim ReplacementString As String
         Dim ReplacementIstr As String
         Dim TestCommand As String
@@ -540,14 +540,14 @@ Partial Module Module1
             Return Missing
         End If
 
-        VariableValuesAreOK = zEval(MyString, TSamps, TValues, TargetCommandLeng, 0)
+        VariableValuesAreOK = zEval(MyString, TSamps, TValues, Result, 0)
         If VariableValuesAreOK = False Then
             'No valid entry:
             ALVAREL.ErrorString = "Transformation could not be parsed."
             Return Missing
         End If
 
-        Return TargetCommandLeng
+        Return Result
     End Function
 
     Public Function Get_Boolean_Macro_String(ByVal BoolVal As Boolean, ByVal MacroString As String) As String

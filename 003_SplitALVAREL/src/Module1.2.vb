@@ -59,8 +59,8 @@ Partial Public Module Module1
     ''' </summary>
     Public Sub PolCalcSmall(ByVal MyData As Single()(), ByVal Degree As Integer, ByVal TheResults As Single())
         Dim Denominator As Single
-        Dim xMean As Single
-        Dim yMean As Single
+        Dim PointX As Single
+        Dim PointY As Single
         Dim a As Integer
         Dim i As Integer
         Dim Solution As Boolean
@@ -83,18 +83,18 @@ Partial Public Module Module1
         SumX(1) = n
         Dim Other As Integer
         For Other = LBound(MyData(0)) To UBound(MyData(0))
-            xMean = MyData(0)(Other)
-            yMean = MyData(1)(Other)
+            PointX = MyData(0)(Other)
+            PointY = MyData(1)(Other)
             For Denominator = 2.0 To (2 * Degree) + 1
-                SumX(Denominator) = SumX(Denominator) + (xMean ^ (Denominator - 1))
+                SumX(Denominator) = SumX(Denominator) + (PointX ^ (Denominator - 1))
             Next Denominator
             For i = 1 To Degree + 1
                 ' Column Degree + 2 is the right-hand side; after the last point it equals
                 ' SumY(i).
-                Matrix(i, Degree + 2) = SumY(i) + (yMean * (xMean ^ (i - 1)))
-                SumY(i) = SumY(i) + (yMean * (xMean ^ (i - 1)))
+                Matrix(i, Degree + 2) = SumY(i) + (PointY * (PointX ^ (i - 1)))
+                SumY(i) = SumY(i) + (PointY * (PointX ^ (i - 1)))
             Next i
-            SumY(Degree + 2) = SumY(Degree + 2) + (yMean ^ 2)
+            SumY(Degree + 2) = SumY(Degree + 2) + (PointY ^ 2)
         Next Other
         For Denominator = 1.0 To Degree + 1
             For i = 1 To Degree + 1
@@ -166,7 +166,7 @@ Do_Expo_CD_Sub1:
         If (Reply / n) <= 0.0 Then
             SumX(Degree + 2) = 0.0
         Else
-            SumX(Degree + 2) = Sqrt(CType(Reply / n, Double))
+            SumX(Degree + 2) = Sqrt(Reply / n)
         End If
         For a = 0 To Degree + 2
             TheResults(a) = CType(SumX(a), Single)
@@ -221,7 +221,7 @@ Do_Expo_CD_Sub1:
         SourceString = Replace(SourceString, vbTab, " ")
         SourceString = Replace(SourceString, "=", " ")
         SourceString = Replace(SourceString, "  ", " ")
-        Dim LookFor As String
+        Dim ValueText As String
         Dim SpacePos As Integer
         ' In multi-line text the name may start a line, so no leading space is required. In
         ' single-line text it needs a space on both sides, so a name at the very start is not
@@ -239,11 +239,9 @@ Do_Expo_CD_Sub1:
         Dim EndPos As Integer
         EndPos = InStr(SpacePos, SourceString, " ")
         If EndPos < 1 Or EndPos = Len(SourceString) Or EndPos - SpacePos > Len(a) + 5 Then Return Missing
-        LookFor = Trim(Mid(SourceString, EndPos + 1, 15))
-        If Mid(LookFor, 1, 1) = "=" Then Mid(LookFor, 1, 1) = " "
-        Dim Reply As Single
-        Reply = CType(Val(LookFor), Single)
-        Return Reply
+        ValueText = Trim(Mid(SourceString, EndPos + 1, 15))
+        If Mid(ValueText, 1, 1) = "=" Then Mid(ValueText, 1, 1) = " "
+        Return CType(Val(ValueText), Single)
     End Function
 
 #End Region
@@ -492,7 +490,7 @@ Bottom:
 Top:
         If Not DoneEndScan < ALVAREL.Samples - 1 Then GoTo Bottom
         DoneScan = False
-        For I = DoneEndScan + 1 To CType(ALVAREL.Samples - 1, Integer)
+        For I = DoneEndScan + 1 To ALVAREL.Samples - 1
             If zData(CritChan)(I) = CritVal Then
                 DoneScan = True
             End If
@@ -505,10 +503,10 @@ Top:
         DoneStartScan = I
         StartLocs(MeanCount) = DoneStartScan
         DoneScan = False
-        For I = DoneStartScan + 1 To CType(ALVAREL.Samples - 1, Integer)
+        For I = DoneStartScan + 1 To ALVAREL.Samples - 1
             ' A run also closes at the last sample, so a run reaching the end of the recording is
             ' kept. EndLocs holds the first non-matching sample, or the last sample.
-            If zData(CritChan)(I) <> CritVal Or I = CType(ALVAREL.Samples - 1, Integer) Then
+            If zData(CritChan)(I) <> CritVal Or I = ALVAREL.Samples - 1 Then
                 DoneScan = True
             End If
             If DoneScan = True Then Exit For

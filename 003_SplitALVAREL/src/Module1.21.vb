@@ -12,8 +12,8 @@ Partial Module Module1
     Function Interpret_WriteStuff(ByVal a As String) As Boolean
         ' Write to spreadsheet or to a user variable or constant
         '
-        Dim sa, usesep, col1 As String
-        Dim i, j, k, m, n, p1, p2, indxvar, selstart, selend As Integer
+        Dim sa, ResultText, col1 As String
+        Dim i, j, k, m, n, p1, p2, indxvar, DateTimeFormat, selend As Integer
         Dim spr, goodvar As Boolean
         Dim s1, s2, s3, s4, s5 As String
         Dim s6, q1, ba As String
@@ -22,10 +22,10 @@ Partial Module Module1
         Dim paramindx As Integer
         Dim fromsamp, tosamp As Integer
 
-        Dim onechar, timeDelim As String
+        Dim onechar, FormatWord As String
         Dim argc As Integer
 
-        usesep = "."
+        ResultText = "."
         sa = ""
 
         Interpret_WriteStuff = False
@@ -137,14 +137,14 @@ Partial Module Module1
             ' 5.
             If s3 = "selected_data_start" Or s3 = "selected_data_end" Then
 
-                selstart = 5
-                timeDelim = LCase(argv(3))
-                If timeDelim = "date" Then
-                    selstart = 6
-                ElseIf timeDelim = "time" Then
-                    selstart = 2
-                ElseIf timeDelim = "date[tab]time" Then
-                    selstart = 7
+                DateTimeFormat = 5
+                FormatWord = LCase(argv(3))
+                If FormatWord = "date" Then
+                    DateTimeFormat = 6
+                ElseIf FormatWord = "time" Then
+                    DateTimeFormat = 2
+                ElseIf FormatWord = "date[tab]time" Then
+                    DateTimeFormat = 7
                 End If
 
             End If
@@ -200,9 +200,9 @@ Partial Module Module1
                     i = InStrRev(s1, "_")
 
                     If i > 0 And i < Len(s1) Then
-                        usesep = Mid(s1, i + 1, Len(s1))
+                        ResultText = Mid(s1, i + 1, Len(s1))
                     Else
-                        usesep = "."
+                        ResultText = "."
                     End If
 
 
@@ -237,7 +237,7 @@ Partial Module Module1
 
                     paramindx = CInt(GetValue(argv(j + 1), 0))
 
-                    usesep = "."
+                    ResultText = "."
 
                     ' A missing instrument, a parameter index below 1, or a title absent from the
                     ' remarks ends the command with False and nothing written.
@@ -276,10 +276,10 @@ Partial Module Module1
 
                                 ' k > i keeps only a bracket found after the title; without a "]"
                                 ' in these 15 characters the whole 15-character slice is used.
-                                usesep = Mid(ALVAREL.Remarks, k + 1, 15)
-                                k = InStr(usesep, "]")
+                                ResultText = Mid(ALVAREL.Remarks, k + 1, 15)
+                                k = InStr(ResultText, "]")
 
-                                If k > 1 Then usesep = Mid(usesep, 1, k - 1)
+                                If k > 1 Then ResultText = Mid(ResultText, 1, k - 1)
                             End If
 
                         Else
@@ -299,17 +299,17 @@ Partial Module Module1
                 Case "selected_data_start"
 
                     If zCursor.Selected Then
-                        usesep = GetSampleDateAndTime(zCursor.FromSample, selstart, Chr(9))
+                        ResultText = GetSampleDateAndTime(zCursor.FromSample, DateTimeFormat, vbTab)
                     Else
-                        usesep = GetSampleDateAndTime(0, selstart, Chr(9))
+                        ResultText = GetSampleDateAndTime(0, DateTimeFormat, vbTab)
                     End If
 
 
                 Case "selected_data_end"
                     If zCursor.Selected Then
-                        usesep = GetSampleDateAndTime(zCursor.ToSample, selstart, Chr(9))
+                        ResultText = GetSampleDateAndTime(zCursor.ToSample, DateTimeFormat, vbTab)
                     Else
-                        usesep = GetSampleDateAndTime(ALVAREL.Samples - 1, selstart, Chr(9))
+                        ResultText = GetSampleDateAndTime(ALVAREL.Samples - 1, DateTimeFormat, vbTab)
                     End If
 
 
@@ -336,12 +336,12 @@ Partial Module Module1
                     a = ScanForRemarksParameter(a)
 
                     If IsNumeric(a) Then
-                        usesep = a
+                        ResultText = a
                     Else
                         a = ScanForParameter(a)
                         ' Str puts a leading space before non-negative numbers, hence the Trim
                         ' here and below.
-                        usesep = Trim(Str(GetGeneralResult(a)))
+                        ResultText = Trim(Str(GetGeneralResult(a)))
                     End If
 
                 Case "search_num_left", "search_left", "search_number_left"
@@ -354,14 +354,14 @@ Partial Module Module1
 
                             i = InStr(s1, vbTab & sa)
                             If i < 1 Then
-                                usesep = "."
+                                ResultText = "."
                                 Exit Select
                             End If
                         End If
                     End If
 
 
-                    usesep = "."
+                    ResultText = "."
                     goodvar = False
 
                     ' Walks back up to 20 characters from the key to the nearest digit, then
@@ -374,7 +374,7 @@ Partial Module Module1
                         If s6 >= "0" And s6 <= "9" Then goodvar = True : Exit For
                     Next j
 
-                    If goodvar = False Then usesep = "." : Exit Select
+                    If goodvar = False Then ResultText = "." : Exit Select
 
                     a = Space(20)
 
@@ -388,10 +388,10 @@ Partial Module Module1
                         End If
                     Next i
 
-                    usesep = Trim(a)
+                    ResultText = Trim(a)
 
                 Case "search_num_right", "search_right", "search_number_right"
-                    usesep = "."
+                    ResultText = "."
 
                     'see if "sa" is followed by a space
                     '
@@ -415,7 +415,7 @@ Partial Module Module1
 
                                 If i < 1 Then
                                     ' "sa" is not found
-                                    usesep = "."
+                                    ResultText = "."
                                     Exit Select
                                 End If
                             End If
@@ -466,11 +466,11 @@ Partial Module Module1
                         End If
                     Next j
 
-                    usesep = Trim(a)
+                    ResultText = Trim(a)
 
 
                 Case "search_str_right", "search_string_right"
-                    usesep = "."
+                    ResultText = "."
                     a = ""
                     'see if "sa" is followed by a space
                     '
@@ -537,23 +537,23 @@ Partial Module Module1
                         End If
                     Next j
 
-                    usesep = Trim(a)
+                    ResultText = Trim(a)
 
                 Case "scan_filename"
 
-                    If Len(sa) < 1 Then usesep = "." : Exit Select
+                    If Len(sa) < 1 Then ResultText = "." : Exit Select
 
                     ' 1-based position of sa in the lowercased name, or "0" when absent.
-                    usesep = Trim(Str(InStr(LCase(ALVAREL.FileName), sa)))
+                    ResultText = Trim(Str(InStr(LCase(ALVAREL.FileName), sa)))
 
                 Case "scan_remarks"
 
-                    If Len(sa) < 1 Then usesep = "." : Exit Select
+                    If Len(sa) < 1 Then ResultText = "." : Exit Select
 
-                    usesep = Trim(Str(InStr(LCase(ALVAREL.Remarks), sa)))
+                    ResultText = Trim(Str(InStr(LCase(ALVAREL.Remarks), sa)))
 
                 Case "file_data", "data"
-                    If Len(sa) < 1 Then usesep = "." : Exit Select
+                    If Len(sa) < 1 Then ResultText = "." : Exit Select
                     ' Only the start is clamped from below and the end from above before indexing
                     ' the active channel. Times are start sample × SInt: sample 7200 at SInt 0.5
                     ' gives 3600 seconds, 60 minutes, 1 hour. An unknown sa leaves ".".
@@ -564,22 +564,22 @@ Partial Module Module1
 
                     Select Case LCase(sa)
                         Case "selected_data_start"
-                            usesep = Trim(Str(zData(ALVAREL.Active)(fromsamp)))
+                            ResultText = Trim(Str(zData(ALVAREL.Active)(fromsamp)))
                         Case "selected_data_end"
-                            usesep = Trim(Str(zData(ALVAREL.Active)(tosamp)))
+                            ResultText = Trim(Str(zData(ALVAREL.Active)(tosamp)))
                         Case "cursor_samples"
-                            usesep = Trim(Str(fromsamp))
+                            ResultText = Trim(Str(fromsamp))
                         Case "cursor_seconds"
-                            usesep = Trim(Str(fromsamp * ALVAREL.SInt))
+                            ResultText = Trim(Str(fromsamp * ALVAREL.SInt))
                         Case "cursor_minutes"
-                            usesep = Trim(Str(fromsamp * ALVAREL.SInt / 60))
+                            ResultText = Trim(Str(fromsamp * ALVAREL.SInt / 60))
                         Case "cursor_hours"
-                            usesep = Trim(Str(fromsamp * ALVAREL.SInt / 3600))
+                            ResultText = Trim(Str(fromsamp * ALVAREL.SInt / 3600))
                     End Select
 
                 Case "user_constant"
 
-                    usesep = "."
+                    ResultText = "."
                     ' User is requesting number of a user constant
                     '   sa contains  "kxx" where xx is user constant index (01, 02, ..)
                     '   or sa contains xx 
@@ -594,7 +594,7 @@ Partial Module Module1
                         ' UserVars(7); an index outside 1 to 50 falls through to the checks below.
                         i = Val(Mid$(sa, 2, 2))
                         If (i > 0) And (i < 51) Then
-                            usesep = Trim(Str(ALVAREL.UserVars(i)))
+                            ResultText = Trim(Str(ALVAREL.UserVars(i)))
                             Exit Select
                         End If
                     End If
@@ -604,7 +604,7 @@ Partial Module Module1
                     If IsNumeric(sa) = True Then
                         i = Val(sa)
                         If (i > 0) And (i < 51) Then
-                            usesep = Trim(Str(ALVAREL.UserVars(i)))
+                            ResultText = Trim(Str(ALVAREL.UserVars(i)))
                             Exit Select
                         End If
                     End If
@@ -636,7 +636,7 @@ Partial Module Module1
                                     k = Val(Mid(s6, 2, 2))
 
                                     If k > 0 And k < 51 Then
-                                        usesep = Trim(Str(ALVAREL.UserVars(k)))
+                                        ResultText = Trim(Str(ALVAREL.UserVars(k)))
                                         Exit For
                                     End If
 
@@ -651,24 +651,24 @@ Partial Module Module1
 
                     Select Case sa
                         Case "file_name"
-                            usesep = Trim(ALVAREL.FileName)
+                            ResultText = Trim(ALVAREL.FileName)
 
                         Case "file_number"
-                            usesep = Trim(Str(GetFileNumber(Trim(ALVAREL.FileName))))
+                            ResultText = Trim(Str(GetFileNumber(Trim(ALVAREL.FileName))))
 
                         Case "channels"
-                            usesep = Trim(Str(ALVAREL.Channels))
+                            ResultText = Trim(Str(ALVAREL.Channels))
 
                         Case "samp_interval"
-                            usesep = Trim(Str(ALVAREL.SInt))
+                            ResultText = Trim(Str(ALVAREL.SInt))
 
                         Case "date_end"
                             If ALVAREL.Year >= 1980 Then
                                 ' Assigning the Date to a String formats it with the current
                                 ' culture; years before 1980 give a placeholder.
-                                usesep = DateSerial(ALVAREL.Year, ALVAREL.Month, ALVAREL.Day)
+                                ResultText = DateSerial(ALVAREL.Year, ALVAREL.Month, ALVAREL.Day)
                             Else
-                                usesep = "??/??/????"
+                                ResultText = "??/??/????"
                             End If
 
                         Case "time_end"
@@ -677,22 +677,22 @@ Partial Module Module1
                             k = ALVAREL.Hour
                             If k < 0 Then k = 0
                             If k > 23 Then k = 23
-                            usesep = Trim(Str(Int(k)))
-                            If Len(usesep) = 1 Then usesep = "0" & usesep
+                            ResultText = Trim(Str(k))
+                            If Len(ResultText) = 1 Then ResultText = "0" & ResultText
 
                             k = ALVAREL.Minute
                             If k < 0 Then k = 0
                             If k > 59 Then k = 59
-                            sa = Trim(Str(Int(k)))
+                            sa = Trim(Str(k))
                             If Len(sa) = 1 Then sa = "0" & sa
-                            usesep = usesep & ":" & sa
+                            ResultText = ResultText & ":" & sa
 
                             k = ALVAREL.Second
                             If k < 0 Then k = 0
                             If k > 59 Then k = 59
-                            sa = Trim(Str(Int(k)))
+                            sa = Trim(Str(k))
                             If Len(sa) = 1 Then sa = "0" & sa
-                            usesep = usesep & ":" & sa
+                            ResultText = ResultText & ":" & sa
 
                         Case "remarks"
                             sa = Trim(ALVAREL.Remarks)
@@ -702,15 +702,15 @@ Partial Module Module1
                                 s6 = Mid(sa, i, 1)
                                 If s6 = " " Then Mid$(sa, i, 1) = "_"
                             Next i
-                            usesep = sa
+                            ResultText = sa
 
                         Case "hrs_from_jan01"
-                            usesep = Trim(Str(HoursSinceNewYear()))
+                            ResultText = Trim(Str(HoursSinceNewYear()))
 
                         Case "active_ch_title"
                             sa = ALVAREL.Units(ALVAREL.Active)
 
-                            usesep = Trim(sa)
+                            ResultText = Trim(sa)
 
                     End Select
 
@@ -732,7 +732,7 @@ Partial Module Module1
                             End If
                         End If
                     Next j
-                    usesep = sa
+                    ResultText = sa
 
             End Select
 
@@ -743,23 +743,23 @@ Partial Module Module1
                 ' user is making a user constant
                 indxvar = Val(Mid(s2, 2, 3))
                 If indxvar > 0 And indxvar <= 50 Then
-                    ALVAREL.UserVars(indxvar) = Val(usesep)
+                    ALVAREL.UserVars(indxvar) = Val(ResultText)
                     Interpret_WriteStuff = True
                 Else
-                    MsgBox("User variable index error - Returned " & usesep)
+                    MsgBox("User variable index error - Returned " & ResultText)
                     Interpret_WriteStuff = False
                 End If
 
             Else
 
-                ' at this point, dest says where to write the usesep
+                ' at this point, dest says where to write the ResultText
                 Select Case dest
 
                     Case "spreadsheet", "clipboard"
-                        insoon = Do_Write(s2, usesep, dest)
+                        insoon = Do_Write(s2, ResultText, dest)
 
                     Case "user_constant", "user_variable"
-                        ALVAREL.UserVars(indxvar) = Val(usesep)
+                        ALVAREL.UserVars(indxvar) = Val(ResultText)
 
                     Case Else
                         MsgBox("Unknown Destination " & dest)

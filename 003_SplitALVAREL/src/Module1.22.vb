@@ -7,33 +7,33 @@ Partial Module Module1
         Dim j As Integer
         Dim i As Integer
         Dim s As String
-        Dim IsDot As Integer
+        Dim DotPos As Integer
 
         ' -100 means no rule has matched yet. Every rule code is 0 to 4, so each later test runs
         ' only while GetFileNumber is still negative, and the first rule that matches wins.
         GetFileNumber = -100
-        IsDot = InStrRev(zf, ".")
-        If IsDot = Len(zf) Then
-            If IsDot > 1 Then
+        DotPos = InStrRev(zf, ".")
+        If DotPos = Len(zf) Then
+            If DotPos > 1 Then
                 'This channel name ends with a period which should be ignored.
-                zf = Left(zf, IsDot - 1)
-                IsDot = 0
+                zf = Left(zf, DotPos - 1)
+                DotPos = 0
             End If
         End If
-        If IsDot < 1 Then
+        If DotPos < 1 Then
             'There is no period.
             If IsNumeric(Mid(zf, Len(zf), 1)) Then
                 'The last digit in the channel name is numeric so use it.
                 GetFileNumber = 0
             End If
         End If
-        If IsDot > 0 Then
+        If DotPos > 0 Then
             'The filename has a period. See if anything after the last period is numeric.
             '   It might be this __.ext (i.e. tmp.0) or __ .element.ext where the numbering is put (123427.0).
             '   Use the last . to find the number
             j = 0
             ' Any digit after the last period selects rule 1, so "file378.0" yields 0, not 378.
-            For i = IsDot + 1 To Len(zf)
+            For i = DotPos + 1 To Len(zf)
                 If IsNumeric(Mid(zf, i, 1)) Then j = 1
             Next i
             If j = 1 Then
@@ -42,31 +42,30 @@ Partial Module Module1
         End If
 
         'See if the filename has any period, then numbers at the end.
-        If IsDot > 0 And GetFileNumber < 0 Then
+        If DotPos > 0 And GetFileNumber < 0 Then
             'The name ends with a number. Use it.
             If IsNumeric(Mid(zf, Len(zf), 1)) Then
                 GetFileNumber = 2
             End If
         End If
-        If IsDot > 1 And GetFileNumber < 0 Then
+        If DotPos > 1 And GetFileNumber < 0 Then
             'see if the period has a number next to it
-            If IsNumeric(Mid(zf, IsDot - 1, 1)) Then
+            If IsNumeric(Mid(zf, DotPos - 1, 1)) Then
                 GetFileNumber = 3
             End If
         End If
 
-        If IsDot > 3 And GetFileNumber < 0 Then
-            If LCase(Mid(zf, IsDot - 2, 2)) = "_m" Then
+        If DotPos > 3 And GetFileNumber < 0 Then
+            If LCase(Mid(zf, DotPos - 2, 2)) = "_m" Then
                 'If the character before that is a number, use it.
-                If IsNumeric(Mid(zf, IsDot - 3, 1)) Then
+                If IsNumeric(Mid(zf, DotPos - 3, 1)) Then
                     GetFileNumber = 4
                 End If
             End If
         End If
 
-        ' Finally is bracketed because it is a keyword. It holds the result and stays -1 when no
-        ' digits are read.
-        Dim [Finally] As Integer = -1
+        ' FileNumber holds the result and stays -1 when no digits are read.
+        Dim FileNumber As Integer = -1
         Select Case GetFileNumber
             Case 0
                 'Value is at the end of the name.
@@ -82,12 +81,12 @@ Partial Module Module1
                 If j > 0 Then
                     s = Left(zf, Len(zf) - j)
                     ' Trailing digits, such as "chan12", give 12.
-                    [Finally] = CInt(Val(Right(zf, j)))
+                    FileNumber = CInt(Val(Right(zf, j)))
                 End If
             Case 1
                 'Value is right after the last period.
                 j = 0
-                For i = IsDot + 1 To Len(zf)
+                For i = DotPos + 1 To Len(zf)
                     s = Mid(zf, i, 1)
                     If IsNumeric(s) Then
                         j = j + 1
@@ -98,13 +97,13 @@ Partial Module Module1
                 ' Only digits directly after the period are read, so "run.12b" gives 12, while
                 ' "run.b1" selects rule 1 but reads no digits and gives -1.
                 If j > 0 Then
-                    s = Left(zf, IsDot)
-                    [Finally] = CInt(Val(Trim(Mid(zf, IsDot + 1, j))))
+                    s = Left(zf, DotPos)
+                    FileNumber = CInt(Val(Trim(Mid(zf, DotPos + 1, j))))
                 End If
             Case 2
                 'Value is at the end of a name that has a period in it such as 434.27.
                 j = 0
-                For i = Len(zf) To IsDot Step -1
+                For i = Len(zf) To DotPos Step -1
                     s = Mid(zf, i, 1)
                     If IsNumeric(s) Then
                         j = j + 1
@@ -114,12 +113,12 @@ Partial Module Module1
                 Next i
                 If j > 0 Then
                     s = Left(zf, Len(zf) - j)
-                    [Finally] = CInt(Val(Right(zf, j)))
+                    FileNumber = CInt(Val(Right(zf, j)))
                 End If
             Case 3
                 'Value is right before the last period such as 'file378.ext' the 378 is retrieved as the file number.
                 j = 0
-                For i = IsDot - 1 To 1 Step -1
+                For i = DotPos - 1 To 1 Step -1
                     s = Mid(zf, i, 1)
                     If IsNumeric(s) Then
                         j = j + 1
@@ -128,22 +127,22 @@ Partial Module Module1
                     End If
                 Next i
                 If j > 0 Then
-                    s = Left(zf, IsDot - 1 - j)
+                    s = Left(zf, DotPos - 1 - j)
                     ' A digit run too large for Integer makes CInt throw, and here that yields -1.
                     Try
-                        [Finally] = CInt(Val(Mid(zf, IsDot - j, j)))
+                        FileNumber = CInt(Val(Mid(zf, DotPos - j, j)))
                     Catch ex As Exception
-                        [Finally] = -1
+                        FileNumber = -1
                     End Try
                 End If
             Case 4
                 ' This finds the "_m" that ends just before the period, so the digit scan starts
                 ' in front of it.
-                IsDot = InStrRev(LCase(zf), "_m", IsDot)
+                DotPos = InStrRev(LCase(zf), "_m", DotPos)
                 'Value is right before '_M' such as 'file378_m.ext' the 378 is retrieved as the file number.
-                If IsDot > 1 Then
+                If DotPos > 1 Then
                     j = 0
-                    For i = IsDot - 1 To 1 Step -1
+                    For i = DotPos - 1 To 1 Step -1
                         s = Mid(zf, i, 1)
                         If IsNumeric(s) Then
                             j = j + 1
@@ -152,18 +151,18 @@ Partial Module Module1
                         End If
                     Next i
                     If j > 0 Then
-                        s = Left(zf, IsDot - 1 - j)
+                        s = Left(zf, DotPos - 1 - j)
                         Try
-                            [Finally] = CInt(Val(Mid(zf, IsDot - j, j)))
+                            FileNumber = CInt(Val(Mid(zf, DotPos - j, j)))
                         Catch ex As Exception
-                            [Finally] = -1
+                            FileNumber = -1
                         End Try
                     End If
                 End If
             Case Else
-                [Finally] = -1
+                FileNumber = -1
         End Select
-        GetFileNumber = [Finally]
+        GetFileNumber = FileNumber
     End Function
 
     Public Function Interpret_GetStats(ByVal a As String) As Boolean

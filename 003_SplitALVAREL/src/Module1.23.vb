@@ -15,17 +15,17 @@ Partial Module Module1
 
         Dim v() As Single
         Dim idx() As Integer
-        Dim TempCh As Integer
+        Dim PointCount As Integer
 
         Dim SourceChNum As Integer
         Dim DestChNum As Integer
 
         Dim SelectionChannel As Integer = -1
-        Dim SelectionText As String = ""
+        Dim CompareOperator As String = ""
 
         Dim ValueChNum As Integer
-        Dim ValueStart As Single
-        Dim ValueText As String = ""
+        Dim CriterionValue As Single
+        Dim SelectionType As String = ""
 
         Dim SelectStart As Integer
         Dim SelectEnd As Integer
@@ -81,12 +81,12 @@ Partial Module Module1
                     Ind += 1
                     ValueChNum = GetChannelNumber(b(Ind))
                     Ind += 1
-                    SelectionText = b(Ind)
+                    CompareOperator = b(Ind)
                     Ind += 1
-                    ValueStart = GetValue(b(Ind), 0)
+                    CriterionValue = GetValue(b(Ind), 0)
                 Case "selection"
                     Ind += 1
-                    ValueText = b(Ind)
+                    SelectionType = b(Ind)
                 Case "percent", "percentage"
                     Ind += 1
                     SelectLengthPerc = GetValue(b(Ind), 0)
@@ -97,9 +97,9 @@ Partial Module Module1
         Next
 
         ' If no comparison is given, the default is equality.
-        If SelectionText = "" Then SelectionText = "="
+        If CompareOperator = "" Then CompareOperator = "="
 
-        ' Points are stored from index 1, and TempCh counts them.
+        ' Points are stored from index 1, and PointCount counts them.
         ReDim v(ALVAREL.Samples), idx(ALVAREL.Samples)
 
         ' Channels that are not named stay 0. Only a negative channel number stops here.
@@ -117,7 +117,7 @@ Partial Module Module1
         n2 = 0
         n3 = 0
         n1 = 0
-        TempCh = 0
+        PointCount = 0
 
         a = ""
         ' Each pass finds one section: the first sample after the previous section that meets the
@@ -127,19 +127,19 @@ Partial Module Module1
             RetVal = False
             For Ind = n3 + 1 To ALVAREL.Samples - 1
                 v1 = zData(ValueChNum)(Ind)
-                Select Case SelectionText
+                Select Case CompareOperator
                     Case "="
-                        If Abs(v1 - ValueStart) < 0.000001 Then RetVal = True
+                        If Abs(v1 - CriterionValue) < 0.000001 Then RetVal = True
                     Case ">="
-                        If v1 >= ValueStart Then RetVal = True
+                        If v1 >= CriterionValue Then RetVal = True
                     Case "<="
-                        If v1 <= ValueStart Then RetVal = True
+                        If v1 <= CriterionValue Then RetVal = True
                     Case ">"
-                        If v1 > ValueStart Then RetVal = True
+                        If v1 > CriterionValue Then RetVal = True
                     Case "<"
-                        If v1 < ValueStart Then RetVal = True
+                        If v1 < CriterionValue Then RetVal = True
                     Case "<>"
-                        If v1 <> ValueStart Then RetVal = True
+                        If v1 <> CriterionValue Then RetVal = True
                 End Select
                 If RetVal Then Exit For
             Next
@@ -148,19 +148,19 @@ Partial Module Module1
             RetVal = False
             For Ind = n2 + 1 To ALVAREL.Samples - 1
                 v1 = zData(ValueChNum)(Ind)
-                Select Case SelectionText
+                Select Case CompareOperator
                     Case "="
-                        If v1 <> ValueStart Then RetVal = True
+                        If v1 <> CriterionValue Then RetVal = True
                     Case ">="
-                        If v1 < ValueStart Then RetVal = True
+                        If v1 < CriterionValue Then RetVal = True
                     Case "<="
-                        If v1 > ValueStart Then RetVal = True
+                        If v1 > CriterionValue Then RetVal = True
                     Case ">"
-                        If v1 <= ValueStart Then RetVal = True
+                        If v1 <= CriterionValue Then RetVal = True
                     Case "<"
-                        If v1 >= ValueStart Then RetVal = True
+                        If v1 >= CriterionValue Then RetVal = True
                     Case "<>"
-                        If v1 = ValueStart Then RetVal = True
+                        If v1 = CriterionValue Then RetVal = True
                 End Select
                 If RetVal Then Exit For
             Next
@@ -173,7 +173,7 @@ Partial Module Module1
             SelectLength = CInt((n3 - n2) * (SelectLengthPerc / 100))
             If SelectLength < 1 Then SelectLength = 1
             If SelectLength >= 2 Then
-                Select Case LCase(ValueText)
+                Select Case LCase(SelectionType)
                     Case "level", "most_level"
                         SelectStart = FindLevelSection1(SelectionChannel, n2, n3, SelectLength)
                         SelectEnd = SelectStart + SelectLength - 1
@@ -202,16 +202,16 @@ Partial Module Module1
                 ' The point sits at the centre of the averaged window, rounded down by integer
                 ' division.
                 MidIdx = SelectStart + ((SelectEnd - SelectStart) \ 2)
-                TempCh += 1
-                v(TempCh) = yg / (SelectEnd - SelectStart + 1)
-                idx(TempCh) = MidIdx
+                PointCount += 1
+                v(PointCount) = yg / (SelectEnd - SelectStart + 1)
+                idx(PointCount) = MidIdx
             Else
 
             End If
         Loop
 
         ' With no points, the destination is left unchanged.
-        If TempCh < 1 Then Return False
+        If PointCount < 1 Then Return False
 
         ' Zero marks an unfilled sample for the linear fill below. A point whose average is
         ' exactly 0 is therefore treated as a gap.
@@ -227,7 +227,7 @@ Partial Module Module1
 
                 ' Segment Ind runs from point Ind to Ind+1, with Ind-1 and Ind+2 as outer control
                 ' points, so a curve needs at least four points.
-                For Ind = 2 To TempCh - 2
+                For Ind = 2 To PointCount - 2
                     p0 = v(Ind - 1)
                     p1 = v(Ind)
                     p2 = v(Ind + 1)
@@ -246,7 +246,7 @@ Partial Module Module1
                         ' longer than 10000 samples leaves unwritten indices.
                         t = t + 0.0001
                     Loop While t <= 1
-                    UpdateProgressBar(CInt(100 * (Ind / TempCh)))
+                    UpdateProgressBar(CInt(100 * (Ind / PointCount)))
                 Next Ind
 
                 ' p0..p3, s1 and s2 still hold the last segment, so t from 1 to 2 continues that
@@ -271,20 +271,20 @@ Partial Module Module1
                 Next Ind
 
                 'Linear after last
-                di12 = idx(TempCh) - idx(TempCh - 1)
-                t = (v(TempCh) - v(TempCh - 1)) / di12
-                For Ind = idx(TempCh - 1) To idx(TempCh) - 1
-                    v12 = v(TempCh - 1) + (Ind - idx(TempCh - 1)) * t
+                di12 = idx(PointCount) - idx(PointCount - 1)
+                t = (v(PointCount) - v(PointCount - 1)) / di12
+                For Ind = idx(PointCount - 1) To idx(PointCount) - 1
+                    v12 = v(PointCount - 1) + (Ind - idx(PointCount - 1)) * t
                     zData(DestChNum)(Ind) = v12
                 Next Ind
-                For Ind = idx(TempCh) To ALVAREL.Samples - 1
-                    zData(DestChNum)(Ind) = v(TempCh)
+                For Ind = idx(PointCount) To ALVAREL.Samples - 1
+                    zData(DestChNum)(Ind) = v(PointCount)
                 Next Ind
 
                 HideProgressBar()
 
             Case Else
-                For Ind = 1 To TempCh
+                For Ind = 1 To PointCount
                     zData(DestChNum)(idx(Ind)) = v(Ind)
                 Next Ind
 

@@ -19,14 +19,14 @@ Partial Public Module Module1
         Dim channel As Integer = ALVAREL.Active
         Dim SearchType As String = ""
         Dim invert As Boolean = False
-        Dim FFCPS As Single = 0
+        Dim SpanValue As Single = 0
         Dim cName As String = ""
 
         Dim k, kLast, sp As Integer
         Dim start, finish, Length, ss, zz, degree As Integer
 
-        Dim baseMean() As Integer
-        Dim baseMeanTime() As Integer
+        Dim SectionStart() As Integer
+        Dim SectionEnd() As Integer
         Dim k0 As Integer
         Dim criterionChannel As Integer
 
@@ -37,7 +37,7 @@ Partial Public Module Module1
         Dim y0, y1, y2, y As Double
         Dim u As Double
         Dim done As Boolean
-        Dim FFCP, PercentSearch As Single
+        Dim CriterionValue, PercentSearch As Single
         Dim keep As Boolean
 
         Dim curve() As Single
@@ -85,7 +85,7 @@ Partial Public Module Module1
 
                 Case "criterion_value"
                     k += 1
-                    FFCP = GetValue(b(k), 0)
+                    CriterionValue = GetValue(b(k), 0)
 
 
                 Case "catmull_rom", "catmull_rom_spline"
@@ -131,7 +131,7 @@ Partial Public Module Module1
 
 
                     ' Get the value
-                    FFCPS = GetValue(a, 0)
+                    SpanValue = GetValue(a, 0)
 
             End Select
         Next
@@ -172,8 +172,8 @@ Partial Public Module Module1
 
         ' Scan sections that meet criterion
 
-        ReDim baseMean(ALVAREL.Samples \ 2)
-        ReDim baseMeanTime(ALVAREL.Samples \ 2)
+        ReDim SectionStart(ALVAREL.Samples \ 2)
+        ReDim SectionEnd(ALVAREL.Samples \ 2)
 
         InitProgressBar()
 
@@ -188,11 +188,11 @@ Partial Public Module Module1
             done = False
             ' The search starts at kLast + 1, so sample 0 is never tested as a section start. Each
             ' section also uses at least two samples, which keeps ss within the Samples \ 2 bounds
-            ' of baseMean and baseMeanTime.
+            ' of SectionStart and SectionEnd.
             For k = kLast + 1 To ALVAREL.Samples - 1
                 ' This is an exact Single comparison, so a sample must equal the criterion value
                 ' bit for bit to count.
-                If zData(criterionChannel)(k) = FFCP Then done = True
+                If zData(criterionChannel)(k) = CriterionValue Then done = True
                 If done Then Exit For
             Next
             If Not done Then
@@ -201,7 +201,7 @@ Partial Public Module Module1
 
             ss += 1
             k0 = k
-            baseMean(ss) = k0
+            SectionStart(ss) = k0
 
             ' Find the end of the section
             done = False
@@ -209,7 +209,7 @@ Partial Public Module Module1
                 ' The end index is the first sample that no longer holds the criterion value, or
                 ' the last sample. The section ends before that first sample, and the next search
                 ' starts after it.
-                If Not (zData(criterionChannel)(k) = FFCP) Or k = ALVAREL.Samples - 1 Then done = True
+                If Not (zData(criterionChannel)(k) = CriterionValue) Or k = ALVAREL.Samples - 1 Then done = True
                 If done Then Exit For
             Next
             ' If no end is found, drop the section AND STOP!
@@ -222,7 +222,7 @@ Partial Public Module Module1
 
             kLast = k
 
-            baseMeanTime(ss) = If(zData(criterionChannel)(kLast) = FFCP, kLast, kLast - 1)
+            SectionEnd(ss) = If(zData(criterionChannel)(kLast) = CriterionValue, kLast, kLast - 1)
 
 
             UpdateProgressBar(100.0# * (kLast / ALVAREL.Samples))
@@ -252,15 +252,15 @@ Partial Public Module Module1
 
             ' The window is a share of the section's sample count. For example, a section from 10
             ' to 29 with search_percent 25 gives 20 * 0.25 = 5 samples.
-            Length = (baseMeanTime(k) - baseMean(k) + 1) * (PercentSearch / 100)
+            Length = (SectionEnd(k) - SectionStart(k) + 1) * (PercentSearch / 100)
 
             If Length < 1 Then Length = 1
 
 
             If FF < 1 Then FF = 1
 
-            start = baseMean(k)
-            finish = baseMeanTime(k)
+            start = SectionStart(k)
+            finish = SectionEnd(k)
 
             ' Adjust search regions according to search_type
             If c < 2 Then
@@ -371,7 +371,7 @@ Partial Public Module Module1
 
         ' Perform correction
 
-        Select Case FFCPS
+        Select Case SpanValue
             ' A span of 0 subtracts the baseline, and invert_when_done applies only in this mode.
             ' Otherwise each sample is scaled by span / baseline. For example, span 100 on a
             ' baseline of 50 doubles the sample.
@@ -389,7 +389,7 @@ Partial Public Module Module1
 
                 For k = 0 To ALVAREL.Samples - 1
 
-                    zData(channel)(k) *= (FFCPS / interp(k))
+                    zData(channel)(k) *= (SpanValue / interp(k))
                 Next
 
         End Select

@@ -21,7 +21,7 @@ Partial Module Module1
         Dim kk As Integer
         Dim ys As Double
         Dim tz() As Single
-        Dim Triangular As Boolean
+        Dim UseIir As Boolean
         Dim w0 As String
         Dim xj As Integer
         Dim sj As Integer
@@ -54,7 +54,7 @@ Partial Module Module1
         If ToW < 0 Or ToW >= ALVAREL.Samples Then ToW = ALVAREL.Samples - 1
         Neighbors = 5
         Reps = 1
-        Triangular = False
+        UseIir = False
         ' Tokens 0 and 1 are not scanned for options.
         For Jr = 2 To bL
             w0 = LCase(b(Jr))
@@ -69,7 +69,7 @@ Partial Module Module1
                         Neighbors = 3
                     End If
                 Case "iir"
-                    Triangular = True
+                    UseIir = True
                 Case "repeat", "repeats"
                     Jr += 1
                     a = b(Jr)
@@ -86,7 +86,7 @@ Partial Module Module1
         ' tz is indexed by sample position.
         ReDim tz(ToW)
 
-        If Not Triangular Then
+        If Not UseIir Then
             ' Even widths are rounded up to odd so the window is centred; 4 becomes 5 with nn=2.
             If Neighbors Mod 2 = 0 Then
                 Neighbors += 1
@@ -485,9 +485,9 @@ Partial Module Module1
                 ' CInt(6.25)=6 (d1=min+0.12*range) and the high bin is CInt(43.75)=44
                 ' (d2=min+0.88*range).
                 Jr = CInt(maxBin * (100.0F - DerivativeTrigger) / 100.0F) : If Jr < 2 Then Jr = 2
-                Dim d1 As Double = minDiff + (CDbl(Jr) / 50.0#) * range
+                Dim d1 As Double = minDiff + (Jr / 50.0#) * range
                 Jr = CInt(50.0F - (50 - maxBin) * (100.0F - DerivativeTrigger) / 100.0F) : If Jr > 49 Then Jr = 49
-                Dim d2 As Double = minDiff + (CDbl(Jr) / 50.0#) * range
+                Dim d2 As Double = minDiff + (Jr / 50.0#) * range
                 For Jr = FromW To ToW - SpikeWidth
                     'find upper ramp
                     v = cp(Jr)

@@ -181,12 +181,12 @@ Partial Module Module1
         Dim value, zeroValue As Integer
         Dim b() As String
         Dim numberParams As Integer
-        Dim start_i As Boolean
+        Dim OptionsValid As Boolean
         Dim active As Integer
-        Dim dontGo As Boolean
-        Dim translen As Integer
-        Dim mintrans As Integer
-        Dim minstart As Integer
+        Dim KeepRun As Boolean
+        Dim MinStartValid As Integer
+        Dim MinDuration As Integer
+        Dim AllowedInterrupt As Integer
         Dim StartI As Integer
         Dim EndI As Integer
 
@@ -213,15 +213,15 @@ Partial Module Module1
         'Default parameters
         zeroValue = 0
         value = 1
-        translen = 60
+        MinStartValid = 60
         active = ALVAREL.Active
 
         ' The undo point is taken before parsing, so a rejected command still leaves one.
         MakeUndo()
 
         'Look for the existence of  parameters
-        start_i = True
-        ' Any unrecognised token rejects the whole command. mintrans and minstart default to zero,
+        OptionsValid = True
+        ' Any unrecognised token rejects the whole command. MinDuration and AllowedInterrupt default to zero,
         ' so by default every run is kept.
         For j = 1 To numberParams
             Select Case Trim(b(j))
@@ -237,21 +237,21 @@ Partial Module Module1
                 Case "min_duration", "minimum_duration"
                     j += 1
                     If b(j) = "=" Then j += 1
-                    mintrans = GetValue(b(j), 0)
+                    MinDuration = GetValue(b(j), 0)
                 Case "allowed_interrupt"
                     j += 1
                     If b(j) = "=" Then j += 1
-                    minstart = GetValue(b(j), 0)
+                    AllowedInterrupt = GetValue(b(j), 0)
                 Case "min_start_valid"
                     j += 1
                     If b(j) = "=" Then j += 1
-                    translen = GetValue(b(j), 0)              'transitions shorter than this are reported as too illegal
+                    MinStartValid = GetValue(b(j), 0)              'transitions shorter than this are reported as too illegal
                 Case Else
-                    start_i = False
+                    OptionsValid = False
             End Select
         Next
 
-        If start_i = False Then Return False
+        If OptionsValid = False Then Return False
 
         ' Scans the whole trace. The last sample is never tested or changed.
         i = -1
@@ -260,7 +260,7 @@ Partial Module Module1
             If i >= ALVAREL.Samples - 1 Then Exit Do
             If zData(active)(i) = value Then
                 j = i
-                dontGo = False
+                KeepRun = False
                 Do
                     Do
                         i += 1
@@ -268,16 +268,16 @@ Partial Module Module1
                     Loop Until (zData(active)(i) <> value)
 
                     If i >= ALVAREL.Samples - 1 Then
-                        dontGo = True : Exit Do
+                        KeepRun = True : Exit Do
                     End If
                     ' The length counts the first non-matching sample too: a run on samples 10-14
-                    ' ends with i = 15 and counts 6. Once set, dontGo stays set, and bridged gaps
+                    ' ends with i = 15 and counts 6. Once set, KeepRun stays set, and bridged gaps
                     ' count towards the length.
-                    If i - j + 1 >= mintrans Then
-                        dontGo = True
+                    If i - j + 1 >= MinDuration Then
+                        KeepRun = True
                     End If
-                    ' Runs shorter than translen are not extended across gaps.
-                    If i - j + 1 < translen Then Exit Do
+                    ' Runs shorter than MinStartValid are not extended across gaps.
+                    If i - j + 1 < MinStartValid Then Exit Do
                     m = i
                     Do
                         m += 1
@@ -285,11 +285,11 @@ Partial Module Module1
                     Loop Until zData(active)(m) = value
                     If m >= ALVAREL.Samples - 1 Then Exit Do
                     ' The gap length also counts both ends: non-matching samples 15-17 with the
-                    ' next match at m = 18 give 4. Gaps up to minstart are bridged.
-                    If m - i + 1 <= minstart Then i = m Else Exit Do
+                    ' next match at m = 18 give 4. Gaps up to AllowedInterrupt are bridged.
+                    If m - i + 1 <= AllowedInterrupt Then i = m Else Exit Do
                 Loop
                 ' The span j to i-1 includes any bridged gaps, so they are overwritten too.
-                If dontGo Then
+                If KeepRun Then
                     For k = j To i - 1
                         zData(active)(k) = value
                     Next

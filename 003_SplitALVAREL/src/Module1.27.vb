@@ -9,7 +9,7 @@ Partial Module Module1
         Dim i, FoundAt As Integer
 
         'BLANK OUT TABS AND LEFT AND RIGHT MARKER ARGUMENTS
-        a = Replace(a, Chr(9), " ") 'BLANK OUT TABS
+        a = Replace(a, vbTab, " ") 'BLANK OUT TABS
         a = Replace(a, " = ", " ") 'BLANK OUT EQUAL SIGN
         a = Replace(a, "  ", " ")
         Dim saflags() As String
@@ -25,7 +25,7 @@ Partial Module Module1
         Dim SB, SE As Single
         Dim tLeft, tRight As String
         Dim tStr As String
-        Dim LoopCount1 As Double
+        Dim MarkerSample As Double
 
         i1 = -1 : i2 = -1
         If InStr(LCase(a), " selected") > 0 And zCursor.Selected Then
@@ -115,16 +115,16 @@ Partial Module Module1
                     ' Each marker packs a label code times 1000000 plus its sample position. For
                     ' example, 66000250 gives position 250 and code 66, which reads as "b", as the
                     ' lower-cased command names it. Codes outside 0 to 128 read as "?".
-                    LoopCount1 = Markers(i) Mod 1000000
+                    MarkerSample = Markers(i) Mod 1000000
                     SB = Markers(i) \ 1000000
 
-                    If LoopCount1 >= i0 And LoopCount1 <= i3 Then
+                    If MarkerSample >= i0 And MarkerSample <= i3 Then
                         If SB >= 0 And SB <= 128 Then tStr = LCase(Chr(SB)) Else tStr = "?"
                         If tStr = tLeft Then Exit For
                     End If
                 Next i
                 ' On a miss the loop ends with tStr holding the last label examined, so comparing
-                ' it again tells found from not found. On a hit LoopCount1 still holds the match
+                ' it again tells found from not found. On a hit MarkerSample still holds the match
                 ' position. The first match in array order wins.
                 If tStr <> tLeft Then
                     MsgBox("Left Marker not found.")
@@ -133,13 +133,13 @@ Partial Module Module1
                     Macro.LastMarker = 0
                     Return False
                 Else
-                    LeftAdr = LoopCount1
+                    LeftAdr = MarkerSample
                     For i = 0 To UBound(Markers) 'LOOK FOR RIGHT MARKER
-                        LoopCount1 = Markers(i) Mod 1000000
+                        MarkerSample = Markers(i) Mod 1000000
                         SE = Markers(i) \ 1000000
                         ' The right marker must lie strictly after the left one and no later than
                         ' the end of the search range.
-                        If LoopCount1 >= LeftAdr + 1 And LoopCount1 <= i3 Then
+                        If MarkerSample >= LeftAdr + 1 And MarkerSample <= i3 Then
                             If SE >= 0 And SE <= 128 Then tStr = LCase(Chr(SE)) Else tStr = "?"
                             If tStr = tRight Then Exit For
                         End If
@@ -150,7 +150,7 @@ Partial Module Module1
                         Return False
                     Else
 
-                        RightAdr = LoopCount1
+                        RightAdr = MarkerSample
                         If RightAdr > LeftAdr Then
                             zCursor.FromSample = LeftAdr
                             zCursor.ToSample = RightAdr
@@ -189,7 +189,7 @@ Partial Module Module1
         'ARE "MOST LEVEL".  I.E. THE 'MEAN VARIANCE' IS MINIMIZED.
 
         Dim i, j As Integer, d As Single
-        Dim fSB, fMaxValue As Double
+        Dim fSB, SumSqDev As Double
         Dim mean1 As Double
         Dim IAt As Integer
 
@@ -200,7 +200,7 @@ Partial Module Module1
         ' Samples + 1, so the last window ends at EndAt. If the range is too short the loop is
         ' skipped and StartAt is returned.
         For i = StartAt To EndAt - Samples + 1
-            mean1 = 0.0# : fMaxValue = 0.0#
+            mean1 = 0.0# : SumSqDev = 0.0#
             For j = i To i + Samples - 1
                 d = zData(Channel)(j)
                 mean1 = mean1 + d
@@ -211,10 +211,10 @@ Partial Module Module1
                 ' This is the sum of squared deviations, not divided by the count. Every window
                 ' has the same count, so the ranking is unchanged. The strict comparison keeps the
                 ' earliest window on ties.
-                fMaxValue = fMaxValue + (d - mean1) ^ 2
+                SumSqDev = SumSqDev + (d - mean1) ^ 2
             Next j
-            If fMaxValue < fSB Then
-                fSB = fMaxValue
+            If SumSqDev < fSB Then
+                fSB = SumSqDev
                 IAt = i
             End If
         Next i
@@ -495,7 +495,7 @@ Partial Module Module1
                         Dim k As Integer = frmSplitALVAREL.DGV1.ColumnCount
                         For j = 0 To k
                             If frmSplitALVAREL.DGV1.Columns(j).Name Is Nothing Then Exit For
-                            stmp = LCase(Trim(frmSplitALVAREL.DGV1.Columns(j).Name.ToString))
+                            stmp = LCase(Trim(frmSplitALVAREL.DGV1.Columns(j).Name))
                             If stmp = "" Then Exit For
                             If LCase(stmp) = LCase(Col1) Then
                                 frmSplitALVAREL.DGV1.Columns(j).Name = SubExpr
