@@ -476,16 +476,15 @@ Partial Public Module Module1
         Dim RealColumn As String = Trim(Microsoft.VisualBasic.Left(AssignExpress, Pos - 1))
         AssignExpress = Trim(Mid(AssignExpress, Pos + 1, Len(AssignExpress)))
         'Test for new column
-        Dim newColumn As Boolean = False
+        Dim columnExists As Boolean = False
         ' Column names are matched case-insensitively. The scan stops at the first unnamed column,
-        ' which becomes the target when no name matches. newColumn is True when an existing column
-        ' matched.
+        ' which becomes the target when no name matches.
         For tcolumn = 0 To FrmSplitALVAREL.DGV1.ColumnCount - 1
             If FrmSplitALVAREL.DGV1.Columns(tcolumn).Name Is Nothing Then Exit For
             tstring = LCase(Trim(FrmSplitALVAREL.DGV1.Columns(tcolumn).Name.ToString))
             If tstring = "" Then Exit For
             If LCase(RealColumn) = tstring Then
-                newColumn = True
+                columnExists = True
                 Exit For
             End If
         Next
@@ -500,7 +499,7 @@ Partial Public Module Module1
         For tRow = RowStart To LastFullRow
             SpreadSheet.MeLocal(tRow) = Missing
         Next
-        If Not newColumn Then
+        If Not columnExists Then
             Spread_SetTitle(xcolumn, RealColumn)
         Else
             For tRow = RowStart To LastFullRow
@@ -554,12 +553,12 @@ Partial Public Module Module1
             RealColumn = Trim(Microsoft.VisualBasic.Left(AssignExpress, Pos - 1))
             AssignExpress = Trim(Mid(AssignExpress, Pos + 1, Len(AssignExpress)))
             'Test for new column
-            newColumn = False
+            columnExists = False
             For tcolumn = 0 To FrmSplitALVAREL.DGV1.ColumnCount - 1
                 tstring = LCase(Spread_GetTitle(tcolumn))
                 If tstring = "" Then Exit For
                 If LCase(RealColumn) = tstring Then
-                    newColumn = True
+                    columnExists = True
                     Exit For
                 End If
             Next
@@ -573,7 +572,7 @@ Partial Public Module Module1
             For tRow = RowStart To LastFullRow
                 SpreadSheet.MeLocal(tRow) = Missing
             Next
-            If Not newColumn Then
+            If Not columnExists Then
                 Spread_SetTitle(xcolumn, RealColumn)
             Else
                 For tRow = RowStart To LastFullRow

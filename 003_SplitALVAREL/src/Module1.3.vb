@@ -153,25 +153,25 @@ Partial Public Module Module1
 
     Public Function Do_Correct_WVP_Gain(ByVal WVPChan As String, ByVal CritGain As Single, Optional ByVal NewGain As Single = 1) As Boolean
         ' corrects WVPChan gain values (2nd cal. parameter) for the given probe to the new value (or =1)
-        Dim ZeroChan As Integer
+        Dim GainChan As Integer
         Dim ip As Integer
-        Dim Coeff As Single, ZeroCoeff As Single
+        Dim Coeff As Single, StoredGain As Single
 
         'How to get zero from Remarks: WP: 1776  [-40]  [5.3]  [0201]=WP1.1 ...
-        ZeroChan = GetChannelNumber(WVPChan)
-        If ZeroChan < 0 Then Return (False)
+        GainChan = GetChannelNumber(WVPChan)
+        If GainChan < 0 Then Return (False)
 
         ' Searching in reverse makes the last entry for this channel in Remarks the one used.
-        ZeroCoeff = GetCalParameterValue(WVPChan, 2, True)
+        StoredGain = GetCalParameterValue(WVPChan, 2, True)
         ' When the entry is missing, the data is left untouched.
-        If ZeroCoeff = Missing Then Return (False)
+        If StoredGain = Missing Then Return (False)
 
         ' With a stored gain of 5.3 and NewGain 1, Coeff is about 0.1887 and a sample of 53
         ' becomes 10. Remarks is not changed, so a second call scales the data again.
-        Coeff = NewGain / ZeroCoeff
+        Coeff = NewGain / StoredGain
 
         For ip = 0 To ALVAREL.Samples - 1
-            zData(ZeroChan)(ip) = zData(ZeroChan)(ip) * Coeff
+            zData(GainChan)(ip) = zData(GainChan)(ip) * Coeff
         Next
         Return (True)
 

@@ -84,24 +84,22 @@ Partial Public Module Module1
         Dim ArgumentCount As Integer
         Dim xchan As Integer = -1
         Dim i As Integer
-        Dim sumx, sumy, sumxy As Double
+        Dim sumxsq, sumysq, sumxy As Double
         Dim x, y As Double
         Dim f As Single
         Dim startzero As Boolean
         Dim slope, intercept As Single
         Dim r2 As Single
-        Dim sumxsq As Double
-        Dim sumysq As Double
         Dim s2 As Double
         Dim ssqfit As Double
-        Dim varfit As Double
+        Dim seSlope As Double
         Dim vard As Double
         Dim F2 As Double
         Dim prob As Double
         Dim DeltaX As Double
 
         Dim degfree As Integer
-        Dim varslope As Double
+        Dim seEstimate As Double
         Dim FromSample As Integer
         Dim ToSample As Integer
         Dim Inactive As Integer
@@ -227,8 +225,8 @@ Partial Public Module Module1
         End If
         'calculate our slope and intercept
 
-        sumx = 0
-        sumy = 0
+        sumxsq = 0
+        sumysq = 0
         sumxy = 0
 
         'One pass through to find the averages of the x, y values (to enable centering)
@@ -276,15 +274,15 @@ Partial Public Module Module1
 
             sumxy += x * y
             'this is just s[x**2* n]
-            sumx += (x * x)
+            sumxsq += (x * x)
             'this is just s[y**2 * n]
-            sumy += y * y
+            sumysq += y * y
         Next Sample
 
         'calculate slope and intercept
-        If sumx > 1.0E-35 Then
-            slope = sumxy / sumx                   'this is just s[x*y] / s[x**2]
-            ssqfit = sumxy ^ 2 / sumx              'this is just (s[x*y]**2)/(s[x**2*n])
+        If sumxsq > 1.0E-35 Then
+            slope = sumxy / sumxsq                   'this is just s[x*y] / s[x**2]
+            ssqfit = sumxy ^ 2 / sumxsq              'this is just (s[x*y]**2)/(s[x**2*n])
         Else
             slope = 0
             ssqfit = 0
@@ -297,7 +295,7 @@ Partial Public Module Module1
         intercept = CSng(ymean - slope * xmean)                    'calculate the real intercept, compensating for the centering
 
         'now r2
-        vard = sumy - ssqfit
+        vard = sumysq - ssqfit
         degfree = ToSample - FromSample + 1 - 2
         s2 = vard / degfree
         ' Rounding can leave vard slightly below zero, so s2 is clamped at zero.
@@ -312,11 +310,11 @@ Partial Public Module Module1
         End If
 
         'this is getting complicated, lol
-        varslope = Sqrt(s2)
+        seEstimate = Sqrt(s2)
         ' A flat y gives a total of zero, which is reported as r2 = 1. The result is then held
         ' within 0 to 1.
-        If sumy > 1.0E-30 Then
-            r2 = CSng(ssqfit / sumy)              'this is just (slope**2 * s[x**2 * n]) / (s[y**2 * n])
+        If sumysq > 1.0E-30 Then
+            r2 = CSng(ssqfit / sumysq)              'this is just (slope**2 * s[x**2 * n]) / (s[y**2 * n])
         Else
             r2 = 1
         End If
@@ -327,22 +325,22 @@ Partial Public Module Module1
             r2 = 0
         End If
 
-        If sumx > 1.0E-35 Then
-            varfit = Sqrt(s2 / sumx)                  'this should be [ ((s[y**2 * n])-(slope**2)*(s[x**2*n])) / ((s[x**2 * n]) * (sample points - 2)) ]**(1/2)
+        If sumxsq > 1.0E-35 Then
+            seSlope = Sqrt(s2 / sumxsq)                  'this should be [ ((s[y**2 * n])-(slope**2)*(s[x**2*n])) / ((s[x**2 * n]) * (sample points - 2)) ]**(1/2)
         Else
-            varfit = 0
+            seSlope = 0
         End If
 
         ' The F test uses 1 degree of freedom for the fit and n - 2 for the residuals.
-        prob = fprob(F2, 1, ToSample - FromSample + 1 - 2)
+        prob = fprob(F2, 1, degfree)
 
         RegParams.Slope = slope         ' used to pass back for output strings, etc.
         RegParams.Intercept = intercept
         StatsStuff(0).NumValue = slope
         StatsStuff(1).NumValue = intercept
         StatsStuff(2).NumValue = ToSample - FromSample + 1
-        StatsStuff(3).NumValue = CSng(varfit)
-        StatsStuff(4).NumValue = CSng(varslope)
+        StatsStuff(3).NumValue = CSng(seSlope)
+        StatsStuff(4).NumValue = CSng(seEstimate)
         StatsStuff(5).NumValue = r2
         StatsStuff(6).NumValue = CSng(F2)
         StatsStuff(7).NumValue = CSng(prob)
@@ -355,13 +353,12 @@ Partial Public Module Module1
             ' The unit is recovered from the multiplier. 1000 is above 2 and gives millisec.
             ' 1/3600 is about 0.000278, below 1/3500, and gives hours. 1/60 is about 0.0167, below
             ' 1/50, and gives minutes. Anything else gives seconds.
-            Dim y1 As Single = f
 
-            If y1 > 2 Then
+            If f > 2 Then
                 xunit = "millisec"
-            ElseIf y1 < CSng(1 / 3500) Then
+            ElseIf f < CSng(1 / 3500) Then
                 xunit = "hours"
-            ElseIf y1 < CSng(1 / 50) Then
+            ElseIf f < CSng(1 / 50) Then
                 xunit = "minutes"
             Else
                 xunit = "seconds"
@@ -675,12 +672,12 @@ label11:
             fx = dArea(j + 1)
             ' This is the trapezoid rule, x*(y1 + fx)/2. Values 1 and 3 with a step of 0.5 add
             ' 1.0. area(j) keeps the running total up to sample j.
-            fy = CSng(fy + (y1 * x) + ((fx - y1) * x / 2))
+            fy = fy + (y1 * x) + ((fx - y1) * x / 2)
             area(j) = fy
         Next
         IntParams.Area = fy
 
-        StatsStuff(0).NumValue = CSng(fy)
+        StatsStuff(0).NumValue = fy
         StatsStuff(1).NumValue = ToCursorSample - FromCursorSample + 1
         StatsStuff(2).NumValue = baseline
         StatsStuff(3).StringValue = BaseType
@@ -690,13 +687,12 @@ label11:
         If UnitSample > 0 Then
             s = Trim(Str(UnitSample))
         Else
-            Dim y2 As Single = f
 
-            If y2 > 2 Then
+            If f > 2 Then
                 s = "millisec"
-            ElseIf y2 < CSng(1 / 3500) Then
+            ElseIf f < CSng(1 / 3500) Then
                 s = "hours"
-            ElseIf y2 < CSng(1 / 50) Then
+            ElseIf f < CSng(1 / 50) Then
                 s = "minutes"
             Else
                 s = "seconds"
@@ -850,18 +846,18 @@ label11:
         'print something to the screen in the macro session
         'this should be a modeless dialog maybe
 
-        Dim InteractMode As Boolean
+        Dim SpeakMode As Boolean
         Dim s As String
         Dim i As Integer
 
         InputCopy = InputCopy.Trim()
 
         'determine LCase(action) for "red" coloring or interactive mode
-        InteractMode = False
+        SpeakMode = False
         ' The keyword must start the text. "speak" or "announce" routes the text to SayIt instead
         ' of a dialog.
-        If InStr(LCase(InputCopy), "speak") = 1 Then InteractMode = True
-        If InStr(LCase(InputCopy), "announce") = 1 Then InteractMode = True
+        If InStr(LCase(InputCopy), "speak") = 1 Then SpeakMode = True
+        If InStr(LCase(InputCopy), "announce") = 1 Then SpeakMode = True
 
         ' During log playback or batching nothing is shown and the macro goes on.
         If Not Macro.LogPlayBack And Not Macro.Batching Then
@@ -903,7 +899,7 @@ label11:
             'input prompt parameters
             s = ScanForParameter(s)
 
-            If InteractMode Then
+            If SpeakMode Then
                 SayIt(s)
             Else
                 i = MsgBox(s, vbOKCancel, "Macro prompt")

@@ -17,7 +17,7 @@ Partial Public Module Module1
 
             Dim i As Integer
             Dim x As Single
-            Dim xstr As Single
+            Dim last_value As Single
 
             Dim counter As String
             Dim ch As Integer
@@ -27,9 +27,8 @@ Partial Public Module Module1
             Dim mc As Integer
 
             Dim mask_channel_string As String
-            Dim mc_string As String
+            Dim mask_operator As String
 
-            Dim d As Single
             Dim mask_value As Single
 
             Dim mask As Boolean
@@ -55,7 +54,7 @@ Partial Public Module Module1
             If _to < 0 Or _to >= ALVAREL.Samples Then _to = ALVAREL.Samples - 1
 
             mask_channel_string = ""
-            mc_string = ""
+            mask_operator = ""
             mask_value = Missing
             counter = ""
 
@@ -66,7 +65,7 @@ Partial Public Module Module1
 
                     Case "mask_if", "mask_channel"
                         i = i + 1 : mask_channel_string = ss(i)
-                        i = i + 1 : mc_string = ss(i)
+                        i = i + 1 : mask_operator = ss(i)
                         i = i + 1 : mask_value = GetValue(ss(i), 0)
                 End Select
             Next i
@@ -76,7 +75,7 @@ Partial Public Module Module1
 
             If ch < 0 Or mc < 0 Then
                 ALVAREL.ErrorString = "Counter Or mask channel Not found" : Return False
-            ElseIf mc_string = "" Or mask_value = Missing Then
+            ElseIf mask_operator = "" Or mask_value = Missing Then
                 ALVAREL.ErrorString = "Mask information Not found" : Return False
             End If
 
@@ -96,7 +95,7 @@ Partial Public Module Module1
                 i = i + 1 : If i > ALVAREL.Samples - 1 Then Exit Do
                 x = zData(ch)(i)
                 mask = False
-                Select Case mc_string
+                Select Case mask_operator
                     Case "=", "=="
                         ' Equality allows a 0.000001 tolerance because the data are Single values.
                         mask = Math.Abs(zData(mc)(i) - mask_value) < 0.000001
@@ -115,7 +114,7 @@ Partial Public Module Module1
                     ' T is the total counter increase that happened inside masked runs, so an
                     ' unmasked sample reads its raw count minus everything gained while masked.
                     xmask(i) = x - T
-                    xstr = xmask(i)
+                    last_value = xmask(i)
                 Else
                     Do
                         ' bsample ends as the last masked sample, and i as the first unmasked one;
@@ -124,7 +123,7 @@ Partial Public Module Module1
                         bsample = i
                         i = i + 1 : If i > ALVAREL.Samples - 1 Then Exit Do
                         mask = False
-                        Select Case mc_string
+                        Select Case mask_operator
                             Case "=", "=="
                                 mask = Math.Abs(zData(mc)(i) - mask_value) < 0.000001
                             Case ">"
@@ -146,12 +145,11 @@ Partial Public Module Module1
                         ' Example: the counter reads 10 at the start of a masked run and 14 at the
                         ' first unmasked sample after it, so T grows by 4 and later samples read 4
                         ' lower.
-                        d = zData(ch)(i) - x
-                        T = T + d
+                        T = T + (zData(ch)(i) - x)
                         bsample = 0 'the loop fills every later sample, so no tail is left
                     Else
                         ' The mask held up to the last sample, so the rest is filled after the
-                        ' loop from xstr.
+                        ' loop from last_value.
                         Exit Do
                     End If
 
@@ -161,7 +159,7 @@ Partial Public Module Module1
             'si fanno i restanti
             If bsample > 0 And bsample < ALVAREL.Samples - 1 Then
                 For n2 = bsample To ALVAREL.Samples - 1
-                    xmask(n2) = xstr
+                    xmask(n2) = last_value
                 Next
             End If
 
@@ -357,7 +355,7 @@ Partial Public Module Module1
                     Next i
                     ' When the deleted range ends within 10 samples of the end, the end date and
                     ' its fields are moved back by SInt seconds per deleted sample.
-                    If ALVAREL.Samples - _to <= 10 Then Dim dx As Date = ALVAREL.EndDate : Dim dy As Double = ALVAREL.SInt * (_to - _from) : Dim dh As Date = DateAdd("s", -dy, dx) : ALVAREL.EndDate = dh : dx = ALVAREL.EndDate : ALVAREL.Second = ALVAREL.EndDate.Second : ALVAREL.Minute = ALVAREL.EndDate.Minute : ALVAREL.Hour = ALVAREL.EndDate.Hour : ALVAREL.Day = ALVAREL.EndDate.Day : ALVAREL.Month = ALVAREL.EndDate.Month : ALVAREL.Year = ALVAREL.EndDate.Year
+                    If ALVAREL.Samples - _to <= 10 Then Dim dx As Date = ALVAREL.EndDate : Dim dy As Double = ALVAREL.SInt * (_to - _from) : ALVAREL.EndDate = DateAdd("s", -dy, dx) : ALVAREL.Second = ALVAREL.EndDate.Second : ALVAREL.Minute = ALVAREL.EndDate.Minute : ALVAREL.Hour = ALVAREL.EndDate.Hour : ALVAREL.Day = ALVAREL.EndDate.Day : ALVAREL.Month = ALVAREL.EndDate.Month : ALVAREL.Year = ALVAREL.EndDate.Year
                     ALVAREL.Samples -= di
                     ' zData keeps Channels + 1 rows, index Channels included, and every row is cut
                     ' to the new sample count.

@@ -42,7 +42,7 @@ Partial Module Module1
         Dim mySuffix As String = ""
         Dim myPrefix As String = ""
         Dim myExtension As String = ""
-        Dim myAscii As Boolean = False
+        Dim myExtToRoot As Boolean = False
         Dim myFileName As String = ""
 
         Dim myDelimiter As String = ALVAREL.Delimiter
@@ -55,7 +55,7 @@ Partial Module Module1
         zFrom = 0
         Dim myPath As String = ALVAREL.PathName
         Dim SkipEvery As Integer = 1
-        Dim myStripExtension As Boolean = False
+        Dim myStripSuffix As Boolean = False
         Dim myRevertToInputFilename As Boolean = False
         Dim myInputFileName As String = ALVAREL.FileName
         Dim myInputPathName As String = ALVAREL.PathName
@@ -73,7 +73,7 @@ Partial Module Module1
                 Case "revert", "revert_name"
                     myRevertToInputFilename = True
                 Case "strip_suffix"
-                    myStripExtension = True
+                    myStripSuffix = True
                 Case "filename", "name"
                     myFileName = BI(Counter + 1)
                     Counter = Counter + 1
@@ -97,7 +97,7 @@ Partial Module Module1
                 Case "average", "avg"
                     myAverage = True
                 Case "ext_to_root", "extension_to_root"
-                    myAscii = True
+                    myExtToRoot = True
                 Case "path"
                     myPath = BI(Counter + 1)
                     Counter = Counter + 1
@@ -123,7 +123,7 @@ Partial Module Module1
 
         ' The name is cut at its first dot and the rest, capped at 10 characters, is joined with
         ' an underscore. "data.csv" becomes "data_csv".
-        If (myAscii) Then
+        If (myExtToRoot) Then
             If InStrRev(myFileName, ".") > 1 Then
                 a = Left(myFileName, InStr(myFileName, ".") - 1)
                 If InStr(myFileName, ".") < Len(myFileName) Then
@@ -150,7 +150,7 @@ Partial Module Module1
 
         If (mySuffix <> "") Then
 
-            If (myStripExtension) Then
+            If (myStripSuffix) Then
 
                 ' This cuts from the last underscore and keeps a short extension. "run_03.csv"
                 ' becomes "run.csv".

@@ -35,20 +35,19 @@ Partial Module Module1
         Dim VV2 As Single
         Dim VV3 As Single
         Dim VVV As Boolean
-        Dim CA, CC1A, SNy1, CU As Double
+        Dim Pt0, Pt1, Pt2, Pt3 As Double
         Dim CB As Integer
 
         Dim p1 As Double
         Dim pp1 As Integer
         Dim c1 As Integer
-        Dim ch As Integer
         Dim q As Integer
-        Dim s As Integer
+        Dim c2 As Integer
 
         Dim Not_Understood As Boolean
         Dim MarkerX1 As Integer
         Dim MarkerX2 As Integer
-        Dim MarkerA As Integer
+        Dim WindowLen As Integer
         Dim CL1 As Integer
         Dim CL2 As Integer
         Dim CL3 As Integer
@@ -107,8 +106,7 @@ Partial Module Module1
 
         ' Starts at 1 to skip the command name. Inside the loop, i is advanced to consume each
         ' keyword's values.
-        ch = MaxT
-        For i = 1 To ch
+        For i = 1 To MaxT
             Select Case LCase(vA(i))
                 Case "channel_1"
                     i = i + 1
@@ -117,7 +115,7 @@ Partial Module Module1
                 Case "channel_2"
                     i = i + 1
                     V2 = vA(i)
-                    s = GetChannelNumber(vA(i))
+                    c2 = GetChannelNumber(vA(i))
                 Case "destination_channel"
                     i = i + 1
                     VC = vA(i)
@@ -152,7 +150,7 @@ Partial Module Module1
         Next i
 
         ' Channel keywords that are absent leave 0, so this rejects only negative channel numbers.
-        If c1 < 0 Or s < 0 Then Not_Understood = True
+        If c1 < 0 Or c2 < 0 Then Not_Understood = True
 
         ' Needs a marker pair, a value channel with a threshold, or an anchor marker.
         If (SyncMarker1 < 0 Or SyncMarker2 < 0) And (CB < 0 Or VV = Missing) And SyncMarkerA < 1 Then Not_Understood = True 'Need at least on of these
@@ -180,7 +178,7 @@ Partial Module Module1
 
         MarkerX1 = 0
         MarkerX2 = 0
-        MarkerA = 0
+        WindowLen = 0
         pp1 = 0
         a = ""
         ' Each pass looks for the next section starting after the end of the previous one. The
@@ -252,31 +250,31 @@ Partial Module Module1
             ' Window length is a percentage of the section length, converted to Integer. For
             ' example, a 200-sample section at 10 gives 20. Sections whose window comes out below
             ' 2 are skipped and not counted.
-            MarkerA = (MarkerX2 - MarkerX1) * (V / 100)
-            If MarkerA < 1 Then MarkerA = 1
+            WindowLen = (MarkerX2 - MarkerX1) * (V / 100)
+            If WindowLen < 1 Then WindowLen = 1
 
-            If MarkerA >= 2 Then
+            If WindowLen >= 2 Then
 
                 ' Any other selection keeps CL2 and CL3 from the previous section, which are zero
                 ' on the first pass.
                 Select Case LCase(sS1)
                     Case "most_level", "level"
-                        CL2 = FindLevelSection(MarkerX1, MarkerX2 - 1, MarkerA, CL1)
-                        CL3 = CL2 + MarkerA - 1
+                        CL2 = FindLevelSection(MarkerX1, MarkerX2 - 1, WindowLen, CL1)
+                        CL3 = CL2 + WindowLen - 1
                         If CL3 > ALVAREL.Samples - 1 Then CL3 = ALVAREL.Samples - 1
                     Case "zenith", "highest"
-                        CL2 = FindZenithSection(MarkerX1, MarkerX2 - 1, MarkerA, CL1)
-                        CL3 = CL2 + MarkerA - 1
+                        CL2 = FindZenithSection(MarkerX1, MarkerX2 - 1, WindowLen, CL1)
+                        CL3 = CL2 + WindowLen - 1
                         If CL3 > ALVAREL.Samples - 1 Then CL3 = ALVAREL.Samples - 1
                     Case "nadir", "lowest"
-                        CL2 = FindNadirSection(MarkerX1, MarkerX2 - 1, MarkerA, CL1)
-                        CL3 = CL2 + MarkerA - 1
+                        CL2 = FindNadirSection(MarkerX1, MarkerX2 - 1, WindowLen, CL1)
+                        CL3 = CL2 + WindowLen - 1
                         If CL3 > ALVAREL.Samples - 1 Then CL3 = ALVAREL.Samples - 1
                     Case "middle"
                         ' Centres the window on the section. For example, X1=100, X2=300 and A=20
                         ' give 190..210, which is 21 samples.
-                        CL2 = MarkerX1 + (MarkerX2 - MarkerX1) / 2 - MarkerA / 2
-                        CL3 = MarkerX1 + (MarkerX2 - MarkerX1) / 2 + MarkerA / 2
+                        CL2 = MarkerX1 + (MarkerX2 - MarkerX1) / 2 - WindowLen / 2
+                        CL3 = MarkerX1 + (MarkerX2 - MarkerX1) / 2 + WindowLen / 2
                         If CL3 > ALVAREL.Samples - 1 Then CL3 = ALVAREL.Samples - 1
                 End Select
 
@@ -295,7 +293,7 @@ Partial Module Module1
                 '----------------------
                 VV3 = 0
                 For i = CL2 To CL3
-                    VV3 = VV3 + zData(s)(i)
+                    VV3 = VV3 + zData(c2)(i)
                 Next i
 
                 ZZD(1)(pp1) = VV3 / (CL3 - CL2 + 1)
@@ -320,18 +318,18 @@ Partial Module Module1
                 ReDim ZZX(ALVAREL.Samples)
                 '------------------------------------#
                 For j = 2 To pp1 - 2
-                    CA = ZZD(0)(j - 1)
-                    CC1A = ZZD(0)(j)
-                    SNy1 = ZZD(0)(j + 1)
-                    CU = ZZD(0)(j + 2)
+                    Pt0 = ZZD(0)(j - 1)
+                    Pt1 = ZZD(0)(j)
+                    Pt2 = ZZD(0)(j + 1)
+                    Pt3 = ZZD(0)(j + 2)
                     S1 = ZZY(j)
                     S2 = ZZY(j + 1)
                     p1 = 0
                     Do
                         VV = S1 + p1 * (S2 - S1)
-                        ' Catmull-Rom cubic between CC1A and SNy1, with CA and CU as the outer
+                        ' Catmull-Rom cubic between Pt1 and Pt2, with Pt0 and Pt3 as the outer
                         ' neighbours; p1 runs 0..1 across the segment.
-                        VV1 = 0.5 * (2 * CC1A + (-CA + SNy1) * p1 + (2 * CA - 5 * CC1A + 4 * SNy1 - CU) * p1 ^ 2 + (-CA + 3 * CC1A - 3 * SNy1 + CU) * p1 ^ 3)
+                        VV1 = 0.5 * (2 * Pt1 + (-Pt0 + Pt2) * p1 + (2 * Pt0 - 5 * Pt1 + 4 * Pt2 - Pt3) * p1 ^ 2 + (-Pt0 + 3 * Pt1 - 3 * Pt2 + Pt3) * p1 ^ 3)
                         If VV <= ALVAREL.Samples - 1 Then
                             ZZZ(0)(VV) = VV1
                         End If
@@ -341,7 +339,7 @@ Partial Module Module1
                 p1 = 1
                 Do
                     VV = S1 + p1 * (S2 - S1)
-                    VV1 = 0.5 * (2 * CC1A + (-CA + SNy1) * p1 + (2 * CA - 5 * CC1A + 4 * SNy1 - CU) * p1 ^ 2 + (-CA + 3 * CC1A - 3 * SNy1 + CU) * p1 ^ 3)
+                    VV1 = 0.5 * (2 * Pt1 + (-Pt0 + Pt2) * p1 + (2 * Pt0 - 5 * Pt1 + 4 * Pt2 - Pt3) * p1 ^ 2 + (-Pt0 + 3 * Pt1 - 3 * Pt2 + Pt3) * p1 ^ 3)
                     If VV <= ALVAREL.Samples - 1 Then
                         ZZZ(0)(VV) = VV1
                     End If
@@ -372,16 +370,16 @@ Partial Module Module1
                 Next j
 
                 For j = 2 To pp1 - 2
-                    CA = ZZD(1)(j - 1)
-                    CC1A = ZZD(1)(j)
-                    SNy1 = ZZD(1)(j + 1)
-                    CU = ZZD(1)(j + 2)
+                    Pt0 = ZZD(1)(j - 1)
+                    Pt1 = ZZD(1)(j)
+                    Pt2 = ZZD(1)(j + 1)
+                    Pt3 = ZZD(1)(j + 2)
                     S1 = ZZY(j)
                     S2 = ZZY(j + 1)
                     p1 = 0
                     Do
                         VV = S1 + p1 * (S2 - S1)
-                        VV1 = 0.5 * (2 * CC1A + (-CA + SNy1) * p1 + (2 * CA - 5 * CC1A + 4 * SNy1 - CU) * p1 ^ 2 + (-CA + 3 * CC1A - 3 * SNy1 + CU) * p1 ^ 3)
+                        VV1 = 0.5 * (2 * Pt1 + (-Pt0 + Pt2) * p1 + (2 * Pt0 - 5 * Pt1 + 4 * Pt2 - Pt3) * p1 ^ 2 + (-Pt0 + 3 * Pt1 - 3 * Pt2 + Pt3) * p1 ^ 3)
                         If VV <= ALVAREL.Samples - 1 Then
                             ZZZ(1)(VV) = VV1
                         End If
@@ -391,7 +389,7 @@ Partial Module Module1
                 p1 = 1
                 Do
                     VV = S1 + p1 * (S2 - S1)
-                    VV1 = 0.5 * (2 * CC1A + (-CA + SNy1) * p1 + (2 * CA - 5 * CC1A + 4 * SNy1 - CU) * p1 ^ 2 + (-CA + 3 * CC1A - 3 * SNy1 + CU) * p1 ^ 3)
+                    VV1 = 0.5 * (2 * Pt1 + (-Pt0 + Pt2) * p1 + (2 * Pt0 - 5 * Pt1 + 4 * Pt2 - Pt3) * p1 ^ 2 + (-Pt0 + 3 * Pt1 - 3 * Pt2 + Pt3) * p1 ^ 3)
                     If VV <= ALVAREL.Samples - 1 Then
                         ZZZ(1)(VV) = VV1
                     End If
@@ -540,7 +538,7 @@ Partial Module Module1
             zData(c1)(j) = zData(c1)(j) * (ZZZA(j) / ZZZ(0)(j))
         Next j
         For j = 0 To ALVAREL.Samples - 1
-            zData(s)(j) = zData(s)(j) * (ZZZA(j) / ZZZ(1)(j))
+            zData(c2)(j) = zData(c2)(j) * (ZZZA(j) / ZZZ(1)(j))
         Next j
 
         Return True

@@ -169,7 +169,7 @@ Partial Public Module Module1
 
         Dim from As Integer
         Dim tos As Integer
-        Dim LONGMARK As Boolean = False
+        Dim CaseSensitive As Boolean = False
 
         If Not zCursor.Selected Then
             from = 0
@@ -180,7 +180,7 @@ Partial Public Module Module1
         End If
 
         Dim t As String = "ble"
-        LONGMARK = False
+        CaseSensitive = False
         Dim L$
         MarkerNumber = 0
         Shift = False
@@ -201,7 +201,7 @@ Partial Public Module Module1
                     tos = zCursor.ToSample
 
                 Case "case_sensitive"
-                    LONGMARK = True
+                    CaseSensitive = True
 
             End Select
         Next
@@ -242,14 +242,14 @@ Partial Public Module Module1
             ' Each marker packs a character code and a sample index as code * 1000000 + sample, so
             ' 65000123 is "A" at sample 123.
             ThisMarker = Markers(i) \ 1000000
-            If Not LONGMARK Then
+            If Not CaseSensitive Then
                 L$ = LCase(Chr(ThisMarker))
             Else
                 L$ = Chr(ThisMarker)
             End If
             marker = Markers(i) Mod 1000000
 
-            If Not LONGMARK Then
+            If Not CaseSensitive Then
                 If L$ = LCase(t) And marker >= from And marker <= tos Then
                     Found = 1
                     Exit For
@@ -326,11 +326,11 @@ Partial Public Module Module1
         Dim wins As Single
         Dim noe As Boolean = False
         Dim tm2() As Integer
-        Dim maxmass As Single
+        Dim verifyValue As Single
         Dim fr2 As Single
         Dim LastChannel As Integer
         Dim min As Single = 15
-        Dim lag As Single = 60
+        Dim winSecs As Single = 60
         Dim max As Single = 60
         Dim tol As Single = 1
 
@@ -360,7 +360,7 @@ Partial Public Module Module1
                     noe = True
                 Case "window_secs", "win_secs"
                     i = i + 1
-                    lag = GetValue(xx(i), 0)
+                    winSecs = GetValue(xx(i), 0)
                 Case "mode_tolerance", "mode_tol"
                     i = i + 1
                     tol = GetValue(xx(i), 0)
@@ -376,7 +376,7 @@ Partial Public Module Module1
                     If i < n Then
                         If GetValue(xx(i + 1), 0) > 0 Then
                             i = i + 1
-                            maxmass = GetValue(xx(i), 0)
+                            verifyValue = GetValue(xx(i), 0)
                         End If
                     End If
 
@@ -390,7 +390,7 @@ Partial Public Module Module1
         If Ch = ALVAREL.Active Then MakeUndo()
         ' Window length is given in seconds and converted to samples; at 60 s and SInt 1, win is
         ' 60 and mintol is 6.
-        win = lag / ALVAREL.SInt
+        win = winSecs / ALVAREL.SInt
         mintol = win / 10
         If mintol < 3 Then mintol = 3
         ReDim tm(ALVAREL.Samples)
@@ -458,7 +458,7 @@ Partial Public Module Module1
 
         ' With verify and a positive value, a result that is zero everywhere is replaced by that
         ' constant.
-        If maxmass > 0 Then
+        If verifyValue > 0 Then
             'flat trace, set to slope value
             tot = 0
             For i = 0 To ALVAREL.Samples - 1
@@ -466,7 +466,7 @@ Partial Public Module Module1
             Next
             If tot = 0 Then
                 For i = 0 To ALVAREL.Samples - 1
-                    tm(i) = maxmass
+                    tm(i) = verifyValue
                 Next
             End If
         End If
@@ -548,8 +548,8 @@ Partial Public Module Module1
         SpreadSheet.Col = -1
         SpreadSheet.Row = 0
 
-        SpreadSheet.IsModified = 0
-        SpreadSheet.IsSaved = -1
+        SpreadSheet.IsModified = False
+        SpreadSheet.IsSaved = True
         Return True
     End Function
 

@@ -30,8 +30,8 @@ Partial Public Module Module1
         Dim CurCol As Integer
         Dim CurEvent As Integer
         Dim MovDirN As Integer
-        Dim MovDirY As Integer
-        Dim MovDir As String
+        Dim PosDivisor As Integer
+        Dim ColSep As String
         Dim tmpDub As Double
         Dim Variance As Single
         Dim tmpSng As Single
@@ -80,8 +80,6 @@ Partial Public Module Module1
         Dim vDF As Integer
         Dim MinSlongeSec As Single
         Dim MaxSlongeSec As Single
-        Dim MinLimit As Single
-        Dim MinMicks As Single
         Dim MinFood As Single
         Dim MinWater As Single
         Dim MinMass As Single
@@ -93,19 +91,19 @@ Partial Public Module Module1
         Dim RQ As Boolean
         Dim SlngeA As Single
         Dim XY As Single
-        Dim LoY As Single
+        Dim MinVal As Single
         Dim HiY As Single
-        Dim MeanA As Single
+        Dim SampleVal As Single
         Dim SD_A As Double
         Dim N_A As Integer
         Dim MeanB As Single
-        Dim SD_B As Double
+        Dim SumSq As Double
         Dim N_B As Integer
-        Dim NewVal As Single
+        Dim MaxVal As Single
         Dim tCrit As Single
         Dim DF_A As Integer
         Dim tProb_A As Single
-        Dim NadirT As Single
+        Dim StatValue As Single
         Dim SldA As Single
         Dim SldB As Single
         Dim VarAvA As Double
@@ -165,8 +163,7 @@ Partial Public Module Module1
         Dim CODE_DWATRB As Integer = 12
         Dim CODE_TWATRB As Integer = 13
 
-        ' MovDir is the output column separator.
-        MovDir = vbTab
+        ColSep = vbTab
 
         ' Turns "key = value" and tabs into single spaces, so Split yields key and value as
         ' separate tokens.
@@ -187,8 +184,8 @@ Partial Public Module Module1
 
         Dim NumCodes As Boolean = False
 
-        MinLimit = 1.0
-        MinMicks = 60.0
+        MinSlongeSec = 1.0
+        MaxSlongeSec = 60.0
         MicksPerCage = 11.43
         MinWater = 0.02
         MinFood = 0.05
@@ -239,15 +236,14 @@ Partial Public Module Module1
                 Case "wheel", "with_wheel"
                     ShowLights = True
 
-                ' min_slnge_sec sets MinLimit and max_slnge_sec sets MinMicks. These two values
-                ' bound resting length in samples.
+                ' MinSlongeSec and MaxSlongeSec bound resting length in samples.
                 Case "min_slnge_sec"
                     Ctr = Ctr + 1
-                    MinLimit = GetValue(Argv(Ctr), 0)
+                    MinSlongeSec = GetValue(Argv(Ctr), 0)
 
                 Case "max_slnge_sec"
                     Ctr = Ctr + 1
-                    MinMicks = GetValue(Argv(Ctr), 0)
+                    MaxSlongeSec = GetValue(Argv(Ctr), 0)
 
                 Case "wheel_cm"
                     Ctr = Ctr + 1
@@ -337,15 +333,15 @@ Partial Public Module Module1
         tmpStr = ""
         If IncludeHeader = True Then
 
-            tmpStr = "Animal" + MovDir + "Sample" + MovDir + "Start_Date" + MovDir + "Start_Time" + MovDir + "End_Time" + MovDir
-            tmpStr = tmpStr + "Durat_Sec" + MovDir + "Activity" + MovDir + "Amount" + MovDir + "Rear%" + MovDir + "X_cm" + MovDir + "Y_cm" + MovDir + "S_cm"
+            tmpStr = "Animal" + ColSep + "Sample" + ColSep + "Start_Date" + ColSep + "Start_Time" + ColSep + "End_Time" + ColSep
+            tmpStr = tmpStr + "Durat_Sec" + ColSep + "Activity" + ColSep + "Amount" + ColSep + "Rear%" + ColSep + "X_cm" + ColSep + "Y_cm" + ColSep + "S_cm"
 
             If ColNum = 0 Then
                 tmpStr = tmpStr + vbCrLf
             Else
 
                 For I4 = 1 To ColNum
-                    tmpStr = tmpStr + MovDir + ChanVars(I4)
+                    tmpStr = tmpStr + ColSep + ChanVars(I4)
                     tmpStr = tmpStr + "_" + Codes(I4)
                 Next
                 tmpStr = tmpStr + vbCrLf
@@ -373,7 +369,7 @@ Partial Public Module Module1
         varXPos = GetChannelNumber("xpos_" + Format(Animal, ""))
         varYPos = GetChannelNumber("ypos_" + Format(Animal, ""))
         varZPos = GetChannelNumber("zpos_" + Format(Animal, ""))
-        MovDirY = 1
+        PosDivisor = 1
 
         Dim XMax As Integer
         Dim YMax As Integer
@@ -389,14 +385,14 @@ Partial Public Module Module1
             If XMax > 0 And YMax > 0 Then
                 For Ctr = 0 To ALVAREL.Samples - 1
                     If zData(varXPos)(Ctr) > XMax Or zData(varYPos)(Ctr) > YMax Then
-                        MovDirY = 4
+                        PosDivisor = 4
                         Exit For
                     End If
                 Next
             Else
                 For Ctr = 0 To ALVAREL.Samples - 1
                     If zData(varXPos)(Ctr) > 32.0 Or zData(varYPos)(Ctr) > 48.0 Then
-                        MovDirY = 4
+                        PosDivisor = 4
                         Exit For
                     End If
                 Next
@@ -781,8 +777,8 @@ Partial Public Module Module1
             ' for the whole bout.
             vdX = AmountOfFood(T)
 
-            tmpStr = Format(Animal, "") & MovDir & Format(TA, "#000000") & MovDir & GetSampleDateAndTime(TA, 7, vbTab) & MovDir & GetSampleDateAndTime(TB, 2, vbTab) & MovDir
-            tmpStr = tmpStr & Format(TB - TA + 1, "") & MovDir
+            tmpStr = Format(Animal, "") & ColSep & Format(TA, "#000000") & ColSep & GetSampleDateAndTime(TA, 7, vbTab) & ColSep & GetSampleDateAndTime(TB, 2, vbTab) & ColSep
+            tmpStr = tmpStr & Format(TB - TA + 1, "") & ColSep
 
 
             tmpSng2 = 0
@@ -791,7 +787,7 @@ Partial Public Module Module1
                     tmpSng2 = tmpSng2 + zData(varXPos)(T2)
                 Next
                 tmpSng2 = tmpSng2 / (TB - TA + 1)
-                tmpSng2 = tmpSng2 / MovDirY
+                tmpSng2 = tmpSng2 / PosDivisor
 
             End If
 
@@ -801,26 +797,26 @@ Partial Public Module Module1
                     tmpSng = tmpSng + zData(varYPos)(T2)
                 Next
                 tmpSng = tmpSng / (TB - TA + 1)
-                tmpSng = tmpSng / MovDirY
+                tmpSng = tmpSng / PosDivisor
             End If
 
             Dim Distanz As Single
             ' Distance is computed only when both mean X and mean Y are positive. Otherwise it is
             ' 0.
             If tmpSng > 0 And tmpSng2 > 0 Then
-                Distanz = GetTotalDistanceFromXY(Animal, TA, TB, 1 * MovDirY) / MovDirY
+                Distanz = GetTotalDistanceFromXY(Animal, TA, TB, 1 * PosDivisor) / PosDivisor
             Else
                 Distanz = 0
             End If
 
-            Dim MidPoint As Single = 0
+            Dim RearPct As Single = 0
             If varZPos >= 0 Then
                 For T2 = TA To TB
-                    If zData(varZPos)(T2) > 0 Then MidPoint = MidPoint + 1
+                    If zData(varZPos)(T2) > 0 Then RearPct = RearPct + 1
                 Next
                 ' Rear% is the share of samples with zpos > 0. Example: 12 of 40 samples gives
                 ' 30.0.
-                MidPoint = 100.0F * MidPoint / (TB - TA + 1)
+                RearPct = 100.0F * RearPct / (TB - TA + 1)
             End If
 
             varSwtch = False
@@ -833,24 +829,24 @@ Partial Public Module Module1
                     ' the defaults 1 and 60, a run of 2 to 61 samples is SLNGE and one of 62 or
                     ' more is LLNGE. Shorter runs are not written and only add to SkipCount. For
                     ' resting rows the Amount column holds the distance.
-                    If TB - TA >= MinLimit And TB - TA <= MinMicks Then
+                    If TB - TA >= MinSlongeSec And TB - TA <= MaxSlongeSec Then
                         If NumCodes = False Then
                             tmpStr = tmpStr + "SLNGE"
                         Else
                             tmpStr = tmpStr + Format(CODE_SLNGE, "")
                         End If
-                        tmpStr = tmpStr + MovDir + Format(Distanz, "#000") + MovDir
+                        tmpStr = tmpStr + ColSep + Format(Distanz, "#000") + ColSep
                         SumOfMovements(CODE_SLNGE) = SumOfMovements(CODE_SLNGE) + (TB - TA + 1)
                         VarSumOfMovmnts(CODE_SLNGE) = VarSumOfMovmnts(CODE_SLNGE) + Distanz
                         varSwtch = True
                     Else
-                        If TB - TA > MinMicks Then
+                        If TB - TA > MaxSlongeSec Then
                             If NumCodes = False Then
                                 tmpStr = tmpStr + "LLNGE"
                             Else
                                 tmpStr = tmpStr + Format(CODE_LLNGE, "")
                             End If
-                            tmpStr = tmpStr + MovDir + Format(Distanz, "#000") + MovDir
+                            tmpStr = tmpStr + ColSep + Format(Distanz, "#000") + ColSep
                             SumOfMovements(CODE_LLNGE) = SumOfMovements(CODE_LLNGE) + (TB - TA + 1)
                             VarSumOfMovmnts(CODE_LLNGE) = VarSumOfMovmnts(CODE_LLNGE) + Distanz
                             varSwtch = True
@@ -864,7 +860,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_EFODA, "")
                     End If
-                    tmpStr = tmpStr + MovDir + Format(vdX, "#0.000") + MovDir
+                    tmpStr = tmpStr + ColSep + Format(vdX, "#0.000") + ColSep
 
                     SumOfMovements(CODE_EFODA) = SumOfMovements(CODE_EFODA) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_EFODA) = VarSumOfMovmnts(CODE_EFODA) + Distanz
@@ -876,7 +872,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_TFODA, "")
                     End If
-                    tmpStr = tmpStr + MovDir + "0" + MovDir
+                    tmpStr = tmpStr + ColSep + "0" + ColSep
 
                     SumOfMovements(CODE_TFODA) = SumOfMovements(CODE_TFODA) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_TFODA) = VarSumOfMovmnts(CODE_TFODA) + Distanz
@@ -889,7 +885,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_EFODB, "")
                     End If
-                    tmpStr = tmpStr + MovDir + Format(vdX, "#0.000") + MovDir
+                    tmpStr = tmpStr + ColSep + Format(vdX, "#0.000") + ColSep
 
                     SumOfMovements(CODE_EFODB) = SumOfMovements(CODE_EFODB) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_EFODB) = VarSumOfMovmnts(CODE_EFODB) + Distanz
@@ -901,7 +897,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_TFODB, "")
                     End If
-                    tmpStr = tmpStr + MovDir + "0" + MovDir
+                    tmpStr = tmpStr + ColSep + "0" + ColSep
 
                     SumOfMovements(CODE_TFODB) = SumOfMovements(CODE_TFODB) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_TFODB) = VarSumOfMovmnts(CODE_TFODB) + Distanz
@@ -914,7 +910,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_DWATRA, "")
                     End If
-                    tmpStr = tmpStr + MovDir + Format(vdX, "#0.000") + MovDir
+                    tmpStr = tmpStr + ColSep + Format(vdX, "#0.000") + ColSep
                     SumOfMovements(CODE_DWATRA) = SumOfMovements(CODE_DWATRA) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_DWATRA) = VarSumOfMovmnts(CODE_DWATRA) + Distanz
                     varSwtch = True
@@ -925,7 +921,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_DWATRB, "")
                     End If
-                    tmpStr = tmpStr + MovDir + Format(vdX, "#0.000") + MovDir
+                    tmpStr = tmpStr + ColSep + Format(vdX, "#0.000") + ColSep
                     SumOfMovements(CODE_DWATRB) = SumOfMovements(CODE_DWATRB) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_DWATRB) = VarSumOfMovmnts(CODE_DWATRB) + Distanz
                     varSwtch = True
@@ -937,7 +933,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_TWATRA, "")
                     End If
-                    tmpStr = tmpStr + MovDir + "0" + MovDir
+                    tmpStr = tmpStr + ColSep + "0" + ColSep
                     SumOfMovements(CODE_TWATRA) = SumOfMovements(CODE_TWATRA) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_TWATRA) = VarSumOfMovmnts(CODE_TWATRA) + Distanz
                     varSwtch = True
@@ -948,7 +944,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_TWATRB, "")
                     End If
-                    tmpStr = tmpStr + MovDir + "0" + MovDir
+                    tmpStr = tmpStr + ColSep + "0" + ColSep
                     SumOfMovements(CODE_TWATRB) = SumOfMovements(CODE_TWATRB) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_TWATRB) = VarSumOfMovmnts(CODE_TWATRB) + Distanz
                     varSwtch = True
@@ -960,10 +956,10 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_IHOME, "")
                     End If
-                    tmpStr = tmpStr + MovDir + Format(vdX, "#00.000") + MovDir
+                    tmpStr = tmpStr + ColSep + Format(vdX, "#00.000") + ColSep
 
                     ' Rear% is reported as 0 for weighing bouts.
-                    MidPoint = 0.0
+                    RearPct = 0.0
 
                     SumOfMovements(CODE_IHOME) = SumOfMovements(CODE_IHOME) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_IHOME) = VarSumOfMovmnts(CODE_IHOME) + 0
@@ -976,7 +972,7 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_THOME, "")
                     End If
-                    tmpStr = tmpStr + MovDir + "0" + MovDir
+                    tmpStr = tmpStr + ColSep + "0" + ColSep
                     SumOfMovements(CODE_THOME) = SumOfMovements(CODE_THOME) + (TB - TA + 1)
                     VarSumOfMovmnts(CODE_THOME) = VarSumOfMovmnts(CODE_THOME) + Distanz
                     varSwtch = True
@@ -987,10 +983,10 @@ Partial Public Module Module1
                     Else
                         tmpStr = tmpStr + Format(CODE_WHEEL, "")
                     End If
-                    tmpStr = tmpStr + MovDir + Format(vdX, "#000") + MovDir
+                    tmpStr = tmpStr + ColSep + Format(vdX, "#000") + ColSep
 
                     ' For wheel bouts Rear% and the distance column are reported as 0.
-                    MidPoint = 0.0
+                    RearPct = 0.0
 
                     SumOfMovements(CODE_WHEEL) = SumOfMovements(CODE_WHEEL) + (TB - TA + 1)
                     ' Counts times wheel_cm / 100 times 3.141. Example: 200 counts at 11.43 gives
@@ -1003,9 +999,9 @@ Partial Public Module Module1
 
             If varSwtch Then
 
-                tmpStr = tmpStr + Format(MidPoint, "00.0") + MovDir
+                tmpStr = tmpStr + Format(RearPct, "00.0") + ColSep
 
-                tmpStr = tmpStr + Format(tmpSng2, "##0.0") + MovDir + Format(tmpSng, "##0.0") + MovDir + Format(Distanz, "###000.0")
+                tmpStr = tmpStr + Format(tmpSng2, "##0.0") + ColSep + Format(tmpSng, "##0.0") + ColSep + Format(Distanz, "###000.0")
 
                 If ColNum = 0 Then
                     tmpStr = tmpStr + vbCrLf
@@ -1014,10 +1010,10 @@ Partial Public Module Module1
                     For I4 = 1 To ColNum
                         ' These start values ensure the first sample sets both the minimum and the
                         ' maximum.
-                        NewVal = -1.0E+36F
-                        LoY = 1.0E+36F
+                        MaxVal = -1.0E+36F
+                        MinVal = 1.0E+36F
                         SD_A = 0.0
-                        SD_B = 0.0
+                        SumSq = 0.0
                         ' A name ending in '_' gets the animal number appended. Other names are
                         ' looked up as given.
                         If Mid(ChanVars(I4), Len(ChanVars(I4)), 1) = "_" Then
@@ -1025,43 +1021,43 @@ Partial Public Module Module1
                         Else
                             Chans(I4) = GetChannelNumber(ChanVars(I4))
                         End If
-                        NadirT = 0.0
+                        StatValue = 0.0
                         ' A channel that is not found writes 0.
                         If Chans(I4) >= 0 Then
                             For T2 = TA To TB
-                                MeanA = zData(Chans(I4))(T2)
-                                SD_A = SD_A + MeanA
+                                SampleVal = zData(Chans(I4))(T2)
+                                SD_A = SD_A + SampleVal
                                 ' The sum of squares is kept in Double to limit cancellation in
                                 ' the SD formula.
-                                SD_B = SD_B + CDbl(MeanA) * CDbl(MeanA)
-                                If MeanA < LoY Then LoY = MeanA
-                                If MeanA > NewVal Then NewVal = MeanA
+                                SumSq = SumSq + CDbl(SampleVal) * CDbl(SampleVal)
+                                If SampleVal < MinVal Then MinVal = SampleVal
+                                If SampleVal > MaxVal Then MaxVal = SampleVal
                             Next
                             Select Case Codes(I4)
                                 Case "sd", "std_dev"
                                     ' Sample variance from the sums: (sum of squares - sum^2 / n)
                                     ' / (n - 1). Negative results from rounding are clamped to 0.
-                                    SD_A = SD_B - SD_A ^ 2 / (TB - TA + 1)
+                                    SD_A = SumSq - SD_A ^ 2 / (TB - TA + 1)
                                     If SD_A < 0 Then SD_A = 0
-                                    NadirT = Math.Sqrt(SD_A / (TB - TA + 1 - 1))
+                                    StatValue = Math.Sqrt(SD_A / (TB - TA + 1 - 1))
                                 Case "se", "std_err"
-                                    SD_A = SD_B - SD_A ^ 2 / (TB - TA + 1)
+                                    SD_A = SumSq - SD_A ^ 2 / (TB - TA + 1)
                                     If SD_A < 0 Then SD_A = 0
-                                    NadirT = Math.Sqrt(SD_A / (TB - TA + 1 - 1))
-                                    NadirT = NadirT / (Math.Sqrt(TB - TA + 1))
+                                    StatValue = Math.Sqrt(SD_A / (TB - TA + 1 - 1))
+                                    StatValue = StatValue / (Math.Sqrt(TB - TA + 1))
                                 Case "range"
-                                    NadirT = NewVal - LoY
+                                    StatValue = MaxVal - MinVal
                                 Case "min"
-                                    NadirT = LoY
+                                    StatValue = MinVal
                                 Case "max"
-                                    NadirT = NewVal
+                                    StatValue = MaxVal
                                 Case Else
                                     ' "mean" and any unrecognised statistic write the arithmetic
                                     ' mean.
-                                    NadirT = SD_A / (TB - TA + 1)
+                                    StatValue = SD_A / (TB - TA + 1)
                             End Select
                         End If
-                        tmpStr = tmpStr + MovDir + Format(NadirT, "")
+                        tmpStr = tmpStr + ColSep + Format(StatValue, "")
                     Next
                     tmpStr = tmpStr + vbCrLf
                 End If

@@ -98,7 +98,7 @@ Partial Public Module Module1
         Dim Icolor As Integer
 
         Select Case n
-            Case 1 : Icolor = 0
+            Case 1 : Icolor = MyBlack
             Case 2 : Icolor = MyRed
             Case 3 : Icolor = MyGreen
             Case 4 : Icolor = MyOrange
@@ -125,10 +125,10 @@ Partial Public Module Module1
     Public Function Interpret_Ethoscan_TimeBudget(ByVal zArgz As String) As Boolean
         'e.g. Create_Ethoscan from_animal = 3 to_animal = 8 destination = clipboard	- Create a Spreadsheet based on animals #3...#8
         Dim i As Integer, j As Integer, n, k, zFound, Ch, StartAnimal As Integer
-        Dim zLen, zStart As Integer, zDestination, zAll, zList, zPr As String
+        Dim zEnd, zStart As Integer, zDestination, zAll, zList, zPr As String
         Dim zIx() As String, zOrig() As String
         Dim zTab As String, zAn As Integer
-        Dim nWheelDyn, xWheel As Boolean, zWheel(128) As Boolean
+        Dim nWheelDyn, xWheel As Boolean, AnimalWanted(128) As Boolean
 
         Dim Dendrosize As Boolean
         Dim MinSlnge, MaxSlnge, WheelCm, FoodSd, WaterSd, MinMassSec, MassCv As Single
@@ -138,7 +138,7 @@ Partial Public Module Module1
         Dim ToAnimal As Integer
 
         zDestination = "clipboard"
-        Dim MyText() As Double
+        Dim DurationByType() As Double
         Dim wDrink() As Single
         nWheelDyn = False
 
@@ -160,7 +160,7 @@ Partial Public Module Module1
         zIx = Split(zArgz)
         n = UBound(zIx)
         zStart = 0
-        zLen = ALVAREL.Samples - 1
+        zEnd = ALVAREL.Samples - 1
         MinSlnge = 1
         MaxSlnge = 60 : WheelCm = 11.43 : FoodSd = 0.05 : WaterSd = 0.02 : MassCv = 5.0
         MinMassSec = 10.0
@@ -185,7 +185,7 @@ Partial Public Module Module1
                     ' come before it.
                     For j = StartAnimal To ToAnimal
                         If ExistsSuffix(j) Then
-                            zWheel(j) = True
+                            AnimalWanted(j) = True
                         End If
                     Next j
                 Case "animals"
@@ -193,7 +193,7 @@ Partial Public Module Module1
                         ' "all" only looks at animals 1..64.
                         For j = 1 To 64
                             If ExistsSuffix(j) Then
-                                zWheel(j) = True
+                                AnimalWanted(j) = True
                             End If
                         Next j
                     Else
@@ -208,7 +208,7 @@ Partial Public Module Module1
                                 If ToAnimal < 1 Then
                                     Exit Do
                                 ElseIf ExistsSuffix(ToAnimal) Then
-                                    zWheel(ToAnimal) = True
+                                    AnimalWanted(ToAnimal) = True
                                 End If
                             End If
                         Loop
@@ -222,7 +222,7 @@ Partial Public Module Module1
                     Dendrosize = True
                 Case "selected"
                     zStart = zCursor.FromSample
-                    zLen = zCursor.ToSample
+                    zEnd = zCursor.ToSample
 
                 Case "no_wheel", "nowheel"
                     xWheel = False
@@ -277,40 +277,40 @@ Partial Public Module Module1
             End Select
         Next i
         ' A selection under 100 samples falls back to the whole file.
-        If zLen - zStart < 100 Then
-            zStart = 0 : zLen = ALVAREL.Samples - 1
+        If zEnd - zStart < 100 Then
+            zStart = 0 : zEnd = ALVAREL.Samples - 1
         End If
         zTab = vbTab
 
-        Dim etUser = 1
-        Dim etSystem = 2
-        Dim etFood = 3
-        Dim etWater = 4
+        Dim etEfodA = 1
+        Dim etTfodA = 2
+        Dim etDwatrA = 3
+        Dim etTwatrA = 4
         Dim etWheel = 5
         Dim etOut_ihome = 6
         Dim etOut_thome = 7
         Dim etLocMov_lnge = 8
         Dim etLocMov_slnge = 9
-        Dim etFoodB = 10
-        Dim etWaterB = 11
-        Dim etAmbulatory = 12
-        Dim etAggressive = 13
+        Dim etEfodB = 10
+        Dim etTfodB = 11
+        Dim etDwatrB = 12
+        Dim etTwatrB = 13
         Dim EtHoscanTypeName() As String
 
         ReDim EtHoscanTypeName(14)
-        EtHoscanTypeName(etUser) = "efoda"
-        EtHoscanTypeName(etSystem) = "tfoda"
-        EtHoscanTypeName(etFood) = "dwatra"
-        EtHoscanTypeName(etWater) = "twatra"
+        EtHoscanTypeName(etEfodA) = "efoda"
+        EtHoscanTypeName(etTfodA) = "tfoda"
+        EtHoscanTypeName(etDwatrA) = "dwatra"
+        EtHoscanTypeName(etTwatrA) = "twatra"
         EtHoscanTypeName(etWheel) = "wheel"
         EtHoscanTypeName(etOut_ihome) = "ihome"
         EtHoscanTypeName(etOut_thome) = "thome"
         EtHoscanTypeName(etLocMov_lnge) = "llnge"
         EtHoscanTypeName(etLocMov_slnge) = "slnge"
-        EtHoscanTypeName(etFoodB) = "efodb"
-        EtHoscanTypeName(etWaterB) = "tfodb"
-        EtHoscanTypeName(etAmbulatory) = "dwatrb"
-        EtHoscanTypeName(etAggressive) = "twatrb"
+        EtHoscanTypeName(etEfodB) = "efodb"
+        EtHoscanTypeName(etTfodB) = "tfodb"
+        EtHoscanTypeName(etDwatrB) = "dwatrb"
+        EtHoscanTypeName(etTwatrB) = "twatrb"
 
         If Dendrosize Then
             zAll = ""
@@ -326,17 +326,17 @@ Partial Public Module Module1
         End If
         For zAn = 1 To 128
             zList = ""
-            If zWheel(zAn) Then zList = MakeEthoscanList(zAn, zArgz, False)
+            If AnimalWanted(zAn) Then zList = MakeEthoscanList(zAn, zArgz, False)
             If zList <> "" Then
                 ' Both arrays are cleared for each animal so totals do not carry over.
-                ReDim MyText(14) 'reset counter each sample
+                ReDim DurationByType(14) 'reset counter each sample
                 ReDim wDrink(14)
-                Dim LineCount() As String = Split(zList, vbCrLf)
+                Dim Lines() As String = Split(zList, vbCrLf)
                 Dim [cType] = 0
-                If Mid(LCase(LineCount(0)), 1, 3) = "ani" Then [cType] = 1
-                For j = [cType] To UBound(LineCount)
-                    Dim Args() As String = Split(LineCount(j), vbTab)
-                    If UBound(Args) > 10 Then 'need 11 args in LineCount file
+                If Mid(LCase(Lines(0)), 1, 3) = "ani" Then [cType] = 1
+                For j = [cType] To UBound(Lines)
+                    Dim Args() As String = Split(Lines(j), vbTab)
+                    If UBound(Args) > 10 Then 'need 11 args in Lines file
                         Dim etToken = LCase(Args(6))
                         If nWheelDyn Then
                             [cType] = Val(etToken)
@@ -352,27 +352,27 @@ Partial Public Module Module1
                         End If
                         ' Wheel time counts only when the wheel is included, so without it the
                         ' other percentages are taken over the remaining total.
-                        If [cType] <> 5 Then
-                            MyText([cType]) += Val(Args(5))
+                        If [cType] <> etWheel Then
+                            DurationByType([cType]) += Val(Args(5))
                         Else
-                            If xWheel Then MyText([cType]) += Val(Args(5))
+                            If xWheel Then DurationByType([cType]) += Val(Args(5))
                         End If
                     End If
                 Next
 
 
-                Dim TextTotal As Double = 0
+                Dim TotalDuration As Double = 0
                 For k = 1 To 13
-                    TextTotal += MyText(k)
+                    TotalDuration += DurationByType(k)
                 Next
                 ' Animals whose total is zero produce no row.
-                If TextTotal > 0 Then
+                If TotalDuration > 0 Then
                     ' In dendrogram mode, rows carry no animal number and there is no header.
                     If Not Dendrosize Then zAll &= Format(zAn) & zTab
                     For k = 1 To 13
                         ' For example, 30 out of a total of 120 is written as "25.00".
-                        zList = Format(100 * MyText(k) / TextTotal, "#0.00") & zTab
-                        If Not xWheel And k = 5 Then zList = ""
+                        zList = Format(100 * DurationByType(k) / TotalDuration, "#0.00") & zTab
+                        If Not xWheel And k = etWheel Then zList = ""
                         If zList <> "" Then zAll &= zList
                     Next k
                     ' Every value ends in a tab, so this removes the trailing tab before the line
