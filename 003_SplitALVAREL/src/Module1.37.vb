@@ -156,7 +156,7 @@ Partial Module Module1
         Dim blocker, blockeb, blockcb As Boolean
         Dim justcb, justmeters, meters_hour, justperc As Boolean
         Dim dendro As Boolean
-        Dim meters As Single
+        Dim hours As Single
         Dim minsleep, maxsleep, wheelcm, foodsd, watersd, masscv, minms As Single
         Dim cic As Integer
         Dim items() As String
@@ -423,8 +423,8 @@ Partial Module Module1
                         ' Other activities add field 11 / 100 to the value total, except index 6
                         ' (ihome), which adds duration only; all add field 5 to the duration
                         ' total.
-                        If mindom <> 5 Then
-                            If mindom <> 6 Then totvals(mindom) += Val(items(11)) / 100
+                        If mindom <> i_wheel Then
+                            If mindom <> i_ihome Then totvals(mindom) += Val(items(11)) / 100
                             nhols(mindom) += Val(items(5))
                         Else
                             If withwheel Then
@@ -454,17 +454,16 @@ Partial Module Module1
 
                         If justmeters Then prevresult = Format(totvals(j), "#0.00") & separator
                         If meters_hour Then
-                            ' The summed field 5 durations are taken as seconds, so this variable
-                            ' holds hours. E.g. 7200 s gives 2 h, and a total of 30 prints as
-                            ' 15.000.
-                            meters = totHols / 3600.0
-                            prevresult = Format(totvals(j) / meters, "#0.000") & separator
+                            ' The summed field 5 durations are taken as seconds. E.g. 7200 s gives
+                            ' 2 h, and a total of 30 prints as 15.000.
+                            hours = totHols / 3600.0
+                            prevresult = Format(totvals(j) / hours, "#0.000") & separator
                         End If
                         ' Share of chtot in percent, e.g. 12.5 of 50 prints "25.00". The columns
                         ' of one row add up to about 100.
                         If justperc Then prevresult = Format(100.0F * totvals(j) / chtot, "00.00") & separator
                         ' Column 5 is left out without the wheel, matching the shorter header.
-                        If withwheel = False And j = 5 Then prevresult = ""
+                        If withwheel = False And j = i_wheel Then prevresult = ""
 
                         If prevresult <> "" Then result = result & prevresult
                     Next j

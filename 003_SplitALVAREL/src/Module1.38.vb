@@ -13,7 +13,7 @@ Partial Public Module Module1
         Dim II As Integer
         Dim y As Integer
         Dim date0 As Date
-        Dim RepeatedSuitesLayout As Boolean
+        Dim DendroLayout As Boolean
         Dim TempY As Double
         Dim FromAnimal As Integer
         Dim ToAnimal As Integer
@@ -135,7 +135,7 @@ Partial Public Module Module1
             read_function_name(I) = "mean"
         Next
 
-        RepeatedSuitesLayout = False
+        DendroLayout = False
         Dim ThreeDigits As Boolean = False
         Dim UseSuffix As Boolean = False
         Dim FastData As Boolean = True
@@ -192,7 +192,7 @@ Partial Public Module Module1
                 ' is already the default.
                 Case "all_samples"
                 Case "dendro", "dendrogram"
-                    RepeatedSuitesLayout = True
+                    DendroLayout = True
 
 
                 Case "means", "means_only"
@@ -555,7 +555,7 @@ Partial Public Module Module1
 
                     If linearized Then
                         ' In the dendrogram layout the leading cage-number column is left out.
-                        If Not RepeatedSuitesLayout Then str = str + Format(AnimalNum, "") + TMS
+                        If Not DendroLayout Then str = str + Format(AnimalNum, "") + TMS
 
                         For I = 1 To 13
                             For jj = 1 To 13

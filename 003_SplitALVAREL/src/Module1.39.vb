@@ -52,16 +52,15 @@ Partial Public Module Module1
         Dim vTab As String                      ' one tab
         Dim vNumericCodes As Boolean = False    ' numeric codes for the time budget
         Dim vHasNumericCodes As Boolean = False ' if true, use numbers in the suffix fields instead of text names
-        Dim vBehavLloo As Boolean               ' if true, include the wheel
+        Dim vWithWheel As Boolean               ' if true, include the wheel
         Dim vData() As Double                   ' data for reporting
         Dim vBehavDistance() As Single          ' for recording distance
         Dim vBehav As Integer                   ' current behavior
         Dim vLoopNumber As Integer              ' cache offset
-        Dim vTotal As Double                    ' summary
-        Dim vBehavElapsedMinutes As Double      ' for recording time
+        Dim vBehavElapsedSeconds As Double      ' for recording time
         Dim vBehavTotalDist As Single = 0.0F    ' for the locomotion budget
         Dim vBehavTotalTime As Double           ' for the locomotion budget
-        Dim vLoco As Single                     ' for rate of walking
+        Dim vHours As Single                    ' for rate of walking
         Dim vBehavNames() As String             ' name of the behaviors
         Dim vBehavList2() As String             ' behaviors, line by line
         Dim vLists As String                    ' one line of the behavior list
@@ -147,7 +146,7 @@ Partial Public Module Module1
         Next vIndex
 
         ' include the wheel by default
-        vBehavLloo = True
+        vWithWheel = True
 
         ' parse each key
         For vLine = 1 To vArgzNum
@@ -221,10 +220,10 @@ Partial Public Module Module1
                     vToSample = zCursor.ToSample
 
                 Case "no_wheel", "nowheel"
-                    vBehavLloo = False
+                    vWithWheel = False
 
                 Case "wheel", "with_wheel"
-                    vBehavLloo = True
+                    vWithWheel = True
 
                 Case "min_slnge_sec"
                     vLine = vLine + 1
@@ -422,10 +421,10 @@ Partial Public Module Module1
 
                 ' Wheel time counts only when the wheel is included (the default or "wheel");
                 ' "no_wheel" drops it from the time budget and from its denominator.
-                If vBehav <> 5 Then ' wheel
+                If vBehav <> vIndexWheel Then
                     vData(vBehav) = vData(vBehav) + Val(vParsed(5))
                 Else
-                    If vBehavLloo Then vData(vBehav) = vData(vBehav) + Val(vParsed(5))
+                    If vWithWheel Then vData(vBehav) = vData(vBehav) + Val(vParsed(5))
                 End If
             End If
 
@@ -433,24 +432,23 @@ Partial Public Module Module1
 
         vStats = vStats & "Time Budget:" & vbCrLf
         vStats = vStats & "Animal" & vTab & "Behavior" & vTab & "Percent" & vTab & "Minutes" & vbCrLf
-        vBehavElapsedMinutes = 0.0
+        vBehavElapsedSeconds = 0.0
 
         ' The percent denominator is the summed time of behaviors 1 to 13 only. For example,
         ' 1800 s of slnge out of 7200 s total prints 25.00 percent and 30.00 minutes.
         For vBehav = 1 To 13
-            vTotal = vData(vBehav)
-            vBehavElapsedMinutes = vBehavElapsedMinutes + vTotal
+            vBehavElapsedSeconds += vData(vBehav)
         Next vBehav
 
         ' With no recognised time at all, only the header rows are printed, which avoids
         ' dividing by zero.
-        If vBehavElapsedMinutes > 0 Then
+        If vBehavElapsedSeconds > 0 Then
 
             For vBehav = 1 To 13
 
                 vStats = vStats & Format(vAnimalNumber) & vTab
                 vStats = vStats & vBehavNames(vBehav) & vTab
-                vStats = vStats & Format(100.0 * vData(vBehav) / vBehavElapsedMinutes, "#0.00") & vTab
+                vStats = vStats & Format(100.0 * vData(vBehav) / vBehavElapsedSeconds, "#0.00") & vTab
                 vStats = vStats & Format(vData(vBehav) / 60.0, "#0.00") & vbCrLf
 
             Next vBehav
@@ -462,7 +460,7 @@ Partial Public Module Module1
         '       -------------------------------------------------------------
         '       locomotion budget: time distance with wheel
         '       -------------------------------------------------------------
-        vBehavLloo = True
+        vWithWheel = True
 
         ' initialize
         ReDim vData(0 To 14)
@@ -491,15 +489,15 @@ Partial Public Module Module1
                     If vBehav > 13 Then vBehav = 0
                 End If
 
-                If vBehav <> 5 Then ' wheel
+                If vBehav <> vIndexWheel Then
                     ' ihome adds time but never distance, so it still raises the hours used
                     ' for meters per hour.
-                    If vBehav <> 6 Then ' ihome
+                    If vBehav <> vIndexIhome Then
                         vBehavDistance(vBehav) = vBehavDistance(vBehav) + Val(vParsed(11)) / 100
                     End If
                     vData(vBehav) = vData(vBehav) + Val(vParsed(5))
                 Else
-                    If vBehavLloo Then
+                    If vWithWheel Then
                         ' Wheel distance is revolutions times vWheelCircumference times 3.1415
                         ' over 100. For example, 10 revolutions at 11.43 give 10 × 11.43 ×
                         ' 3.1415 / 100 ≈ 3.59 m.
@@ -533,8 +531,8 @@ Partial Public Module Module1
                 vLocoBudget = vLocoBudget & Format(vBehavDistance(vBehav), "#0.00") & vTab
                 ' Meters per hour uses the total time of all behaviors, not the time of each
                 ' one. For example, 2.0 m over a 7200 s total prints 2.000 m/hr.
-                vLoco = vBehavTotalTime / 3600.0
-                vLocoBudget = vLocoBudget & Format(vBehavDistance(vBehav) / vLoco, "#0.000") & vbCrLf
+                vHours = vBehavTotalTime / 3600.0
+                vLocoBudget = vLocoBudget & Format(vBehavDistance(vBehav) / vHours, "#0.000") & vbCrLf
 
             Next vBehav
         End If
@@ -544,7 +542,7 @@ Partial Public Module Module1
         '       -------------------------------------------------------------
         '       locomotion budget: time distance without wheel
         '       -------------------------------------------------------------
-        vBehavLloo = False
+        vWithWheel = False
 
         ' initialize
         ReDim vData(0 To 14)
@@ -573,13 +571,13 @@ Partial Public Module Module1
                     If vBehav > 13 Then vBehav = 0
                 End If
 
-                If vBehav <> 5 Then ' wheel
-                    If vBehav <> 6 Then ' ihome
+                If vBehav <> vIndexWheel Then
+                    If vBehav <> vIndexIhome Then
                         vBehavDistance(vBehav) = vBehavDistance(vBehav) + Val(vParsed(11)) / 100
                     End If
                     vData(vBehav) = vData(vBehav) + Val(vParsed(5))
                 Else
-                    If vBehavLloo Then
+                    If vWithWheel Then
                         vBehavDistance(vBehav) = vBehavDistance(vBehav) + Val(vParsed(7)) * vWheelCircumference * 3.1415 / 100
                         vData(vBehav) = vData(vBehav) + Val(vParsed(5))
                     End If
@@ -600,13 +598,13 @@ Partial Public Module Module1
 
         If vBehavTotalDist > 0.0 And vBehavTotalTime > 0.0 Then
             For vBehav = 1 To 13
-                If vBehav <> 5 Then ' wheel
+                If vBehav <> vIndexWheel Then
                     vLocoBudgetNoWheel = vLocoBudgetNoWheel & Format(vAnimalNumber) & vTab
                     vLocoBudgetNoWheel = vLocoBudgetNoWheel & vBehavNames(vBehav) & vTab
                     vLocoBudgetNoWheel = vLocoBudgetNoWheel & Format((100 * vBehavDistance(vBehav) / vBehavTotalDist), "00.00") & vTab
                     vLocoBudgetNoWheel = vLocoBudgetNoWheel & Format(vBehavDistance(vBehav), "#0.00") & vTab
-                    vLoco = vBehavTotalTime / 3600.0
-                    vLocoBudgetNoWheel = vLocoBudgetNoWheel & Format(vBehavDistance(vBehav) / vLoco, "#0.000") & vbCrLf
+                    vHours = vBehavTotalTime / 3600.0
+                    vLocoBudgetNoWheel = vLocoBudgetNoWheel & Format(vBehavDistance(vBehav) / vHours, "#0.000") & vbCrLf
                 End If
             Next vBehav
         End If

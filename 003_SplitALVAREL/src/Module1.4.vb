@@ -27,7 +27,7 @@ Partial Public Module Module1
         Dim StartSample As Integer = 0
         Dim EndSample As Integer = 0
         Dim ThisChannel As Integer = ALVAREL.Active
-        Dim i, k, q, W_i, W_j, df, TimeSecs As Integer
+        Dim i, k, q, W_i, W_j, df, MinEventSamples As Integer
         Dim sum As Single
         Dim ZDest() As Single
         Dim sddata() As Single
@@ -50,7 +50,7 @@ Partial Public Module Module1
         Dim sb1(), sb2() As String
         Dim SummaryHeader As String
         Dim LastRow As Integer
-        Dim CFile2 As String
+        Dim FieldDelimiter As String
         Dim SumForce, SumForce2, meanz As Single
         Dim tval, sdz As Double
         Dim IntakeCount As Integer
@@ -77,8 +77,8 @@ Partial Public Module Module1
         Dim candidateIntake As IntakeEventData
         Dim rawAvailable As Dictionary(Of Integer, Double)
         Dim df2 As Integer
-        Dim CFile As String = ""
-        Dim ExtractRFID As String = ""
+        Dim DestinationName As String = ""
+        Dim ChannelName As String = ""
         Dim SaveSummary As Boolean = False
         Dim PatternAnalysis As Boolean = False
         Dim SummaryOutputType As String = "string2"
@@ -90,7 +90,7 @@ Partial Public Module Module1
         Dim AllowMarkers As Boolean = False
         Dim IgnoreNegativeForce As Boolean = False
 
-        CFile2 = ALVAREL.Delimiter
+        FieldDelimiter = ALVAREL.Delimiter
         IgnoreNegative = True
         StartSample = 0
         EndSample = ALVAREL.Samples - 1
@@ -120,15 +120,15 @@ Partial Public Module Module1
                     ' Tabs let pasted rows fall into spreadsheet columns. A later
                     ' summary_destination file switches the delimiter to ",", so the last keyword
                     ' wins.
-                    CFile2 = vbTab
+                    FieldDelimiter = vbTab
                 Case "destination_channel" ' destination channel
                     k += 1
-                    CFile = sb(k)
-                    DestinationChannel = GetChannelNumber(ExtractRFID)
+                    DestinationName = sb(k)
+                    DestinationChannel = GetChannelNumber(ChannelName)
                 Case "channel"
                     k += 1
-                    ExtractRFID = sb(k)
-                    ThisChannel = GetChannelNumber(ExtractRFID)
+                    ChannelName = sb(k)
+                    ThisChannel = GetChannelNumber(ChannelName)
                 Case "slide_samples", "sd_slide"
                     k += 1
                     SlideN = GetValue(sb(k), 0)
@@ -174,7 +174,7 @@ Partial Public Module Module1
                     k += 1
                     SummaryOutputType = sb(k)
                     If SummaryOutputType = "file" Then
-                        CFile2 = ","
+                        FieldDelimiter = ","
                     End If
                 Case "cycle", "circadian_cycle"
                     k += 1
@@ -207,33 +207,33 @@ Partial Public Module Module1
         End While
 
         If ThisChannel < 0 Then
-            MsgBox("Intake: Channel " & ExtractRFID & " not found")
+            MsgBox("Intake: Channel " & ChannelName & " not found")
             Interpret_Intake = False
             Exit Function
         End If
 
-        If ExtractRFID = "" Then ExtractRFID = ALVAREL.Units2(ALVAREL.Active)
+        If ChannelName = "" Then ChannelName = ALVAREL.Units2(ALVAREL.Active)
 
         ' Cage number is the text after the last underscore of the channel name, e.g. "food_12"
         ' gives 12. It stays 0 with no underscore or a trailing one.
         df2 = 0 ' cage number taken from the channel name
-        df = InStrRev(ExtractRFID, "_")
-        If df > 0 And df < Len(ExtractRFID) Then
-            a = Mid(ExtractRFID, df + 1, Len(ExtractRFID))
+        df = InStrRev(ChannelName, "_")
+        If df > 0 And df < Len(ChannelName) Then
+            a = Mid(ChannelName, df + 1, Len(ChannelName))
             df2 = GetValue(a, 0)
         End If
 
         ' Without an explicit destination, cumulative intake overwrites the analysed channel
         ' itself. In pattern analysis no destination is resolved.
-        If CFile = "" And Not PatternAnalysis Then
-            CFile = ExtractRFID
+        If DestinationName = "" And Not PatternAnalysis Then
+            DestinationName = ChannelName
             DestinationChannel = ThisChannel
         Else
             If Not PatternAnalysis Then
-                DestinationChannel = GetChannelNumber(CFile)
+                DestinationChannel = GetChannelNumber(DestinationName)
 
                 If DestinationChannel < 0 Then
-                    MsgBox("Intake: Destination channel " & CFile & " not found")
+                    MsgBox("Intake: Destination channel " & DestinationName & " not found")
                     Interpret_Intake = False
                     Exit Function
                 End If
@@ -310,7 +310,7 @@ Partial Public Module Module1
         MealDurCount = 0
         ' Both values are converted to sample counts. Example: 5 s at SInt 0.5 gives 10 samples; 8
         ' s at SInt 2 gives 4.
-        TimeSecs = CInt(ThresholdSec / ALVAREL.SInt)
+        MinEventSamples = CInt(ThresholdSec / ALVAREL.SInt)
         DelaySamples = CInt(MaxPauseSec / ALVAREL.SInt)
         meany = Trigger_SD / 3
         If SlideN < 2 Then
@@ -351,11 +351,11 @@ Partial Public Module Module1
 
             ' The column order must match the per-event rows built below. For file output the
             ' header is built later with the summary instead.
-            txt2 = "Cage" & CFile2 & "Event" & CFile2 & "StartDate" & CFile2 & "StartTime" & CFile2 & "EndDate" & CFile2 & "EndTime" & CFile2 & "InterIn_min" & CFile2 & "In_min" & CFile2 & "In_g" & CFile2 & "In_g_min" & CFile2 & "InF_g_min" & CFile2 & "Stud_t" & CFile2 & "Prob" & CFile2 & "Accum_g"
+            txt2 = "Cage" & FieldDelimiter & "Event" & FieldDelimiter & "StartDate" & FieldDelimiter & "StartTime" & FieldDelimiter & "EndDate" & FieldDelimiter & "EndTime" & FieldDelimiter & "InterIn_min" & FieldDelimiter & "In_min" & FieldDelimiter & "In_g" & FieldDelimiter & "In_g_min" & FieldDelimiter & "InF_g_min" & FieldDelimiter & "Stud_t" & FieldDelimiter & "Prob" & FieldDelimiter & "Accum_g"
             If DoRFID Then
-                txt2 &= CFile2 & "RFID"
+                txt2 &= FieldDelimiter & "RFID"
                 For Each singleID As Integer In AllRFIDs
-                    txt2 &= CFile2 & singleID
+                    txt2 &= FieldDelimiter & singleID
                 Next
             End If
             txt2 &= vbCrLf
@@ -410,7 +410,7 @@ Partial Public Module Module1
 
                 ' A rejected candidate leaves W_Start unchanged, so the next candidate is measured
                 ' from the same start and covers the rejected stretch too.
-                If candidateIntake.length >= TimeSecs And candidateIntake.total_intake >= MinIntakeMass And candidateIntake.mean_sd >= Trigger_SD Then
+                If candidateIntake.length >= MinEventSamples And candidateIntake.total_intake >= MinIntakeMass And candidateIntake.mean_sd >= Trigger_SD Then
                     intakeEvent.sub_events.Add(candidateIntake)
                     intakeEvent.total_intake += candidateIntake.total_intake
                     W_Start = i
@@ -420,7 +420,7 @@ Partial Public Module Module1
 
             intakeEvent = IntakeAnalysis.CombineIntakeEvents(intakeEvent)
 
-            If intakeEvent.end_index - intakeEvent.start_index >= TimeSecs Then
+            If intakeEvent.end_index - intakeEvent.start_index >= MinEventSamples Then
                 intakeEvent.mean_sd = Stats.CalculateAverage(sddata, intakeEvent.start_index, intakeEvent.end_index)
                 W_Start = intakeEvent.start_index
 
@@ -510,7 +510,7 @@ Partial Public Module Module1
                     txt = CStr(closestID)
 
                     For Each singleID As Integer In AllRFIDs
-                        txt &= CFile2 & Math.Round(rawAvailable(singleID), 5)
+                        txt &= FieldDelimiter & Math.Round(rawAvailable(singleID), 5)
                     Next
 
                 End If
@@ -536,10 +536,10 @@ Partial Public Module Module1
                     If intakeEvent.total_intake >= MinIntakeMass And intakeEvent.total_intake < MaxIntakeMass Then
 
                         M10 += 1
-                        txt2 &= Format(df2, "") & CFile2
-                        txt2 &= Format(M10, "0000") & CFile2
-                        txt2 &= GetSampleDateAndTime(W_Start, 7, CFile2) & CFile2
-                        txt2 &= GetSampleDateAndTime(W_End, 7, CFile2) & CFile2
+                        txt2 &= Format(df2, "") & FieldDelimiter
+                        txt2 &= Format(M10, "0000") & FieldDelimiter
+                        txt2 &= GetSampleDateAndTime(W_Start, 7, FieldDelimiter) & FieldDelimiter
+                        txt2 &= GetSampleDateAndTime(W_End, 7, FieldDelimiter) & FieldDelimiter
                         ' Duration counts both end samples. Example: samples 100..159 at SInt 1 s
                         ' give 60 * 1 / 60 = 1.00 min.
                         inMin = (W_End - W_Start + 1) * ALVAREL.SInt / 60
@@ -554,22 +554,22 @@ Partial Public Module Module1
                         End If
                         LastTime = W_End
 
-                        txt2 &= Format(InterIntake, "###0.00") & CFile2
-                        txt2 &= Format(inMin, "###0.00") & CFile2
-                        txt2 &= Format(intakeEvent.total_intake, "##0.000") & CFile2
+                        txt2 &= Format(InterIntake, "###0.00") & FieldDelimiter
+                        txt2 &= Format(inMin, "###0.00") & FieldDelimiter
+                        txt2 &= Format(intakeEvent.total_intake, "##0.000") & FieldDelimiter
 
                         InForce = intakeEvent.total_intake / (W_End - W_Start + 1)
-                        txt2 &= Format(InForce * ALVAREL.SInt * 60, "##0.000") & CFile2 ' force, in g/min
-                        txt2 &= Format(meanz, "##0.00") & CFile2
-                        txt2 &= Format(tp, "##0.00") & CFile2
-                        txt2 &= Format(ts, "##0.000") & CFile2
+                        txt2 &= Format(InForce * ALVAREL.SInt * 60, "##0.000") & FieldDelimiter ' force, in g/min
+                        txt2 &= Format(meanz, "##0.00") & FieldDelimiter
+                        txt2 &= Format(tp, "##0.00") & FieldDelimiter
+                        txt2 &= Format(ts, "##0.000") & FieldDelimiter
                         If DoRFID Then
 
                             If closestID <> 0 Then
                                 sumIntakeList(AllRFIDs.IndexOf(closestID)) += intakeEvent.total_intake
-                                txt2 &= Format(sumIntakeList(AllRFIDs.IndexOf(closestID)), "##0.000") & CFile2
+                                txt2 &= Format(sumIntakeList(AllRFIDs.IndexOf(closestID)), "##0.000") & FieldDelimiter
                             Else
-                                txt2 &= Format(0, "##0.000") & CFile2
+                                txt2 &= Format(0, "##0.000") & FieldDelimiter
                             End If
 
                             txt2 &= Format(txt, "")
@@ -624,7 +624,7 @@ Partial Public Module Module1
             ReDim intakeObj(LastRow + 4)
 
             For k = 0 To LastRow
-                sb2 = Split(sb1(k), CFile2)
+                sb2 = Split(sb1(k), FieldDelimiter)
                 inTime2(k) = CInt(Val(sb2(1)))
                 meallength2(k) = CInt(Val(sb2(2)))
                 totalintake2(k) = CInt(Val(sb2(9)))
@@ -722,12 +722,12 @@ Partial Public Module Module1
             End If
 
             For k = 0 To UBound(sb1)
-                sb2 = Split(sb1(k), CFile2)
-                txt2 &= Format(df2, "") & CFile2
+                sb2 = Split(sb1(k), FieldDelimiter)
+                txt2 &= Format(df2, "") & FieldDelimiter
                 For W_i = 0 To UBound(sb2)
-                    txt2 &= sb2(W_i) & CFile2
+                    txt2 &= sb2(W_i) & FieldDelimiter
                 Next
-                txt2 &= intakePerson(k) & CFile2 & intakeObj(k) & vbCrLf
+                txt2 &= intakePerson(k) & FieldDelimiter & intakeObj(k) & vbCrLf
             Next
 
             ' Sample SD from running sums: sqrt((Σx² - (Σx)²/n) / (n - 1)). Negative rounding
@@ -803,21 +803,21 @@ Partial Public Module Module1
         ALVAREL.ErrorString = "Analyzed from" & Str(StartSample) & " to" & Str(EndSample) & ", g eaten =" & Str(sum)
 
         If SaveSummary And SummaryOutputType = "file" Then
-            SummaryHeader = "File " & ALVAREL.FileName & ", channel " & ExtractRFID & vbCrLf
-            SummaryHeader &= "Intake data from " & GetSampleDateAndTime(StartSample, 7, CFile2)
-            SummaryHeader &= " to " & GetSampleDateAndTime(EndSample, 7, CFile2) & vbCrLf & vbCrLf
+            SummaryHeader = "File " & ALVAREL.FileName & ", channel " & ChannelName & vbCrLf
+            SummaryHeader &= "Intake data from " & GetSampleDateAndTime(StartSample, 7, FieldDelimiter)
+            SummaryHeader &= " to " & GetSampleDateAndTime(EndSample, 7, FieldDelimiter) & vbCrLf & vbCrLf
 
             If Not AllowHML Then
-                SummaryHeader &= "Cage" & CFile2 & "Event" & CFile2
-                SummaryHeader &= "StartDate" & CFile2 & "StartTime" & CFile2 & "EndDate" & CFile2 & "EndTime" & CFile2
-                SummaryHeader &= "InterIn_min" & CFile2
-                SummaryHeader &= "In_min" & CFile2 & "In_g" & CFile2 & "In_g_min" & CFile2 & "InF_g_min" & CFile2 & "Stud_t" & CFile2 & "Prob"
-                SummaryHeader &= CFile2 & "Accum_g"
+                SummaryHeader &= "Cage" & FieldDelimiter & "Event" & FieldDelimiter
+                SummaryHeader &= "StartDate" & FieldDelimiter & "StartTime" & FieldDelimiter & "EndDate" & FieldDelimiter & "EndTime" & FieldDelimiter
+                SummaryHeader &= "InterIn_min" & FieldDelimiter
+                SummaryHeader &= "In_min" & FieldDelimiter & "In_g" & FieldDelimiter & "In_g_min" & FieldDelimiter & "InF_g_min" & FieldDelimiter & "Stud_t" & FieldDelimiter & "Prob"
+                SummaryHeader &= FieldDelimiter & "Accum_g"
                 If DoRFID Then
-                    SummaryHeader &= CFile2 & "RFID"
+                    SummaryHeader &= FieldDelimiter & "RFID"
                     AllRFIDs = RFIDAnalysis.Extract_IDs_From_Channel(zData(RFIDChannel).ToList)
                     For Each singleID As Integer In AllRFIDs
-                        SummaryHeader &= CFile2 & singleID
+                        SummaryHeader &= FieldDelimiter & singleID
                     Next
                 End If
                 SummaryHeader &= vbCrLf

@@ -43,7 +43,7 @@ Partial Public Module Module1
         Dim sX As StringBuilder
         Dim Samp, j, k As Integer
         Dim Value As Single
-        Dim RootNames() As String, HeaderNames() As String, RootModes() As Integer
+        Dim RootNames() As String, HeaderNames() As String, RootPercents() As Integer
         Dim RootWholeCycle() As Boolean, RootNoZeros() As Boolean
         Dim Labels() As String, RootCycleNo As Integer
         Dim SelectedOnly, ToStringOnly As Boolean
@@ -55,7 +55,7 @@ Partial Public Module Module1
         Dim RootNamesPresent As Boolean
         Dim SplitText() As String
         Dim got As Integer
-        Dim [CLS] As Boolean = True ' use international dates and times
+        Dim InternationalDate As Boolean = True ' use international dates and times
 
         ' Delete tabs and double spaces, make searching easier
         Terp = Replace(Terp, vbTab, " ")    ' change tabs to spaces
@@ -75,7 +75,7 @@ Partial Public Module Module1
         ToStringOnly = InStr(s, "to_string") > 0
         ' TO_STRING overrides any DESTINATION.
         If ToStringOnly Then Destination = "string"
-        [CLS] = (InStr(s, "international_date") > 0)   ' if checked, date in international date format
+        InternationalDate = (InStr(s, "international_date") > 0)   ' if checked, date in international date format
         '
         ' the "CriterionChannel" defines the sections
         ' -----------------------------------
@@ -125,7 +125,7 @@ Partial Public Module Module1
         SplitText = Split(s, vbCrLf)
         RootNames = New String(UBound(SplitText)) {}    ' prepare arrays
         HeaderNames = New String(UBound(SplitText)) {}
-        RootModes = New Integer(UBound(SplitText)) {}
+        RootPercents = New Integer(UBound(SplitText)) {}
         RootNoZeros = New Boolean(UBound(SplitText)) {}
         RootWholeCycle = New Boolean(UBound(SplitText)) {}
         Labels = New String(UBound(SplitText)) {}
@@ -156,7 +156,7 @@ Partial Public Module Module1
                             ' only one item found .. :root
                             Labels(RootCycleNo) = Trim(Mid(s, j, Len(s)))
                         End If
-                        RootModes(RootCycleNo) = 100
+                        RootPercents(RootCycleNo) = 100
                         Select Case Labels(RootCycleNo)
                             Case MostLevel, "zenith", "nadir"
                                 If k < Len(s) Then  ' test if a value is present for min
@@ -165,7 +165,7 @@ Partial Public Module Module1
                                     ' value the mode keeps 100.
                                     s1 = Mid(s, k + 1, 3) ' extract percentage
                                     s1 = Replace(s1, "%", " ")
-                                    RootModes(RootCycleNo) = CInt(GetValue(s1, 0))
+                                    RootPercents(RootCycleNo) = CInt(GetValue(s1, 0))
                                 End If
                         End Select
                         If Labels(RootCycleNo) = "" Then Labels(RootCycleNo) = "Mean" ' default
@@ -207,7 +207,7 @@ Partial Public Module Module1
             ' handle the lettered resp channels (resp_A .. resp_K)
             ' --------------------------------------------------------
             '
-            If (RootNamesPresent And LCase(Mid(LCase(s1), 1, 4)) = "resp") And InStr(s1, "_") > 1 Then
+            If (RootNamesPresent And Mid(s1, 1, 4) = "resp") And InStr(s1, "_") > 1 Then
                 s = Mid(s1, 1, InStr(s1, "_"))
                 For i = 65 To 75
                     s2 = s & Chr(i)
@@ -227,7 +227,7 @@ Partial Public Module Module1
                     End If
                 Next
             Else
-                If LCase(Mid(LCase(s1), 1, 4)) = "resp" Then
+                If Mid(s1, 1, 4) = "resp" Then
                     s = UCase(Mid(s1, Len(s1), 1))
                     ' The last character of the name picks the suffix block, so resp_b maps to
                     ' 9..16. A trailing digit has a code below 65 and adds no criterion.
@@ -311,11 +311,11 @@ Partial Public Module Module1
                 Case MostLevel, "level"
                     ' Header codes combine mode, percentage and flags: most_level at 50% with
                     ' whole_cycle and no_zeros gives "L50mwcnz".
-                    s = "L" + Format(RootModes(i), "") + "m"
+                    s = "L" + Format(RootPercents(i), "") + "m"
                 Case "nadir"
-                    s = "N" + Format(RootModes(i), "") + "m"
+                    s = "N" + Format(RootPercents(i), "") + "m"
                 Case "zenith"
-                    s = "Z" + Format(RootModes(i), "") + "m"
+                    s = "Z" + Format(RootPercents(i), "") + "m"
                 Case "range"
                     s = "R"
                 Case "mean"
@@ -389,7 +389,7 @@ Partial Public Module Module1
                         If SearchRangeEndSample - SearchRangeStartSample < 5 Then Continue Do
                         If DateandTime Then
                             If StartHour = False Then   ' offset the date to be the middle of the cycle.
-                                If [CLS] Then
+                                If InternationalDate Then
                                     ' The midpoint uses integer division: start 100 and end 161
                                     ' give 100 + 61 \ 2 = 130. The format argument is 5 when
                                     ' international dates are asked for and 3 otherwise.
@@ -398,7 +398,7 @@ Partial Public Module Module1
                                     s = GetSampleDateAndTime(SearchRangeStartSample + (SearchRangeEndSample - SearchRangeStartSample) \ 2, 3, vbTab) & vbTab
                                 End If
                             Else ' show the start of the cycle
-                                If [CLS] Then
+                                If InternationalDate Then
                                     s = GetSampleDateAndTime(SearchRangeStartSample, 5, vbTab) & vbTab
                                 Else
                                     s = GetSampleDateAndTime(SearchRangeStartSample, 3, vbTab) & vbTab
@@ -417,7 +417,7 @@ Partial Public Module Module1
                                     s1 = RootNames(k)
                                     j = GetChannelNumber(s1 + Format(ii)) ' find the first crit channel
                                     If j >= 0 Then
-                                        Value = FindSection(Labels(k), SearchRangeStartSample, SearchRangeEndSample, RootModes(k), j, RootNoZeros(k), CriterionFound(i), ii, RootWholeCycle(k))
+                                        Value = FindSection(Labels(k), SearchRangeStartSample, SearchRangeEndSample, RootPercents(k), j, RootNoZeros(k), CriterionFound(i), ii, RootWholeCycle(k))
                                         s = vbTab & Format(Value)
                                     Else
                                         ' A "." keeps the column in place when the suffixed
@@ -429,7 +429,7 @@ Partial Public Module Module1
                                     s1 = RootNames(k)
                                     j = RootChannelNumbers(k)
                                     If j > 0 Then
-                                        Value = FindSection(Labels(k), SearchRangeStartSample, SearchRangeEndSample, RootModes(k), j, RootNoZeros(k), CriterionFound(i), ii, RootWholeCycle(k))
+                                        Value = FindSection(Labels(k), SearchRangeStartSample, SearchRangeEndSample, RootPercents(k), j, RootNoZeros(k), CriterionFound(i), ii, RootWholeCycle(k))
                                         s = vbTab & Format(Value)
                                     Else
                                         s = vbTab & "."

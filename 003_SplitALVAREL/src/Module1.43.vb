@@ -11,14 +11,14 @@ Partial Public Module Module1
         Dim Destination As String
         Dim i As Integer
         Dim SectionValue As Single
-        Dim First_Day As Integer
-        Dim Last_Day As Integer
-        Dim IntervalEndSample As Integer
+        Dim NextIntervalStart As Integer
+        Dim IntervalEnd As Integer
+        Dim Suffix As Integer
         Dim bExportString As Boolean
         Dim ColumnHeadings() As String
         Dim ExtractCount As Integer
         Dim ExtractSources() As String
-        Dim ExtractChannel() As String
+        Dim ExtractMethod() As String
         Dim ExtractParams() As String
         Dim ErrMsg As String
         Dim SourceContent() As Integer
@@ -40,7 +40,7 @@ Partial Public Module Module1
         Dim bStartHour As Boolean
         Dim zChan As Integer
         Dim StartIntervalSS As Integer
-        Dim Ampersand As Integer
+        Dim MethodEnd As Integer
         Dim EpochLength As Single
         Dim TempDP As String
         Dim SuppressZeros() As Boolean
@@ -194,7 +194,7 @@ Partial Public Module Module1
 
         '   Redim arrays for number of extraction 
         ReDim ColumnHeadings(UBound(Primary_Sources))
-        ReDim ExtractChannel(UBound(Primary_Sources))
+        ReDim ExtractMethod(UBound(Primary_Sources))
         ReDim PercentmostValue(UBound(Primary_Sources))
         ReDim WholeCycleOnly(UBound(Primary_Sources))
         ReDim SuppressZeros(UBound(Primary_Sources))
@@ -214,27 +214,27 @@ Partial Public Module Module1
                 If Param_Offset > 1 And Mid(CommandString, 1, 1) = ":" Then
                     ExtractCount = ExtractCount + 1
                     ' The heading is the text between ":" and the first space, so ":act_ mean"
-                    ' gives "act_". The second word is the method, and Ampersand marks the
+                    ' gives "act_". The second word is the method, and MethodEnd marks the
                     ' space after it.
                     ColumnHeadings(ExtractCount) = Trim(Mid(CommandString, 2, Param_Offset - 1))
                     Destination = LCase(CommandString)
-                    Ampersand = InStr(Param_Offset + 1, Destination, " ")
-                    If Ampersand > Param_Offset And Ampersand < Len(Destination) Then
-                        ExtractChannel(ExtractCount) = Trim(Mid(Destination, Param_Offset, Ampersand - Param_Offset + 1))
+                    MethodEnd = InStr(Param_Offset + 1, Destination, " ")
+                    If MethodEnd > Param_Offset And MethodEnd < Len(Destination) Then
+                        ExtractMethod(ExtractCount) = Trim(Mid(Destination, Param_Offset, MethodEnd - Param_Offset + 1))
                     Else
-                        ExtractChannel(ExtractCount) = Trim(Mid(Destination, Param_Offset, Len(Destination)))
+                        ExtractMethod(ExtractCount) = Trim(Mid(Destination, Param_Offset, Len(Destination)))
                     End If
                     '   method of computation if value is not specified is mean
                     PercentmostValue(ExtractCount) = 100
-                    Select Case ExtractChannel(ExtractCount)
+                    Select Case ExtractMethod(ExtractCount)
                         Case "most_level", "zenith", "nadir"
-                            If Ampersand < Len(Destination) Then
-                                TempDP = Mid(Destination, Ampersand + 1, 3)
+                            If MethodEnd < Len(Destination) Then
+                                TempDP = Mid(Destination, MethodEnd + 1, 3)
                                 TempDP = Replace(TempDP, "%", " ")
                                 PercentmostValue(ExtractCount) = Val(TempDP)
                             End If
                     End Select
-                    If ExtractChannel(ExtractCount) = "" Then ExtractChannel(ExtractCount) = "Mean"
+                    If ExtractMethod(ExtractCount) = "" Then ExtractMethod(ExtractCount) = "Mean"
                     ' The test uses "> 1" because position 1 always holds ":".
                     If InStr(Destination, "no_zeros") > 1 Then SuppressZeros(ExtractCount) = True
                     If InStr(Destination, "whole_cycle") > 1 Then WholeCycleOnly(ExtractCount) = True
@@ -243,7 +243,7 @@ Partial Public Module Module1
                     If Mid(CommandString, 1, 1) = "{" Then
                         ExtractCount = ExtractCount + 1
                         ColumnHeadings(ExtractCount) = CommandString
-                        ExtractChannel(ExtractCount) = "mean"
+                        ExtractMethod(ExtractCount) = "mean"
                     End If
                 End If
             End If
@@ -304,7 +304,7 @@ Partial Public Module Module1
         For i = 0 To ExtractCount
             ' These codes form the heading suffix; zenith at 90 with no_zeros becomes
             ' "Z90Mnz".
-            Select Case LCase(ExtractChannel(i))
+            Select Case LCase(ExtractMethod(i))
                 Case "most_level", "level"
                     ExtractTime = "L" & Format(PercentmostValue(i), "") & "M"
                 Case "nadir"
@@ -413,20 +413,20 @@ Partial Public Module Module1
             Loop
         End If
 
-        For IntervalEndSample = SuffixMin To SuffixMax
-            If Exists_Suffix(IntervalEndSample) Then
-                First_Day = StartSS
+        For Suffix = SuffixMin To SuffixMax
+            If Exists_Suffix(Suffix) Then
+                NextIntervalStart = StartSS
                 Do
-                    StartIntervalSS = First_Day
-                    ' Each interval covers EpochLength samples, StartIntervalSS to Last_Day
+                    StartIntervalSS = NextIntervalStart
+                    ' Each interval covers EpochLength samples, StartIntervalSS to IntervalEnd
                     ' inclusive. For example, with start 0 and length 60 it covers 0..59 and
                     ' the next one starts at 60. The loop stops once an interval would end
                     ' past StopSS or hold fewer than 6 samples, so a trailing partial interval
                     ' is dropped.
-                    Last_Day = First_Day + EpochLength - 1
+                    IntervalEnd = NextIntervalStart + EpochLength - 1
 
-                    First_Day = Last_Day + 1
-                    If StartIntervalSS < 0 Or Last_Day - StartIntervalSS < 5 Or Last_Day > StopSS Then
+                    NextIntervalStart = IntervalEnd + 1
+                    If StartIntervalSS < 0 Or IntervalEnd - StartIntervalSS < 5 Or IntervalEnd > StopSS Then
                         Exit Do
                     End If
                     '
@@ -436,9 +436,9 @@ Partial Public Module Module1
                             If InternationalDate Then
                                 ' Without start_hour the stamp is the middle sample. For
                                 ' samples 0..59 it is 0 + 59 \ 2 + 1 = 30.
-                                ExtractTime = GetSampleDateAndTime(StartIntervalSS + (Last_Day - StartIntervalSS) \ 2 + 1, 5, vbTab) & vbTab
+                                ExtractTime = GetSampleDateAndTime(StartIntervalSS + (IntervalEnd - StartIntervalSS) \ 2 + 1, 5, vbTab) & vbTab
                             Else
-                                ExtractTime = GetSampleDateAndTime(StartIntervalSS + (Last_Day - StartIntervalSS) \ 2 + 1, 3, vbTab) & vbTab
+                                ExtractTime = GetSampleDateAndTime(StartIntervalSS + (IntervalEnd - StartIntervalSS) \ 2 + 1, 3, vbTab) & vbTab
                             End If
                         Else
                             If InternationalDate Then
@@ -450,15 +450,15 @@ Partial Public Module Module1
                         ctxt.Append(ExtractTime)
                     End If
                     ' The Animal column holds the subject suffix number.
-                    ExtractTime = Format(IntervalEndSample, "")
+                    ExtractTime = Format(Suffix, "")
                     ctxt.Append(ExtractTime)
                     For i = 0 To UBound(ColumnHeadings)
                         Select Case SourceContent(i)
                             Case 2
                                 zCol = ColumnHeadings(i)
-                                zChan = GetChannelNumber(zCol & Format(IntervalEndSample, ""))
+                                zChan = GetChannelNumber(zCol & Format(Suffix, ""))
                                 If zChan >= 0 Then
-                                    SectionValue = FindSection(ExtractChannel(i), StartIntervalSS, Last_Day, PercentmostValue(i), zChan,
+                                    SectionValue = FindSection(ExtractMethod(i), StartIntervalSS, IntervalEnd, PercentmostValue(i), zChan,
                                                                SuppressZeros(i), 0, 0, False)
                                     ExtractTime = "" & vbTab & Format(SectionValue, "")
                                 Else
@@ -469,7 +469,7 @@ Partial Public Module Module1
                                 zCol = ColumnHeadings(i)
                                 zChan = ChannelNumber(i)
                                 If zChan > 0 Then
-                                    SectionValue = FindSection(ExtractChannel(i), StartIntervalSS, Last_Day, PercentmostValue(i), zChan,
+                                    SectionValue = FindSection(ExtractMethod(i), StartIntervalSS, IntervalEnd, PercentmostValue(i), zChan,
                                                                SuppressZeros(i), 0, 0, False)
                                     ExtractTime = "" & vbTab & Format(SectionValue, "")
                                 Else
@@ -478,7 +478,7 @@ Partial Public Module Module1
                                 ctxt.Append(ExtractTime)
                             Case 3
                                 zCol = ColumnHeadings(i)
-                                zCol = "{" & zCol & Format(IntervalEndSample, "") & "}"
+                                zCol = "{" & zCol & Format(Suffix, "") & "}"
                                 CommandString = Trim(ScanForRemarksParameter(zCol))
                                 If CommandString <> "" Then
                                     ExtractTime = vbTab & CommandString

@@ -96,7 +96,7 @@ Partial Public Module Module1
                                     Sauce = grdView.Item(p, j).Value.ToString
                                     If Sauce = Nothing Then Sauce = ""
                                     If Not IsNumeric(Sauce) Then
-                                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Sauce.ToString))
+                                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Sauce))
                                     Else
                                         ' Values pass through Single, so only about seven
                                         ' significant digits survive. Zero is written as "0".
@@ -104,7 +104,7 @@ Partial Public Module Module1
                                         ' notation and the rest in general format. For example,
                                         ' 0.05 and 2500000 use E notation and 12.5 stays 12.5.
                                         Dim y As Single, z As Single, Res1 As Boolean
-                                        y = CSng(Val(Sauce.ToString))
+                                        y = CSng(Val(Sauce))
                                         z = Abs(y)
                                         Res1 = (z = 0)
                                         If Res1 Then
@@ -196,11 +196,11 @@ AppendData:
                                 Sauce = grdView.Item(p, j).Value.ToString
                                 If Sauce = Nothing Then Sauce = ""
                                 If Not IsNumeric(Sauce) Then
-                                    selfAppend.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Sauce.ToString))
+                                    selfAppend.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Sauce))
                                 Else
                                     ' Same number formatting as in the create branch.
                                     Dim y As Single, z As Single, Res1 As Boolean
-                                    y = CSng(Val(Sauce.ToString))
+                                    y = CSng(Val(Sauce))
                                     z = Abs(y)
                                     Res1 = (z = 0)
                                     If Res1 Then
@@ -325,7 +325,7 @@ GotRowCount:
             ' String columns, and never below 20. For example, 12 characters give 97, 15
             ' characters in a Number column give 121 capped to 100, and 1 character gives 9 raised
             ' to 20.
-            ColumnWidth(k) = Int(ColumnWidth(k) * 8 + 1)
+            ColumnWidth(k) = ColumnWidth(k) * 8 + 1
             Select Case ColumnType(k)
                 Case "Number"
                     If ColumnWidth(k) > 100 Then ColumnWidth(k) = 100

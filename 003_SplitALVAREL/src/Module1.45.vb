@@ -78,7 +78,7 @@ Partial Module Module1
         ' Assigning to an Integer rounds the result of the division by the sample interval.
         OnTimeSamples /= ALVAREL.SInt
 
-        RestTimeSamples = Int(CycleTimeSecs - OnTimeSamples * NOn)
+        RestTimeSamples = CycleTimeSecs - OnTimeSamples * NOn
         RestTimeSamples /= ALVAREL.SInt
 
 
@@ -133,7 +133,7 @@ Partial Module Module1
         Dim Target_Channel_Number As Integer
         Dim inequality_pre_samples As Integer
         Dim inequality_post_samples As Integer
-        Dim i_All, i_From_Sample, i_To_Sample As Boolean
+        Dim i_All, i_From_Sample, ArgError As Boolean
         Dim n As Integer
         Dim FromSample, ToSample As Integer
         Dim Samples As Integer
@@ -162,7 +162,7 @@ Partial Module Module1
 
         i_All = False
         i_From_Sample = False
-        i_To_Sample = False
+        ArgError = False
 
         If zCursor.Selected Then
             FromSample = zCursor.FromSample
@@ -199,8 +199,8 @@ Partial Module Module1
 
                 Case "to"
                     ToSample = GetValue(words(i + 1), 0)
-                    ' i_To_Sample doubles as the general error flag for the parsed arguments.
-                    If ToSample > ALVAREL.Samples Then i_To_Sample = True
+                    ' A "to" past the end of the data is also an argument error.
+                    If ToSample > ALVAREL.Samples Then ArgError = True
                     i += 1
 
                 Case "of"
@@ -243,7 +243,7 @@ Partial Module Module1
                 Case "="
 
                 Case Else
-                    If words(i) <> "" Then i_To_Sample = True
+                    If words(i) <> "" Then ArgError = True
                     Exit For
 
             End Select
@@ -251,7 +251,7 @@ Partial Module Module1
         Next
 
 
-        If i_To_Sample Then
+        If ArgError Then
             MsgBox("Argument or data error in criterion channel interpolation command.")
             Return False
         End If
