@@ -32,25 +32,24 @@ Partial Module Module1
                               Optional IncludeHeader As Boolean = True) As String
         Dim i, j, k, f, sc, AC, ItemCount As Integer
         Dim pString, fString As String
-        Dim Weight As Single
+        Dim WheelDiameterCm As Single
         Dim wheel_runs As Boolean
         Dim wheel_revs() As Integer
         Dim wheel_start(),
             wheel_end(), wheel_pause() As Integer
         Dim np, di, nd, nf, ip, nstart As Integer
-        Dim avg, sd As Single
+        Dim avg, NextSample As Single
         Dim revsum As Single
         Dim tm2, tmx1, tmn1 As Single
         Dim pinc As Single
         Dim slo1 As Single
-        Dim tagname As String
+        Dim ColSep As String
         Dim ReadingAreaUnderCurve As Single
-        Dim TotalTimeOfAreaCalculation As Single
+        Dim TotalArea As Single
         Dim FromSample As Integer
         Dim ToSample As Integer
-        Dim SampleGroupRate As Integer
-        Dim AreaGroupSec As Integer
-        Dim Stringreplace As String
+        Dim ReadChannelCount As Integer
+        Dim MaxPauseSamples As Integer
         Dim sum, sum2 As Double
         Dim read_channels() As Integer
         Dim read_codes(), read_types() As String
@@ -71,27 +70,26 @@ Partial Module Module1
             ReDim read_types(32)
             ' -100 means no area type was requested. It is set to 0 once any type contains "area",
             ' and from then on it holds the total area.
-            TotalTimeOfAreaCalculation = -100.0F
-            tagname = ControlChars.Tab
+            TotalArea = -100.0F
+            ColSep = ControlChars.Tab
 
             ItemCount = UBound(ArgCopy)
             FromSample = 0
             ToSample = ALVAREL.Samples - 1
-            SampleGroupRate = 0
-            Weight = 11.43
-            AreaGroupSec = 10
+            ReadChannelCount = 0
+            WheelDiameterCm = 11.43
+            MaxPauseSamples = 10
             For i = 1 To 20
                 read_types(i) = "mean"
             Next
             For AC = 1 To ItemCount
-                Stringreplace = ArgCopy(AC)
-                Select Case Stringreplace
+                Select Case ArgCopy(AC)
                     Case "max_pause", "maximum_pause"
                         ' Options that take a value skip past it, even when it is ignored, so the
                         ' value is not read as a keyword.
                         AC = AC + 1
-                        AreaGroupSec = CInt(Int(GetValue(ArgCopy(AC), 0)))
-                        If AreaGroupSec < 1 Then AreaGroupSec = 1
+                        MaxPauseSamples = CInt(Int(GetValue(ArgCopy(AC), 0)))
+                        If MaxPauseSamples < 1 Then MaxPauseSamples = 1
                     Case "start_animal", "start_cage", "from_animal", "from_cage"
                         AC = AC + 1
                     Case "end_animal", "end_cage", "to_animal", "to_cage"
@@ -114,7 +112,7 @@ Partial Module Module1
 
                     Case "wheel_cm"
                         AC += 1
-                        Weight = GetValue(ArgCopy(AC), 0)
+                        WheelDiameterCm = GetValue(ArgCopy(AC), 0)
                     Case "food_sd"
                         AC += 1
                     Case "water_sd"
@@ -162,9 +160,9 @@ Partial Module Module1
                             read_channels(ip) = 0
                             read_codes(ip) = pString
                             read_types(ip) = fString
-                            If InStr(read_types(ip), "area") > 0 Then TotalTimeOfAreaCalculation = 0.0F
+                            If InStr(read_types(ip), "area") > 0 Then TotalArea = 0.0F
                         Next
-                        SampleGroupRate = ip
+                        ReadChannelCount = ip
 
                 End Select
             Next
@@ -190,10 +188,10 @@ Partial Module Module1
             ' Sample 0 never starts a bout.
             If FromSample = 0 Then FromSample = 1
             ' A bout starts at any sample with a nonzero count. It ends at the first zero sample
-            ' whose window of AreaGroupSec samples, counted from that zero, sums below 1. With
-            ' max_pause 10, that means ten quiet samples in a row. The loop stops AreaGroupSec
+            ' whose window of MaxPauseSamples samples, counted from that zero, sums below 1. With
+            ' max_pause 10, that means ten quiet samples in a row. The loop stops MaxPauseSamples
             ' samples early so the window stays inside the data.
-            For np = FromSample To ((ToSample - AreaGroupSec) - 1)
+            For np = FromSample To ((ToSample - MaxPauseSamples) - 1)
                 If zData(sc)(np) > 0 Then
                     wheel_runs = False
                     wheel_start(nstart) = np
@@ -201,13 +199,13 @@ Partial Module Module1
                         np = np + 1
                         ' This limit uses the whole recording, not ToSample, so a bout that begins
                         ' inside the selection can run past its end.
-                        If np >= (ALVAREL.Samples - AreaGroupSec - 2) Then
+                        If np >= (ALVAREL.Samples - MaxPauseSamples - 2) Then
                             wheel_runs = True
                             Exit Do
                         End If
                         If zData(sc)(np) < 1 Then
                             nd = 0
-                            For f = np To np + AreaGroupSec - 1
+                            For f = np To np + MaxPauseSamples - 1
                                 nd += zData(sc)(f)
                             Next
                             If nd < 1 Then
@@ -215,7 +213,7 @@ Partial Module Module1
                                 Exit Do
                             End If
                         End If
-                    Loop While np < ALVAREL.Samples - 2 - AreaGroupSec
+                    Loop While np < ALVAREL.Samples - 2 - MaxPauseSamples
                     If Not (wheel_runs) Then
                         Exit For 'no more rotation on wheel
                     End If
@@ -243,16 +241,16 @@ Partial Module Module1
 
             If IncludeHeader Then
                 ' The order of these tab-separated columns must match the row fields built below.
-                fString = "Animal" & tagname & "Sample" & tagname & "StartDate" & tagname & "StartTime" & tagname & "EndTime" & tagname
-                fString = fString & "Dur_secs" & tagname & "Wheel_Revs" & tagname & "Still_secs" & tagname
-                fString = fString & "Wheel_Meters" & tagname & "AvgMeters_sec" & tagname & "RunMeters_sec" & tagname & "PrevRun_sec" & tagname
+                fString = "Animal" & ColSep & "Sample" & ColSep & "StartDate" & ColSep & "StartTime" & ColSep & "EndTime" & ColSep
+                fString = fString & "Dur_secs" & ColSep & "Wheel_Revs" & ColSep & "Still_secs" & ColSep
+                fString = fString & "Wheel_Meters" & ColSep & "AvgMeters_sec" & ColSep & "RunMeters_sec" & ColSep & "PrevRun_sec" & ColSep
                 fString = fString & "PostRun_sec"
 
-                If SampleGroupRate = 0 Then
+                If ReadChannelCount = 0 Then
                     fString = fString & vbCrLf
                 Else
-                    For ip = 1 To SampleGroupRate
-                        fString = fString & tagname & read_codes(ip)
+                    For ip = 1 To ReadChannelCount
+                        fString = fString & ColSep & read_codes(ip)
                         fString = fString & "_" & read_types(ip)
                     Next
                     ' Codes ending in "_" would otherwise give "temp__max".
@@ -264,27 +262,27 @@ Partial Module Module1
             End If
 
             For np = 0 To nstart - 1
-                pString = Format(Animal, "") & tagname
-                pString = pString & Format(wheel_start(np), "#000000") & tagname
-                pString = pString & GetSampleDateAndTime(wheel_start(np), 1, Chr(9)) & tagname
-                pString = pString & GetSampleDateAndTime(wheel_end(np), 2, Chr(9)) & tagname
+                pString = Format(Animal, "") & ColSep
+                pString = pString & Format(wheel_start(np), "#000000") & ColSep
+                pString = pString & GetSampleDateAndTime(wheel_start(np), 1, Chr(9)) & ColSep
+                pString = pString & GetSampleDateAndTime(wheel_end(np), 2, Chr(9)) & ColSep
                 ' Duration is the inclusive sample count, end - start + 1.
-                pString = pString & Format((wheel_end(np) - wheel_start(np)) + 1, "") & tagname
-                pString = pString & Format(wheel_revs(np), "") & tagname
-                pString = pString & Format(wheel_pause(np), "") & tagname
+                pString = pString & Format((wheel_end(np) - wheel_start(np)) + 1, "") & ColSep
+                pString = pString & Format(wheel_revs(np), "") & ColSep
+                pString = pString & Format(wheel_pause(np), "") & ColSep
                 ' wheel_cm is taken as the wheel diameter in cm. 100 revs * 11.43 * 3.1415 * 0.01
                 ' gives 35.91 m.
-                avg = wheel_revs(np) * Weight * 3.1415 * 0.01
-                pString = pString & Format(avg, "#0.00") & tagname
+                avg = wheel_revs(np) * WheelDiameterCm * 3.1415 * 0.01
+                pString = pString & Format(avg, "#0.00") & ColSep
                 ' The average speed uses every bout sample, while the next column leaves out the
                 ' pause samples. With 20 samples and 5 pauses, 35.91 m gives 1.796 and 2.394.
                 slo1 = avg / ((wheel_end(np) - wheel_start(np)) + 1)
-                pString = pString & Format(slo1, "#0.000") & tagname
+                pString = pString & Format(slo1, "#0.000") & ColSep
                 nd = (wheel_end(np) - wheel_start(np)) + 1 - wheel_pause(np)
                 ' Keeps the run speed from dividing by zero when every sample is a pause.
                 If nd < 1 Then nd = 1
                 slo1 = avg / nd
-                pString = pString & Format(slo1, "#0.000") & tagname
+                pString = pString & Format(slo1, "#0.000") & ColSep
                 If np > 0 Then
                     ' The gap is counted in samples and converted with SInt. The first bout
                     ' reports 0 here and the last bout reports 0 for PostRun.
@@ -298,15 +296,15 @@ Partial Module Module1
                 Else
                     avg = 0
                 End If
-                pString = pString & tagname & Format(avg * ALVAREL.SInt, "#0.0")
-                If SampleGroupRate = 0 Then
+                pString = pString & ColSep & Format(avg * ALVAREL.SInt, "#0.0")
+                If ReadChannelCount = 0 Then
                     pString = pString + vbCrLf
                 Else
                     di = wheel_start(np)
                     nf = wheel_end(np)
                     ' nf is capped at Samples - 2 so the k + 1 read above stays in range.
                     If nf >= ALVAREL.Samples - 1 Then nf = ALVAREL.Samples - 2
-                    For ip = 1 To SampleGroupRate
+                    For ip = 1 To ReadChannelCount
                         tmx1 = -1.0E+36F
                         tmn1 = 1.0E+36F
                         sum = 0.0
@@ -330,11 +328,10 @@ Partial Module Module1
                                 If tm2 < tmn1 Then tmn1 = tm2
                                 If tm2 > tmx1 Then tmx1 = tm2
                                 If k < nf Then
-                                    sd = zData(read_channels(ip))(k + 1)
+                                    NextSample = zData(read_channels(ip))(k + 1)
                                     ' Trapezoid step, equal to (this + next) / 2 * SInt. Samples 2
-                                    ' and 4 with SInt 1 add 3. sd is only a holder for the next
-                                    ' sample here.
-                                    ReadingAreaUnderCurve = ReadingAreaUnderCurve + tm2 * pinc + (sd - tm2) * pinc / 2.0F
+                                    ' and 4 with SInt 1 add 3.
+                                    ReadingAreaUnderCurve = ReadingAreaUnderCurve + tm2 * pinc + (NextSample - tm2) * pinc / 2.0F
                                 End If
                             Next
 
@@ -367,9 +364,9 @@ Partial Module Module1
                                     tm2 = sum / (nf - di + 1)
                             End Select
                         End If
-                        If TotalTimeOfAreaCalculation >= 0 Then TotalTimeOfAreaCalculation += ReadingAreaUnderCurve
+                        If TotalArea >= 0 Then TotalArea += ReadingAreaUnderCurve
 
-                        pString = pString + tagname + Format(tm2, "")
+                        pString = pString + ColSep + Format(tm2, "")
 
                     Next
                     pString = pString + vbCrLf
@@ -379,7 +376,7 @@ Partial Module Module1
 
             ' When an area was requested and the total over all bouts and channels is exactly zero
             ' (which includes the case of no bouts), nothing is returned.
-            If TotalTimeOfAreaCalculation = 0.0F Then Return ""
+            If TotalArea = 0.0F Then Return ""
 
             Return fString
 

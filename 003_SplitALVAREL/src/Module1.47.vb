@@ -4,7 +4,7 @@ Partial Public Module Module1
         Dim NewO2 As Single
         Dim T() As String
         Dim i, n, ParsAll, Pars(20), ParV As Integer
-        Dim Pip As Single
+        Dim BP As Single
         Dim LastBP As Single
         Dim ConvKcalHr As Single = 1
         Dim NoFlow As Boolean = False
@@ -13,7 +13,7 @@ Partial Public Module Module1
         Dim H2OFract As Single
         Dim Left, Right As Single
         Dim Nup, Nuc As Single
-        Dim LastFi As Single
+        Dim LastVO2 As Single
         ' Missing means no constant was given; the multiply, divide and equate commands test
         ' against it.
         Dim XF As Single = Missing
@@ -256,14 +256,14 @@ Partial Public Module Module1
                 End If
                 LastBP = 101.325
                 For i = 0 To ALVAREL.Samples - 1
-                    Pip = zData(Pars(0))(i)
+                    BP = zData(Pars(0))(i)
                     ' BP readings outside 40..120 are replaced by the last accepted reading, or by
                     ' 101.325 if none has been seen yet. The same rule is used in every pressure
                     ' correction below.
-                    If Pip > 40 And Pip < 120 Then LastBP = Pip Else Pip = LastBP
+                    If BP > 40 And BP < 120 Then LastBP = BP Else BP = LastBP
                     ' Scales to one standard atmosphere: 0.2 read at BP 95 becomes 0.2 * 101.325 /
                     ' 95 = 0.2133.
-                    zData(Pars(2))(i) = CSng(zData(Pars(1))(i) * 101.325 / Pip)
+                    zData(Pars(2))(i) = CSng(zData(Pars(1))(i) * 101.325 / BP)
                 Next
                 Return True
             Case "wvp_correct"
@@ -283,15 +283,15 @@ Partial Public Module Module1
                     MsgBox("DO command - " & T(1) & " WVP channel not specified!")
                     Return False
                 End If
-                Pip = 101.0
+                BP = 101.0
                 LastBP = 101.325
                 For i = 0 To ALVAREL.Samples - 1
-                    Pip = zData(Pars(0))(i)
+                    BP = zData(Pars(0))(i)
                     tmp = zData(Pars(3))(i)
-                    If Pip > 40 And Pip < 120 Then LastBP = Pip Else Pip = LastBP
+                    If BP > 40 And BP < 120 Then LastBP = BP Else BP = LastBP
                     ' Only BP is range-checked; the WVP reading is used as is. Example: 0.2 at BP
                     ' 100 and WVP 2 gives 0.2 * 100 / 98 = 0.2041.
-                    zData(Pars(2))(i) = CSng(zData(Pars(1))(i) * Pip / (Pip - tmp))
+                    zData(Pars(2))(i) = CSng(zData(Pars(1))(i) * BP / (BP - tmp))
                 Next
                 Return True
             Case "flow_correct"
@@ -311,15 +311,15 @@ Partial Public Module Module1
                     MsgBox("DO command - " & T(1) & " WVP channel not specified!")
                     Return False
                 End If
-                Pip = 101.0
+                BP = 101.0
                 LastBP = 101.325
                 For i = 0 To ALVAREL.Samples - 1
-                    Pip = zData(Pars(0))(i)
+                    BP = zData(Pars(0))(i)
                     tmp = zData(Pars(3))(i)
-                    If Pip > 40 And Pip < 120 Then LastBP = Pip Else Pip = LastBP
+                    If BP > 40 And BP < 120 Then LastBP = BP Else BP = LastBP
                     ' Inverse of the gas correction, scaling flow by the dry fraction: 500 at BP
                     ' 100 and WVP 2 gives 500 * 98 / 100 = 490.
-                    zData(Pars(2))(i) = CSng(zData(Pars(4))(i) * (Pip - tmp) / Pip)
+                    zData(Pars(2))(i) = CSng(zData(Pars(4))(i) * (BP - tmp) / BP)
                 Next
                 Return True
             Case "create_fc"
@@ -335,14 +335,14 @@ Partial Public Module Module1
                     MsgBox("DO command - " & T(1) & " gas partial pressure channel not specified!")
                     Return False
                 End If
-                Pip = 101.0
+                BP = 101.0
                 LastBP = 101.325
                 For i = 0 To ALVAREL.Samples - 1
-                    Pip = zData(Pars(0))(i)
+                    BP = zData(Pars(0))(i)
                     tmp = zData(Pars(1))(i)
-                    If Pip > 40 And Pip < 120 Then LastBP = Pip Else Pip = LastBP
+                    If BP > 40 And BP < 120 Then LastBP = BP Else BP = LastBP
                     ' Gas partial pressure divided by BP gives a fraction, e.g. 20 / 100 = 0.2.
-                    zData(Pars(2))(i) = CSng(zData(Pars(1))(i) / Pip)
+                    zData(Pars(2))(i) = CSng(zData(Pars(1))(i) / BP)
                 Next
                 Return True
 
@@ -458,15 +458,15 @@ Partial Public Module Module1
                     MsgBox("DO command - " & T(1) & " VCO2 channel not specified!")
                     Return False
                 End If
-                LastFi = 0.00001
+                LastVO2 = 0.00001
                 For i = 0 To ALVAREL.Samples - 1
                     NewO2 = zData(Pars(5))(i)
                     ' A zero VO2 sample is replaced by the last nonzero one, or by 0.00001 before
                     ' any is seen, so RQ never divides by zero.
                     If NewO2 = 0 Then
-                        NewO2 = LastFi
+                        NewO2 = LastVO2
                     Else
-                        LastFi = NewO2
+                        LastVO2 = NewO2
                     End If
                     tmp = zData(Pars(6))(i)
                     ' Example: VCO2 8 over VO2 10 gives RQ 0.8.

@@ -29,7 +29,7 @@ Partial Public Module Module1
     ''' </summary>
     Public Function getAsymptote(ByVal zD() As Single, Optional minZ As Single = 0.05, Optional maxZ As Single = 0.6, Optional minR2 As Single = 0.97) As Single
         Dim R_2, a, b, c, xc, yc As Double
-        Dim zx, sy, SlopeS, asy, Intc, SESlope, SS_model, SS_residuals, TSE, slopeC As Single
+        Dim zx, sy, SlopeS, asy, Intc, SESlope, SS_model, SS_residuals, TSE, SEEstimate As Single
         Dim counter, i As Integer
         Dim iMax As Integer
         Dim xmax As Integer
@@ -40,7 +40,6 @@ Partial Public Module Module1
         ' The whole array is fitted; Start and Cend are also reported as the sample range in
         ' StatsStuff(10) and (11).
         Dim Cend As Integer = UBound(zD)
-        Dim ending As Boolean = True
         Dim max As Single = 0
 
         ' StatsStuff is replaced on every call, so values from a previous fit never carry over. It
@@ -82,7 +81,7 @@ Partial Public Module Module1
 
         End If
         Dim g() As Single
-        Dim GeneralLocalMax, minsig, maxsig As Single
+        Dim BestR2, minsig, maxsig As Single
         Dim nr As Double
         Dim YAsCorr, asymp As Single
         ' Ar holds one column per trial offset. Row 0 is the offset Y, 1 is R², 2 the slope, 3 the
@@ -101,7 +100,7 @@ Partial Public Module Module1
         ' A falling signal (first > last) gets its asymptote below the data, a rising one above
         ' it. The trial offset starts 0.1% of the range beyond the extreme sample so the log
         ' argument is positive for every sample.
-        If (zD(Start) > zD(Cend)) = ending Then
+        If (zD(Start) > zD(Cend)) Then
             '-----if first > last, start at lower bound
             YAsCorr = minsig - 0.001 * (maxsig - minsig)
             nr = 0
@@ -160,7 +159,7 @@ Partial Public Module Module1
                 End If
                 ' The square root of the residual variance is the standard error of estimate,
                 ' reported as "SEEstimate".
-                slopeC = Math.Sqrt(TSE)
+                SEEstimate = Math.Sqrt(TSE)
                 If c > 1.0E-30 Then
                     R_2 = SS_model / c    '  R square Coeff of determination
                 Else
@@ -232,7 +231,7 @@ Partial Public Module Module1
                 Else
                     Ffit = 10 ^ 6
                 End If
-                slopeC = Math.Sqrt(TSE)
+                SEEstimate = Math.Sqrt(TSE)
                 If c > 1.0E-30 Then
                     R_2 = SS_model / c    '  R square Coeff of determination
                 Else
@@ -254,21 +253,21 @@ Partial Public Module Module1
             Loop Until counter = 300
         End If
         '-----Now find the highest
-        GeneralLocalMax = 0
+        BestR2 = 0
         asy = 0
         Dim p As Integer
         ' p runs to counter inclusive. Ar has 301 columns, so column 300 is readable even when the
         ' scan ran all 300 steps.
         For p = 0 To counter
-            If Ar(1, p) > GeneralLocalMax Then
-                GeneralLocalMax = Ar(1, p)
+            If Ar(1, p) > BestR2 Then
+                BestR2 = Ar(1, p)
                 asy = Ar(0, p)
                 iMax = p
             End If
         Next p
         ' The fine scan restarts one coarse step before the best coarse offset, so it covers the
         ' region on both sides of the peak.
-        If (zD(Start) > zD(Cend)) = ending Then
+        If (zD(Start) > zD(Cend)) Then
             '-----if first > last, start at lower bound
             If iMax > 0 Then
                 YAsCorr = Ar(0, iMax - 1)
@@ -321,7 +320,7 @@ Partial Public Module Module1
                 Else
                     Ffit = 10 ^ 6
                 End If
-                slopeC = Math.Sqrt(TSE)
+                SEEstimate = Math.Sqrt(TSE)
                 If c > 1.0E-30 Then
                     R_2 = SS_model / c    '  R square Coeff of determination
                 Else
@@ -339,7 +338,7 @@ Partial Public Module Module1
                 Ar(3, counter) = Intc
                 Ar(4, counter) = Ffit
                 Ar(5, counter) = SESlope
-                Ar(6, counter) = slopeC
+                Ar(6, counter) = SEEstimate
                 If counter > 3 Then
                     If Ar(1, counter - 3) > Ar(1, counter - 2) And Ar(1, counter - 1) < Ar(1, counter - 2) And Ar(1, counter) < Ar(1, counter - 1) Then Exit Do
                 End If
@@ -399,7 +398,7 @@ Partial Public Module Module1
                 Else
                     Ffit = 10 ^ 6
                 End If
-                slopeC = Math.Sqrt(TSE)
+                SEEstimate = Math.Sqrt(TSE)
                 If c > 1.0E-30 Then
                     R_2 = SS_model / c    '  R square Coeff of determination
                 Else
@@ -417,7 +416,7 @@ Partial Public Module Module1
                 Ar(3, counter) = Intc
                 Ar(4, counter) = Ffit
                 Ar(5, counter) = SESlope
-                Ar(6, counter) = slopeC
+                Ar(6, counter) = SEEstimate
                 If counter > 3 Then
                     If Ar(1, counter - 3) > Ar(1, counter - 2) And Ar(1, counter - 1) < Ar(1, counter - 2) And Ar(1, counter) < Ar(1, counter - 1) Then Exit Do
                 End If
@@ -426,13 +425,13 @@ Partial Public Module Module1
             Loop Until counter = 300
         End If
         '-----Now find the highest
-        GeneralLocalMax = 0
+        BestR2 = 0
         asymp = Ar(0, 0)
         ' Every column up to counter was rewritten by the fine scan, so this picks the best fine
         ' offset only.
         For p = 0 To counter
-            If Ar(1, p) > GeneralLocalMax Then
-                GeneralLocalMax = Ar(1, p)
+            If Ar(1, p) > BestR2 Then
+                BestR2 = Ar(1, p)
                 asymp = Ar(0, p)
                 iMax = p
             End If

@@ -231,7 +231,7 @@ Partial Module Module1
         Dim SampleNum As Integer
         Dim zSampleNum As Integer
         Dim zNum As Integer
-        Dim ZSum, zCumSS, zSS1 As Double
+        Dim ZSum, zCumSS, BestMean As Double
         Dim zValue As Single
         Dim cSD As Single
 
@@ -249,13 +249,13 @@ Partial Module Module1
         If EndAt - StartAt + 1 <= Samples Then
             zNum = 0
             ZSum = 0
-            zSS1 = 0
+            BestMean = 0
             For zSampleNum = StartAt To EndAt
                 ZSum += zData(Channel)(zSampleNum) ' <- ADD TO RUNNING SUM
                 zNum += 1 ' <- MAKE NUMBER OF SAMPLES IN SWEEP
             Next
-            If zNum > 0 Then zSS1 = ZSum / zNum
-            QS.Mean = CSng(zSS1)
+            If zNum > 0 Then BestMean = ZSum / zNum
+            QS.Mean = CSng(BestMean)
             QS.SD = 0.0!
             QS.n = zNum
             Exit Sub
@@ -286,7 +286,7 @@ Partial Module Module1
             If zCumSS < localSS Then ' <- IF THIS IS A BETTER SS, UPDATE OUTPUT
                 localSS = zCumSS
                 localSampleStartMeanAt = SampleNum
-                zSS1 = ZSum
+                BestMean = ZSum
                 ' This is the sample standard deviation with n - 1 in the divisor. Example: 5
                 ' points with a sum of squares of 8 give Sqrt(8 / 4) = 1.41.
                 cSD = localSS / (Samples - 1)
@@ -294,9 +294,9 @@ Partial Module Module1
                 cSD = Sqrt(cSD)
             End If
         Next
-        QS.Mean = CSng(zSS1)
-        QS.SD = CSng(cSD)
-        QS.n = CInt(Samples)
+        QS.Mean = CSng(BestMean)
+        QS.SD = cSD
+        QS.n = Samples
     End Sub
 
     Public Function tProb(ByVal t As Single, ByVal dfn As Integer) As Single

@@ -15,7 +15,6 @@ Partial Public Module Module1
 
         Dim j, bestx As Integer
         Dim br, bs As String
-        Dim ff As Boolean = True
 
         a = Replace(a, vbTab, " ")
         ' Turning "from = 10" into "from 10" makes each option and its value adjacent tokens.
@@ -151,9 +150,9 @@ Partial Public Module Module1
             Dim SaveProb As Double
             Dim wLn() As Single
             Dim S, R, Sxy As Double
-            Dim Prob As Double
+            Dim RSquared As Double
             Dim meanX, meanY As Double
-            Dim Slope, Intercept, SumX2Ret, SumY2B, RSquare, FStat, SE, SEEstimate As Single
+            Dim Slope, Intercept, SSRegression, SSResidual, MSResidual, FStat, SE, SEEstimate As Single
             Dim xx, yy As Single
 
             If TriggerUpwards = True Then
@@ -204,47 +203,46 @@ Partial Public Module Module1
 
                     If S > 1.0E-35 Then
                         Slope = Sxy / S
-                        SumX2Ret = (Sxy ^ 2) / S
+                        SSRegression = (Sxy ^ 2) / S
                     Else
                         Slope = 0.0
-                        SumX2Ret = 0.0
+                        SSRegression = 0.0
                     End If
 
                     Intercept = meanY - Slope * meanX
 
-                    SumY2B = R - SumX2Ret
-                    ' RSquare holds the residual mean square, SSresid / (N - 2), not a coefficient
-                    ' of determination. It feeds F, SEEstimate and SE below.
-                    RSquare = SumY2B / (EndSample - StartSample + 1 - 2)
-                    If RSquare < 0.0 Then RSquare = 0.0
+                    SSResidual = R - SSRegression
+                    ' Residual mean square, SSresid / (N - 2). It feeds F, SEEstimate and SE below.
+                    MSResidual = SSResidual / (EndSample - StartSample + 1 - 2)
+                    If MSResidual < 0.0 Then MSResidual = 0.0
 
-                    If RSquare > 0.0 Then
+                    If MSResidual > 0.0 Then
                         ' F = SSreg / MSresid on 1 and N - 2 degrees of freedom. A zero residual
                         ' fixes it at 1e6 instead of dividing by zero.
-                        FStat = SumX2Ret / RSquare
+                        FStat = SSRegression / MSResidual
                     Else
                         FStat = 1000000.0#
                     End If
-                    SEEstimate = Math.Sqrt(RSquare)
+                    SEEstimate = Math.Sqrt(MSResidual)
 
                     If R > 1.0E-30 Then
-                        ' Prob is SSreg / SSyy, the r² of the log-linear fit. This is the value
+                        ' RSquared is SSreg / SSyy, the r² of the log-linear fit. This is the value
                         ' bResult(1) stores, the one that picks the best asymptote, and the one
                         ' reported as "RSquared".
-                        Prob = SumX2Ret / R
+                        RSquared = SSRegression / R
                     Else
-                        Prob = 1.0
+                        RSquared = 1.0
                     End If
-                    If Prob > 1.0 Then Prob = 1.0
-                    If Prob < 0.0 Then Prob = 0.0
+                    If RSquared > 1.0 Then RSquared = 1.0
+                    If RSquared < 0.0 Then RSquared = 0.0
 
                     If S > 1.0E-35 Then
-                        SE = Math.Sqrt(RSquare / S)
+                        SE = Math.Sqrt(MSResidual / S)
                     Else
                         SE = 0.0
                     End If
 
-                    bResult(1, localN) = Prob
+                    bResult(1, localN) = RSquared
                     If localN > 3 Then
                         ' Stops once r² has dropped three times in a row, r[n-3] > r[n-2] > r[n-1]
                         ' > r[n], so the search walks just past the peak. It needs at least five
@@ -306,40 +304,40 @@ Partial Public Module Module1
 
                     If S > 1.0E-35 Then
                         Slope = Sxy / S
-                        SumX2Ret = (Sxy ^ 2) / S
+                        SSRegression = (Sxy ^ 2) / S
                     Else
                         Slope = 0.0
-                        SumX2Ret = 0.0
+                        SSRegression = 0.0
                     End If
 
                     Intercept = meanY - Slope * meanX
 
-                    SumY2B = R - SumX2Ret
-                    RSquare = SumY2B / (EndSample - StartSample + 1 - 2)
-                    If RSquare < 0.0 Then RSquare = 0.0
+                    SSResidual = R - SSRegression
+                    MSResidual = SSResidual / (EndSample - StartSample + 1 - 2)
+                    If MSResidual < 0.0 Then MSResidual = 0.0
 
-                    If RSquare > 0.0 Then
-                        FStat = SumX2Ret / RSquare
+                    If MSResidual > 0.0 Then
+                        FStat = SSRegression / MSResidual
                     Else
                         FStat = 1000000.0#
                     End If
-                    SEEstimate = Math.Sqrt(RSquare)
+                    SEEstimate = Math.Sqrt(MSResidual)
 
                     If R > 1.0E-30 Then
-                        Prob = SumX2Ret / R
+                        RSquared = SSRegression / R
                     Else
-                        Prob = 1.0
+                        RSquared = 1.0
                     End If
-                    If Prob > 1.0 Then Prob = 1.0
-                    If Prob < 0.0 Then Prob = 0.0
+                    If RSquared > 1.0 Then RSquared = 1.0
+                    If RSquared < 0.0 Then RSquared = 0.0
 
                     If S > 1.0E-35 Then
-                        SE = Math.Sqrt(RSquare / S)
+                        SE = Math.Sqrt(MSResidual / S)
                     Else
                         SE = 0.0
                     End If
 
-                    bResult(1, localN) = Prob
+                    bResult(1, localN) = RSquared
                     If localN > 3 Then
                         If bResult(1, localN - 3) > bResult(1, localN - 2) And bResult(1, localN - 1) < bResult(1, localN - 2) And bResult(1, localN) < bResult(1, localN - 1) Then
                             Exit Do
@@ -369,7 +367,7 @@ Partial Public Module Module1
 
             ' It then spits out these values as the asymptote, the slope (slope_samp) and the intercept (intercept)
 
-            If TriggerUpwards = ff Then
+            If TriggerUpwards Then
                 ' The fine pass restarts one coarse step nearer the data and moves by 0.1% of the
                 ' range, so ten fine steps span one coarse step. It overwrites bResult from column
                 ' 0, so coarse results are gone after this.
@@ -417,10 +415,10 @@ Partial Public Module Module1
 
                     If S > 1.0E-35 Then
                         Slope = Sxy / S
-                        SumX2Ret = (Sxy ^ 2) / S
+                        SSRegression = (Sxy ^ 2) / S
                     Else
                         Slope = 0.0
-                        SumX2Ret = 0.0
+                        SSRegression = 0.0
                     End If
 
                     Intercept = meanY - Slope * meanX
@@ -429,32 +427,32 @@ Partial Public Module Module1
                     bResult(2, localN) = Slope
                     bResult(3, localN) = Intercept
 
-                    SumY2B = R - SumX2Ret
-                    RSquare = SumY2B / (EndSample - StartSample + 1 - 2)
-                    If RSquare < 0.0 Then RSquare = 0.0
+                    SSResidual = R - SSRegression
+                    MSResidual = SSResidual / (EndSample - StartSample + 1 - 2)
+                    If MSResidual < 0.0 Then MSResidual = 0.0
 
-                    If RSquare > 0.0 Then
-                        FStat = SumX2Ret / RSquare
+                    If MSResidual > 0.0 Then
+                        FStat = SSRegression / MSResidual
                     Else
                         FStat = 1000000.0#
                     End If
-                    SEEstimate = Math.Sqrt(RSquare)
+                    SEEstimate = Math.Sqrt(MSResidual)
 
                     If R > 1.0E-30 Then
-                        Prob = SumX2Ret / R
+                        RSquared = SSRegression / R
                     Else
-                        Prob = 1.0
+                        RSquared = 1.0
                     End If
-                    If Prob > 1.0 Then Prob = 1.0
-                    If Prob < 0.0 Then Prob = 0.0
+                    If RSquared > 1.0 Then RSquared = 1.0
+                    If RSquared < 0.0 Then RSquared = 0.0
 
                     If S > 1.0E-35 Then
-                        SE = Math.Sqrt(RSquare / S)
+                        SE = Math.Sqrt(MSResidual / S)
                     Else
                         SE = 0.0
                     End If
 
-                    bResult(1, localN) = Prob
+                    bResult(1, localN) = RSquared
                     bResult(4, localN) = FStat
                     bResult(5, localN) = SE
                     bResult(6, localN) = SEEstimate
@@ -513,42 +511,42 @@ Partial Public Module Module1
 
                     If S > 1.0E-35 Then
                         Slope = Sxy / S
-                        SumX2Ret = (Sxy ^ 2) / S
+                        SSRegression = (Sxy ^ 2) / S
                     Else
                         Slope = 0.0
-                        SumX2Ret = 0.0
+                        SSRegression = 0.0
                     End If
 
                     Intercept = meanY - Slope * meanX
                     bResult(2, localN) = Slope
                     bResult(3, localN) = Intercept
 
-                    SumY2B = R - SumX2Ret
-                    RSquare = SumY2B / (EndSample - StartSample + 1 - 2)
-                    If RSquare < 0.0 Then RSquare = 0.0
+                    SSResidual = R - SSRegression
+                    MSResidual = SSResidual / (EndSample - StartSample + 1 - 2)
+                    If MSResidual < 0.0 Then MSResidual = 0.0
 
-                    If RSquare > 0.0 Then
-                        FStat = SumX2Ret / RSquare
+                    If MSResidual > 0.0 Then
+                        FStat = SSRegression / MSResidual
                     Else
                         FStat = 1000000.0#
                     End If
-                    SEEstimate = Math.Sqrt(RSquare)
+                    SEEstimate = Math.Sqrt(MSResidual)
 
                     If R > 1.0E-30 Then
-                        Prob = SumX2Ret / R
+                        RSquared = SSRegression / R
                     Else
-                        Prob = 1.0
+                        RSquared = 1.0
                     End If
-                    If Prob > 1.0 Then Prob = 1.0
-                    If Prob < 0.0 Then Prob = 0.0
+                    If RSquared > 1.0 Then RSquared = 1.0
+                    If RSquared < 0.0 Then RSquared = 0.0
 
                     If S > 1.0E-35 Then
-                        SE = Math.Sqrt(RSquare / S)
+                        SE = Math.Sqrt(MSResidual / S)
                     Else
                         SE = 0.0
                     End If
 
-                    bResult(1, localN) = Prob
+                    bResult(1, localN) = RSquared
                     bResult(4, localN) = FStat
                     bResult(5, localN) = SE
                     bResult(6, localN) = SEEstimate
@@ -599,8 +597,7 @@ Partial Public Module Module1
             StatsStuff(4).NumValue = bResult(1, bestx)
             StatsStuff(5).NumValue = bResult(4, bestx)
 
-            Dim prob2 As Single = FProb(FStat, 1, EndSample - StartSample + 1 - 2)
-            StatsStuff(6).NumValue = prob2
+            StatsStuff(6).NumValue = FProb(FStat, 1, EndSample - StartSample + 1 - 2)
             StatsStuff(8).NumValue = bResult(5, bestx)
             StatsStuff(9).NumValue = bResult(6, bestx)
         End If
@@ -816,7 +813,6 @@ Partial Public Module Module1
         Dim J1 As Integer = 0
         Dim TRef(ALVAREL.Samples) As Single
         Dim NewIterative As Boolean = True
-        Dim ZeroTemp As Integer = 0
         Dim CriteriaChannelNum As Integer
 
         ' Here NewIterative selects the test direction, and only "o" channels test for a rise.
@@ -909,7 +905,7 @@ Partial Public Module Module1
         ' ties to even.
         k = QuickMedian(CriteriaArray, 0)
 
-        Return k + ZeroTemp
+        Return k
     End Function
 
     ''' <summary>
@@ -929,7 +925,7 @@ Partial Public Module Module1
         Dim GasChan As Integer
         Dim CritChannel As String = ""
         Dim CriteriaChan As Integer
-        Dim Duh As Single
+        Dim ZValue As Single
         Dim j As Integer
         ' word(0) is the command. Each keyword advances j past its value.
         For j = 1 To Ubound1
@@ -964,9 +960,9 @@ Partial Public Module Module1
         End If
 
         ' DoGetZ repeats both channel lookups and returns 0 when either fails.
-        Duh = DoGetZ(GasChannel, CritChannel)
+        ZValue = DoGetZ(GasChannel, CritChannel)
 
-        If Duh > 0.0 Then
+        If ZValue > 0.0 Then
             ' UserVars(50) is 1 when a positive baseline was found and 0 otherwise.
             ALVAREL.UserVars(50) = 1.0
         Else
@@ -974,7 +970,7 @@ Partial Public Module Module1
         End If
 
         ' Written even when 0, so a failed run clears the previous baseline.
-        ALVAREL.ZStored = Duh
+        ALVAREL.ZStored = ZValue
         Return True
     End Function
 

@@ -243,7 +243,7 @@ Partial Public Module Module1
     Public Function StripChannels(baseNumber As Integer) As Boolean
         Dim i As Integer
         Dim Buff, s As String
-        Dim a2, dummy, maxSuffix As Integer
+        Dim a2, UnderscorePos, maxSuffix As Integer
         'first delete some useless stuff
         Interpret("delete channels BP* commMs ElSeconds Markers scratchpad RQ_A RQ_B VO2_A VO2_b VH2O_A VH2O_B")
         'shift the numeric suffixes 24..1 in the remarks by baseNumber
@@ -264,27 +264,27 @@ Partial Public Module Module1
         'update channel names
         For i = 0 To ALVAREL.Channels - 1
             Buff = ALVAREL.Units(i)
-            dummy = InStrRev(Buff, "_")
+            UnderscorePos = InStrRev(Buff, "_")
             ' The underscore must sit in the last four characters and must not be the last
             ' character. For example, "O2_3" gives s = "3" and becomes "O2_" plus 3 + baseNumber.
-            If dummy >= Len(Buff) - 3 And dummy < Len(Buff) Then
-                s = Mid(Buff, dummy + 1, 2)
+            If UnderscorePos >= Len(Buff) - 3 And UnderscorePos < Len(Buff) Then
+                s = Mid(Buff, UnderscorePos + 1, 2)
                 If IsNumeric(s) Then
                     'bring up the back number
                     a2 = CInt(Val(s))
                     ' A name of one to three characters with no underscore also passes the test
-                    ' above with dummy = 0. This guard keeps such a name unchanged when it is
+                    ' above with UnderscorePos = 0. This guard keeps such a name unchanged when it is
                     ' numeric.
-                    If dummy > 0 Then
+                    If UnderscorePos > 0 Then
                         a2 += baseNumber
-                        Buff = Mid(Buff, 1, dummy) & Format(a2, "")
+                        Buff = Mid(Buff, 1, UnderscorePos) & Format(a2, "")
                         ALVAREL.Units(i) = Buff
                     End If
                 Else
                     'bring up the middle letter
                     a2 = Asc(s)
                     a2 = a2 + 1
-                    Buff = Mid(Buff, 1, dummy) & Chr(a2)
+                    Buff = Mid(Buff, 1, UnderscorePos) & Chr(a2)
                     ALVAREL.Units(i) = Buff
                 End If
             End If
@@ -338,12 +338,12 @@ Partial Public Module Module1
         Dim wnums As Integer
         Dim wcount As Integer
         Dim c As String
-        Dim OrigBoolean(ALVAREL.Samples), v0 As Single
+        Dim WorkData(ALVAREL.Samples), v0 As Single
         Dim SavedData() As Single
         Dim BooleanChannel As Integer
-        Dim IntakeIndex As Integer = -1
+        Dim BorrowedChannel As Integer = -1
         Dim cc2 As String ' ChannelOriginalName
-        Dim BooleanChannelExists As Boolean
+        Dim BorrowedChannelFound As Boolean
 
         a = Replace(a, vbTab, " ")
         a = Replace(a, " = ", " ")
@@ -397,28 +397,28 @@ Partial Public Module Module1
         ReDim SavedData(ALVAREL.Samples)
         'find last non-food, non-water channel
         c = ""
-        BooleanChannelExists = False
-        IntakeIndex = -1
+        BorrowedChannelFound = False
+        BorrowedChannel = -1
         i = ALVAREL.Channels
         ' Every index down to 0 is checked. The match ignores case.
         Do
             i -= 1
             cc2 = LCase(ALVAREL.Units(i))
             If InStr(cc2, "food") < 1 And InStr(cc2, "water") < 1 Then
-                BooleanChannelExists = True
+                BorrowedChannelFound = True
                 Exit Do
             End If
         Loop While i > 0
-        If BooleanChannelExists Then
+        If BorrowedChannelFound Then
             'found, use that.
-            IntakeIndex = i
-            c = ALVAREL.Units(IntakeIndex)
+            BorrowedChannel = i
+            c = ALVAREL.Units(BorrowedChannel)
             For i = 0 To ALVAREL.Samples - 1
-                SavedData(i) = zData(IntakeIndex)(i)
+                SavedData(i) = zData(BorrowedChannel)(i)
             Next i
             ' The name and data of the borrowed channel are saved in c and SavedData and restored
             ' on every exit after this point. A newly created channel stays.
-            ALVAREL.Units(IntakeIndex) = "NaiveBoolean"
+            ALVAREL.Units(BorrowedChannel) = "NaiveBoolean"
         Else
             'not found create new one
             Interpret_Create("create channel NaiveBoolean")
@@ -427,7 +427,7 @@ Partial Public Module Module1
         BooleanChannel = GetChannelNumber("NaiveBoolean")
 
         For i = 0 To ALVAREL.Samples - 1
-            OrigBoolean(i) = zData(ChanNum)(i)
+            WorkData(i) = zData(ChanNum)(i)
         Next i
         Dim sg_coeffs(FilterWindow) As Double
         i2 = 0
@@ -442,7 +442,7 @@ Partial Public Module Module1
         For i = (FilterWindow - 1) / 2 To ALVAREL.Samples - 1 - CInt((FilterWindow - 1) / 2)
             v = 0
             For i0 = 0 To i2 - 1
-                v += OrigBoolean(i - (FilterWindow - 1) \ 2 + i0) * sg_coeffs(i0)
+                v += WorkData(i - (FilterWindow - 1) \ 2 + i0) * sg_coeffs(i0)
             Next i0
             smoothData(i) = v
         Next i
@@ -453,14 +453,14 @@ Partial Public Module Module1
             smoothData(i) = smoothData(ALVAREL.Samples - 1 - CInt((FilterWindow - 1) / 2))
         Next i
         For i = 0 To ALVAREL.Samples - 1
-            OrigBoolean(i) = smoothData(i)
+            WorkData(i) = smoothData(i)
         Next i
         smoothData = Nothing
 
         'obtain velocities
         Dim v2(ALVAREL.Samples) As Single
         For i = 1 To ALVAREL.Samples - 2
-            v2(i) = OrigBoolean(i + 1) - OrigBoolean(i - 1)
+            v2(i) = WorkData(i + 1) - WorkData(i - 1)
             ' This is a central difference scaled by 60/SInt. With SInt 1, a rise of 0.5 across
             ' the two neighbours gives 30.
             v2(i) *= 60 / ALVAREL.SInt
@@ -471,7 +471,7 @@ Partial Public Module Module1
         For i = 0 To ALVAREL.Samples - 1
             ' Squaring drops the sign, so the cutoff acts on the squared rate. A cutoff of 0.002
             ' matches a rate magnitude of about 0.045.
-            OrigBoolean(i) = (v2(i)) ^ 2
+            WorkData(i) = (v2(i)) ^ 2
         Next i
         v2 = Nothing
 
@@ -480,7 +480,7 @@ Partial Public Module Module1
         ' The first and last 8 samples, and any sample where the intake is exactly 0, are never
         ' marked quiet.
         For i = 8 To ALVAREL.Samples - 9 'find value 1 or 0
-            If OrigBoolean(i) <= QuietCutOff And zData(ChanNum)(i) <> 0 Then zData(BooleanChannel)(i) = 1 Else zData(BooleanChannel)(i) = 0
+            If WorkData(i) <= QuietCutOff And zData(ChanNum)(i) <> 0 Then zData(BooleanChannel)(i) = 1 Else zData(BooleanChannel)(i) = 0
         Next i
 
         'do a contiguous to fill spaces between significant quiet periods
@@ -493,10 +493,10 @@ Partial Public Module Module1
         b2 = Interpret_Contiguous(a)
         If Not b2 Then
             'restore Original info and exit
-            If IntakeIndex >= 0 And c <> "" Then
-                ALVAREL.Units(IntakeIndex) = c
+            If BorrowedChannel >= 0 And c <> "" Then
+                ALVAREL.Units(BorrowedChannel) = c
                 For i = 0 To ALVAREL.Samples - 1
-                    zData(IntakeIndex)(i) = SavedData(i)
+                    zData(BorrowedChannel)(i) = SavedData(i)
                 Next i
             End If
             MsgBox("Naive intake: Error in Boolean creation", vbExclamation)
@@ -616,10 +616,10 @@ Partial Public Module Module1
         ' The borrowed channel is restored only after this call, because the command looks up
         ' NaiveBoolean by name.
         b2 = Interpret_Interpolate_Across_Criterion("interpolate_across_criterion criterion_channel NaiveBoolean criterion_value 0", True)
-        If IntakeIndex >= 0 And c <> "" Then
-            ALVAREL.Units(IntakeIndex) = c
+        If BorrowedChannel >= 0 And c <> "" Then
+            ALVAREL.Units(BorrowedChannel) = c
             For i = 0 To ALVAREL.Samples - 1
-                zData(IntakeIndex)(i) = SavedData(i)
+                zData(BorrowedChannel)(i) = SavedData(i)
             Next i
         End If
 

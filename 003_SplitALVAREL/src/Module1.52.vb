@@ -88,7 +88,7 @@ Partial Public Module Module1
         Dim max_SD As Single = 0.1
         Dim SD_slide As Integer = 15
         Dim Min_Animal_Mass As Single = 10
-        Dim Extrapolate As Boolean = False
+        Dim NoExtrapolation As Boolean = False
         Dim Max_Animal_Mass As Single = 1500
         Dim z As Single = 0.5
 
@@ -116,10 +116,9 @@ Partial Public Module Module1
                         MsgBox("Intermittent_Mass3: Target channel " & s(i) & " not found!", MsgBoxStyle.Exclamation)
                         Return False
                     End If
-                ' Despite its name, the flag records that extrapolation is off. The call passes
-                ' Not Extrapolate, so extrapolation is on by default.
+                ' The call passes Not NoExtrapolation, so extrapolation is on by default.
                 Case "no_extrapolate", "no_extrapolation"
-                    Extrapolate = True
+                    NoExtrapolation = True
                 Case "min_habitat_mass"
                     i += 1
                     Min_Habitat_Mass = GetValue(s(i), 0)
@@ -174,10 +173,8 @@ Partial Public Module Module1
 
         ' The undo snapshot is taken before the target channel is replaced.
         MakeUndo()
-        Dim d() As Single
-        d = LibDataAnalysis.DataAnalysisCpp.AnalyzeBodyMass(zData(SourceChannel), z, SD_slide, 0.00001F, max_SD, Min_Habitat_Mass, Max_Habitat_Mass, Min_Animal_Mass, Max_Animal_Mass, Not Extrapolate)
         ' The whole target array is replaced by the returned array, not written sample by sample.
-        zData(TargetChannel) = d
+        zData(TargetChannel) = LibDataAnalysis.DataAnalysisCpp.AnalyzeBodyMass(zData(SourceChannel), z, SD_slide, 0.00001F, max_SD, Min_Habitat_Mass, Max_Habitat_Mass, Min_Animal_Mass, Max_Animal_Mass, Not NoExtrapolation)
         Return True
     End Function
     <Serializable>
@@ -405,7 +402,7 @@ Partial Public Module Module1
         Dim parameters As String = ""
         Dim SummarySuffix As Integer = 0
         Dim ExcludeCount As Integer = 0
-        Dim MinimumMacroLines As Integer = 5
+        Dim BinMinutes As Integer = 5
         Dim doActivity As Boolean = False
         Dim Excludes(20) As String
         ' Tokens 0 and 1 are the command words.
@@ -435,8 +432,8 @@ Partial Public Module Module1
                 Case "bin_minutes"
                     i += 1
                     ' Bin width in minutes, at least 1.
-                    MinimumMacroLines = GetValue(s(i), 0)
-                    If MinimumMacroLines < 1 Then MinimumMacroLines = 1
+                    BinMinutes = GetValue(s(i), 0)
+                    If BinMinutes < 1 Then BinMinutes = 1
                 Case "intake_parameters"
                     ' All remaining tokens are forwarded to intake_processing. The outer loop
                     ' still visits them as keywords.
@@ -456,9 +453,9 @@ Partial Public Module Module1
         Dim d As Date = ALVAREL.StartDate
         ' Number of bins. For example, 1440 minutes with 5-minute bins gives 288. Arrays get one
         ' spare slot because CInt rounds to nearest.
-        Dim MacroLines As Integer = DateDiff(DateInterval.Minute, d, ALVAREL.EndDate)
-        MacroLines = CInt(MacroLines / MinimumMacroLines)
-        Dim SoyBin(MacroLines + 1) As Integer, Line As Integer
+        Dim BinCount As Integer = DateDiff(DateInterval.Minute, d, ALVAREL.EndDate)
+        BinCount = CInt(BinCount / BinMinutes)
+        Dim ActivityPerBin(BinCount + 1) As Integer, Line As Integer
         Dim foodMatrix As New Dictionary(Of Integer, Single())
         Dim waterMatrix As New Dictionary(Of Integer, Single())
         Dim v As String
@@ -490,11 +487,11 @@ Partial Public Module Module1
                 ms = CDate(s(4) & " " & s(5))
                 n = DateDiff(DateInterval.Minute, d, ms)
                 ' The event's minute offset from StartDate is rounded to the nearest bin.
-                n = CInt(n / MinimumMacroLines)
+                n = CInt(n / BinMinutes)
                 kk = CInt(s(14))
                 Dim z As Single = CSng(s(8))
                 If Not targetdictionary.ContainsKey(kk) Then
-                    Dim singles(MacroLines + 1) As Single
+                    Dim singles(BinCount + 1) As Single
                     targetdictionary.Add(kk, singles)
                 End If
                 targetdictionary(kk)(n) += z
@@ -504,7 +501,7 @@ Partial Public Module Module1
         ' from one dictionary only add to the other, so neither collection changes while its own
         ' keys are enumerated.
         For Each kk In foodMatrix.Keys.Concat(waterMatrix.Keys)
-            Dim Singles(MacroLines + 1) As Single
+            Dim Singles(BinCount + 1) As Single
             If Not foodMatrix.ContainsKey(kk) Then foodMatrix.Add(kk, Singles)
             If Not waterMatrix.ContainsKey(kk) Then waterMatrix.Add(kk, Singles)
         Next
@@ -524,26 +521,26 @@ Partial Public Module Module1
         Else
             k2 = 0
         End If
-        If Not foodMatrix.ContainsKey(k2) Then foodMatrix.Add(k2, New Single(MacroLines + 1) {}) : waterMatrix.Add(k2, New Single(MacroLines + 1) {})
+        If Not foodMatrix.ContainsKey(k2) Then foodMatrix.Add(k2, New Single(BinCount + 1) {}) : waterMatrix.Add(k2, New Single(BinCount + 1) {})
         ct = 0
         ' Converts per-bin amounts to running totals. For example, 0.2, 0, 0.5 becomes 0.2, 0.2,
         ' 0.7.
-        For Line = 0 To MacroLines
+        For Line = 0 To BinCount
             ct += foodMatrix(k1)(Line)
             foodMatrix(k1)(Line) = ct
         Next
         ct = 0
-        For Line = 0 To MacroLines
+        For Line = 0 To BinCount
             ct += foodMatrix(k2)(Line)
             foodMatrix(k2)(Line) = ct
         Next
         ct = 0
-        For Line = 0 To MacroLines
+        For Line = 0 To BinCount
             ct += waterMatrix(k1)(Line)
             waterMatrix(k1)(Line) = ct
         Next
         ct = 0
-        For Line = 0 To MacroLines
+        For Line = 0 To BinCount
             ct += waterMatrix(k2)(Line)
             waterMatrix(k2)(Line) = ct
         Next
@@ -557,9 +554,9 @@ Partial Public Module Module1
                 ' Samples are indexed as seconds, so one bin spans bin*60 samples. Differencing
                 ' xbreak and ybreak across each bin turns running counts into counts per bin. Bin
                 ' 0 stays 0.
-                For time = MinimumMacroLines * 60 To ALVAREL.Samples - 1 Step MinimumMacroLines * 60
-                    SoyBin(CInt(time / 60 / MinimumMacroLines)) = zData(xbreak)(time) - zData(xbreak)(time - MinimumMacroLines * 60)
-                    SoyBin(CInt(time / 60 / MinimumMacroLines)) += zData(ybreak)(time) - zData(ybreak)(time - MinimumMacroLines * 60)
+                For time = BinMinutes * 60 To ALVAREL.Samples - 1 Step BinMinutes * 60
+                    ActivityPerBin(CInt(time / 60 / BinMinutes)) = zData(xbreak)(time) - zData(xbreak)(time - BinMinutes * 60)
+                    ActivityPerBin(CInt(time / 60 / BinMinutes)) += zData(ybreak)(time) - zData(ybreak)(time - BinMinutes * 60)
                 Next
             End If
         End If
@@ -581,15 +578,15 @@ Partial Public Module Module1
         Dim xbinTime As Integer = GetMarkerPosition(0, 48 + SummarySuffix, 0, True)
         Dim xbin As Integer = 0
         ' xbin stays 0 when the marker position is negative.
-        If xbinTime >= 0 Then xbin = CInt(xbinTime / 60 / MinimumMacroLines)
-        For Line = 0 To MacroLines
-            v &= Str(Line * MinimumMacroLines) & vbTab
-            v &= Str(Line * MinimumMacroLines - xbin) & vbTab
+        If xbinTime >= 0 Then xbin = CInt(xbinTime / 60 / BinMinutes)
+        For Line = 0 To BinCount
+            v &= Str(Line * BinMinutes) & vbTab
+            v &= Str(Line * BinMinutes - xbin) & vbTab
             v &= Format(foodMatrix(k1)(Line), "#.00") & vbTab
             v &= Format(foodMatrix(k2)(Line), "#.00") & vbTab
             v &= Format(waterMatrix(k1)(Line), "#.00") & vbTab
             v &= Format(waterMatrix(k2)(Line), "#.00")
-            If doActivity Then v &= vbTab & Format(SoyBin(Line), "")
+            If doActivity Then v &= vbTab & Format(ActivityPerBin(Line), "")
             v &= vbCrLf
         Next
         ' The table replaces Macro.MacroString2, which is cleared instead when no animal
