@@ -249,10 +249,10 @@ Partial Public Module Module1
     End Function
 
     Public Function Interpret_Interpolate(ByVal a As String) As Boolean
-        Dim i, lCount, ua As Int32, zOk As Boolean
+        Dim i, lCount, ua As Int32, UnknownKeyword As Boolean
 
         Dim FromAt, ToAt, FromSD, ToSD As Int32
-        Dim FromBase, BaseValue As Single
+        Dim BaseValue As Single
         Dim ls() As String
         Dim FromMean, ToMean, ChangePerSample As Single
         Dim c(,) As Single, m() As Single
@@ -266,7 +266,7 @@ Partial Public Module Module1
 
         FromAt = zCursor.FromSample
         ToAt = zCursor.ToSample
-        zOk = False
+        UnknownKeyword = False
         FromSD = 0
         ToSD = 0
         ' A constant fill with no "value" keyword writes Missing.
@@ -321,16 +321,15 @@ Partial Public Module Module1
                 Case "end_section", "end_average"
                     i += 1
                     ToSD = GetValue(ls(i), 0)
-                ' Here zOk True means an unrecognised keyword was met, and parsing stops.
                 Case Else
-                    zOk = True
+                    UnknownKeyword = True
                     Exit Do
             End Select
 
             i += 1
         Loop
 
-        If zOk = True Then
+        If UnknownKeyword = True Then
             MsgBox("Error in Interpolate command")
             Return False
         End If
@@ -345,7 +344,6 @@ Partial Public Module Module1
             Case 1 'Linear
                 MakeUndo()
                 FromMean = GetBaseMean(ALVAREL.Active, FromAt, -FromSD)
-                FromBase = FromMean
                 ToMean = GetBaseMean(ALVAREL.Active, ToAt, ToSD)
                 ' Non-integer results round to even, e.g. FromAt 100 with FromSD 5 gives 97.5,
                 ' stored as 98, and ToAt 200 with ToSD 5 gives 202.5, stored as 202.
@@ -357,7 +355,7 @@ Partial Public Module Module1
                 ' sample gets ToMean.
                 ChangePerSample = (ToMean - FromMean) / (ToAt - FromAt)
                 For i = FromAt To ToAt
-                    zData(ALVAREL.Active)(i) = FromBase + ChangePerSample * (i - FromAt)
+                    zData(ALVAREL.Active)(i) = FromMean + ChangePerSample * (i - FromAt)
                 Next i
         End Select
 
@@ -414,13 +412,12 @@ Partial Public Module Module1
 
     Public Function Interpret_Mean(ByVal a As String) As Boolean
 
-        Dim i, s As Int32
+        Dim i, CriterionChanNum As Int32
         Dim Total, Sum2, Sum3, Sum4, Variance, SD, Value As Double 'Stop precision rounding errors
         Dim N As Double
         Dim ChannelNumber As Int32
         Dim Min As Single = 1.0E+38
         Dim Max As Single = -1.0E+38
-        Dim Test As Boolean
 
         a = Replace(a, vbTab, " ")
         a = Replace(a, "  ", " ")
@@ -468,12 +465,12 @@ Partial Public Module Module1
             End Select
             i += 1
         Loop
-        s = -1
+        CriterionChanNum = -1
         If Criterion = "" Then
         Else
-            s = GetChannelNumber(CriterionChan)
+            CriterionChanNum = GetChannelNumber(CriterionChan)
             ' An unknown criterion channel fails without setting an error string.
-            If s < 0 Then Return False
+            If CriterionChanNum < 0 Then Return False
         End If
 
         ' An empty or reversed range, including a single sample, means the whole recording.
@@ -495,7 +492,7 @@ Partial Public Module Module1
         StatsStuff(12).Description = "Kurtosis"
         StuffStatsGeneric(13, FromSample, ToSample)
         N = 0
-        If s < 0 Then
+        If CriterionChanNum < 0 Then
             For i = FromSample To ToSample
                 Value = zData(ChannelNumber)(i)
                 If Value > Max Then Max = Value
@@ -508,11 +505,10 @@ Partial Public Module Module1
             N = ToSample + 1 - FromSample
         Else
             For i = FromSample To ToSample
-                Value = zData(s)(i)
+                Value = zData(CriterionChanNum)(i)
                 ' An unrecognised operator selects no samples, so the output becomes "."
                 ' placeholders.
-                Test = MeetsCriterion(Value, Criterion, LimitValue)
-                If Test = True Then
+                If MeetsCriterion(Value, Criterion, LimitValue) Then
                     Value = zData(ChannelNumber)(i)
                     If Value > Max Then Max = Value
                     If Value < Min Then Min = Value
@@ -560,13 +556,12 @@ Partial Public Module Module1
                 Value = 0
             End If
             StatsStuff(11).NumValue = Value
-            Dim SampleCount As Double = TotalSamples
             If TotalSamples > 3 And TotalSamples < 100000 And SD > 0.000001 Then
-                Value = (SampleCount + 1) * (SampleCount * Sum4 - 4 * Total * Sum3 + 6 * (Total ^ 2 * Sum2 / SampleCount) - 3 * (Total ^ 4 / SampleCount ^ 2))
-                Value /= (SampleCount - 1) * (SampleCount - 2) * (SampleCount - 3) * (SD ^ 4)
+                Value = (N + 1) * (N * Sum4 - 4 * Total * Sum3 + 6 * (Total ^ 2 * Sum2 / N) - 3 * (Total ^ 4 / N ^ 2))
+                Value /= (N - 1) * (N - 2) * (N - 3) * (SD ^ 4)
                 ' Subtracting this term gives excess kurtosis, near 0 for normally distributed
                 ' data.
-                Value -= (3 * (SampleCount - 1) ^ 2) / ((SampleCount - 2) * (SampleCount - 3))
+                Value -= (3 * (N - 1) ^ 2) / ((N - 2) * (N - 3))
             Else
                 Value = 0
             End If

@@ -134,13 +134,13 @@ Partial Public Module Module1
             Case "findwindow", "find_window" : Interpret = Interpret_NadZenLev(InputString)
             Case "findsection", "find_section" 'not scroll!
                 ' The cursor is saved and restored so find_section leaves the selection unchanged.
-                Dim j2 As Integer = zCursor.FromSample
-                Dim i2 As Integer = zCursor.ToSample
+                Dim SavedFrom As Integer = zCursor.FromSample
+                Dim SavedTo As Integer = zCursor.ToSample
 
                 Interpret = Interpret_NadZenLev(InputString)
 
-                zCursor.FromSample = j2
-                zCursor.ToSample = i2
+                zCursor.FromSample = SavedFrom
+                zCursor.ToSample = SavedTo
             Case "getstats"
                 Interpret = Interpret_GetStats(InputString)
             Case "macro_message", "message", "prompt", "macro_prompt", "msgbox", "speak", "announce" : Interpret = Interpret_Prompt(InputString)

@@ -29,7 +29,6 @@ Partial Public Module Module1
 
         SS = LCase(GetStringParameterString(a, "To"))
         If SS = "" Then SS = "spreadsheet"
-        SS = LCase(SS)
 
         Dim decimalplaces As String = LCase(GetStringParameterString(a, "decimal_places"))
 
@@ -53,7 +52,6 @@ Partial Public Module Module1
             End If
         End If
 
-        Dim value2 As Double
 
         If StatsStuff Is Nothing Then
             MsgBox("The WRITESTATS Option can only be used after a GetStats command!")
@@ -81,7 +79,7 @@ Partial Public Module Module1
 
 
 
-        Select Case LCase(SS)
+        Select Case SS
             Case "spreadsheet"
 
                 ' A value of vbCrLf is a row break. Col is set to -1 so the next write's += 1
@@ -146,8 +144,7 @@ Partial Public Module Module1
                 Else
                     ' Rounding applies only to numeric values; text is written unchanged.
                     If IsNumeric(value1) Then
-                        value2 = Val(value1)
-                        FrmSplitALVAREL.DGV1.Rows(SpreadSheet.Row).Cells(SpreadSheet.Col).Value = Format(value2, format1)
+                        FrmSplitALVAREL.DGV1.Rows(SpreadSheet.Row).Cells(SpreadSheet.Col).Value = Format(Val(value1), format1)
                     Else
                         FrmSplitALVAREL.DGV1.Rows(SpreadSheet.Row).Cells(SpreadSheet.Col).Value = value1
                     End If
@@ -269,7 +266,7 @@ Partial Public Module Module1
 
             ' Empty text jumps to the error exit; every Select branch returns before Auggie.
             If ToWrite = "" Then GoTo Auggie
-            Select Case LCase(Destination)
+            Select Case Destination
                 Case "spreadsheet"
 
                     If ToWrite = vbCrLf Then

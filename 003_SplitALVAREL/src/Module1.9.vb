@@ -32,7 +32,7 @@ Partial Public Module Module1
         '
         ' Parameter(optional): clear_first: The clipboard is first cleared
 
-        Dim FromSample As Integer
+        Dim WindowSamples As Integer
         Dim ToSample As Integer
         Dim criteria As Single
         Dim criteriaEnd As Single
@@ -149,14 +149,14 @@ Partial Public Module Module1
         Next i
 
         ' Statistics variables initiation
-        Dim zAve As Double = 0
+        Dim SectionSum As Double = 0
         Dim zAveCount As Integer = 0
-        Dim zStdDev As Double = 0
+        Dim SectionSumSq As Double = 0
         Dim zAveAccu As Double = 0
         Dim zSqAccu As Double
         Dim zVal As Single
-        Dim zMin As Double
-        Dim zMax As Double
+        Dim zLargest As Double
+        Dim zSmallest As Double
         Dim zCount As Integer
 
         If zDestination = "clipboard" Then
@@ -198,14 +198,13 @@ Partial Public Module Module1
         Dim iDisDeStart As Integer
         Dim iDisDeEnd As Integer
         Dim iCritaPos As Integer
-        Dim jCh As String
+        Dim ColumnTitle As String
         Dim zStr As String
-        Dim iFound As Integer
         Dim iTotal As Integer
         Dim zLines() As String
 
         If LCase(zChnlName) <> "[date_and_time]" Then
-            iCh = GetChannelNumber(LCase(zChnlName))
+            iCh = GetChannelNumber(zChnlName)
             If iCh < 0 Then
                 ALVAREL.ErrorString = "Extract data: Source channel " & zChnlName & " does not exist."
                 Return False
@@ -317,48 +316,46 @@ Partial Public Module Module1
                         ' The window length is the section length times the percentage, and never
                         ' less than 1. Example: a section from 200 to 299 at 33% gives 99 * 0.33 =
                         ' 32.67, stored as 33. A missing percentage gives 0, which becomes 1.
-                        FromSample = iDisDeEnd - iDisDeStart
-                        FromSample = FromSample * (zPercentage / 100)
-                        If FromSample < 1 Then FromSample = 1
+                        WindowSamples = iDisDeEnd - iDisDeStart
+                        WindowSamples = WindowSamples * (zPercentage / 100)
+                        If WindowSamples < 1 Then WindowSamples = 1
                         If LCase(zChnlName) <> "[date_and_time]" Then ' find the selected sample to extract
                             Select Case LCase(zExtProc)
                                 Case "most_level"
-                                    iCritaPos = FindLevelSection(iDisDeStart, iDisDeEnd, FromSample, iCh)
+                                    iCritaPos = FindLevelSection(iDisDeStart, iDisDeEnd, WindowSamples, iCh)
                                 Case "zenith"
-                                    iCritaPos = FindZenithSection(iDisDeStart, iDisDeEnd, FromSample, iCh)
+                                    iCritaPos = FindZenithSection(iDisDeStart, iDisDeEnd, WindowSamples, iCh)
                                 Case "nadir"
-                                    iCritaPos = FindNadirSection(iDisDeStart, iDisDeEnd, FromSample, iCh)
+                                    iCritaPos = FindNadirSection(iDisDeStart, iDisDeEnd, WindowSamples, iCh)
                                 Case "middle"
                                     ' Centres the window in the section. Example: a section from
-                                    ' 200 to 299 with FromSample 33 gives 200 + 49 - 16 = 233.
-                                    iCritaPos = iDisDeStart + (iDisDeEnd - iDisDeStart) \ 2 - FromSample \ 2
+                                    ' 200 to 299 with WindowSamples 33 gives 200 + 49 - 16 = 233.
+                                    iCritaPos = iDisDeStart + (iDisDeEnd - iDisDeStart) \ 2 - WindowSamples \ 2
                                 Case "start"
-                                    iCritaPos = iDisDeStart + FromSample - 1
+                                    iCritaPos = iDisDeStart + WindowSamples - 1
                                 Case "end"
-                                    iCritaPos = iDisDeEnd - FromSample - 5  ' just a little away from the end
+                                    iCritaPos = iDisDeEnd - WindowSamples - 5  ' just a little away from the end
                                     If iCritaPos < iDisDeStart Then iCritaPos = iDisDeStart
                                 Case Else
-                                    FromSample = iDisDeEnd - iDisDeStart
+                                    WindowSamples = iDisDeEnd - iDisDeStart
                                     iCritaPos = iDisDeStart
                             End Select
                             If zExtType = "range" Then
-                                ' zMin collects the largest value and zMax the smallest, so zMin -
-                                ' zMax is the range of the window.
-                                zMin = -(10 ^ 32)
-                                zMax = 10 ^ 32
-                                ' The bounds are inclusive, so each window covers FromSample + 1
+                                zLargest = -(10 ^ 32)
+                                zSmallest = 10 ^ 32
+                                ' The bounds are inclusive, so each window covers WindowSamples + 1
                                 ' samples.
-                                For j = iCritaPos To iCritaPos + FromSample
+                                For j = iCritaPos To iCritaPos + WindowSamples
                                     zVal = zData(iCh)(j)
-                                    If zVal > zMin Then zMin = zVal
-                                    If zVal < zMax Then zMax = zVal
+                                    If zVal > zLargest Then zLargest = zVal
+                                    If zVal < zSmallest Then zSmallest = zVal
                                 Next j
-                                zVal = zMin - zMax
+                                zVal = zLargest - zSmallest
                             ElseIf zExtType = "sd" Or zExtType = "std_dev" Then ' Standard deviation
                                 zAveAccu = 0
                                 zSqAccu = 0
                                 zCount = 0
-                                For j = iCritaPos To iCritaPos + FromSample
+                                For j = iCritaPos To iCritaPos + WindowSamples
                                     zAveAccu += zData(iCh)(j)
                                     zSqAccu += zData(iCh)(j) ^ 2
                                     zCount += 1
@@ -377,42 +374,42 @@ Partial Public Module Module1
                             Else    ' Assume average
                                 zAveAccu = 0
                                 zCount = 0
-                                For j = iCritaPos To iCritaPos + FromSample
+                                For j = iCritaPos To iCritaPos + WindowSamples
                                     zAveAccu += zData(iCh)(j)
                                     zCount += 1
                                 Next j
                                 zVal = zAveAccu / zCount
                             End If
                             ' Extract user variables
-                            zAve += zVal
+                            SectionSum += zVal
                             zAveCount += 1
-                            zStdDev += zVal * zVal
+                            SectionSumSq += zVal * zVal
 
                             If Not zExtract Then
                                 If iNthFound = 0 Then
                                     If zChnlTitle = "" Then
-                                        jCh = zChnlName
+                                        ColumnTitle = zChnlName
                                         ' The title is the source name up to its last underscore,
                                         ' plus the criterion value. Example: "Pressure_raw" with
                                         ' value 3 gives "Pressure_3". An underscore at position 1
                                         ' is kept.
-                                        If InStrRev(jCh, "_") > 1 Then
-                                            jCh = Mid(jCh, 1, InStrRev(jCh, "_") - 1)
+                                        If InStrRev(ColumnTitle, "_") > 1 Then
+                                            ColumnTitle = Mid(ColumnTitle, 1, InStrRev(ColumnTitle, "_") - 1)
                                         End If
-                                        jCh &= "_" & Format(iCrita, "")
+                                        ColumnTitle &= "_" & Format(iCrita, "")
                                         iResult += 1
                                     Else
-                                        jCh = zChnlTitle
+                                        ColumnTitle = zChnlTitle
                                         iResult += 1
                                     End If
                                     If zDestination = "spreadsheet" Then
                                         If Spread_GetTitle(SpreadSheet.Col) <> "" Then SpreadSheet.Col += 1 ' the next criterion value gets the next column
-                                        Spread_SetTitle(SpreadSheet.Col, jCh)
+                                        Spread_SetTitle(SpreadSheet.Col, ColumnTitle)
                                         ' Set to -1 so that the first increment writes the first
                                         ' value to row 0.
                                         SpreadSheet.Row = -1
                                     ElseIf zDestination = "clipboard" Then
-                                        Are(0, iResult) = jCh
+                                        Are(0, iResult) = ColumnTitle
                                     End If
                                 End If     ' if not
                                 iNthFound += 1
@@ -443,7 +440,7 @@ Partial Public Module Module1
                                 iNthFound += 1
                                 If zDestination = "spreadsheet" Then
                                     ' Dates are taken at the position of the centred window.
-                                    iCritaPos = iDisDeStart + (iDisDeEnd - iDisDeStart) \ 2 - FromSample \ 2
+                                    iCritaPos = iDisDeStart + (iDisDeEnd - iDisDeStart) \ 2 - WindowSamples \ 2
                                     SpreadSheet.Row += 1
                                     If SpreadSheet.Row >= FrmSplitALVAREL.DGV1.RowCount - 5 Then
                                         FrmSplitALVAREL.DGV1.Rows.Add(100)
@@ -456,7 +453,7 @@ Partial Public Module Module1
                                              GetSampleDateAndTime(iCritaPos, 3, vbTab)
                                     End If
                                 ElseIf zDestination = "clipboard" Then
-                                    iCritaPos = iDisDeStart + (iDisDeEnd - iDisDeStart) \ 2 - FromSample \ 2
+                                    iCritaPos = iDisDeStart + (iDisDeEnd - iDisDeStart) \ 2 - WindowSamples \ 2
                                     If interDate Then
                                         Are(iNthFound, iResult) = GetSampleDateAndTime(iCritaPos, 5, vbTab)
                                     Else
@@ -477,8 +474,8 @@ Partial Public Module Module1
             If zAveCount > 0 Then
                 ' UserVars 1 is the mean of the section results, 2 their sample standard deviation
                 ' and 3 the number of sections.
-                ALVAREL.UserVars(1) = zAve / zAveCount
-                zAveAccu = zStdDev - zAve ^ 2 / zAveCount
+                ALVAREL.UserVars(1) = SectionSum / zAveCount
+                zAveAccu = SectionSumSq - SectionSum ^ 2 / zAveCount
                 If zAveAccu < 0 Then zAveAccu = 0
                 If zAveCount > 1 Then
                     zAveAccu = Math.Sqrt(zAveAccu / (zAveCount - 1))
@@ -522,8 +519,7 @@ Partial Public Module Module1
                             Else
                                 zStr &= vbCrLf
                             End If
-                            iFound = Len(zStr)
-                            Mid$(sFormat, iNthFound, iFound) = zStr
+                            Mid$(sFormat, iNthFound, Len(zStr)) = zStr
                             iNthFound += Len(zStr)
                         End If
                     Next i

@@ -602,22 +602,18 @@ Partial Module Module1
         ' for progressive lag, standard in calorimetry (Lusk, Pauly, ex Kleiber)
         ' 2 samples = 2 minutes typically (not checked to be true at present)
 
-        Dim sPoints As Integer
         Dim Gas As Integer
 
         Gas = ChanNum
-        sPoints = ALVAREL.Samples
         Dim lastS As Integer
 
-        lastS = sPoints - 1
+        lastS = ALVAREL.Samples - 1
         'do lag (minutes)
 
         Dim l As Integer
         Dim i As Integer
-        Dim q As Integer
 
         l = Lag
-        q = lastS
 
 
         If l < 0 Then Return False
@@ -625,14 +621,14 @@ Partial Module Module1
         ' Ascending order matters: each read at i + l lies ahead of the write at i, so it still
         ' sees unshifted data. Example with samples a,b,c,d,e and Lag 2: after this loop
         ' c,d,e,d,e, after the next loop c,d,e,e,e.
-        For i = 0 To q - l
+        For i = 0 To lastS - l
             zData(Gas)(i) = zData(Gas)(i + l)
         Next i
 
-        ' Index q - l now holds the original last sample, so the tail is padded with that value.
+        ' Index lastS - l now holds the original last sample, so the tail is padded with that value.
         ' Lag 0 leaves the channel unchanged.
-        For i = q - l To lastS
-            zData(Gas)(i) = zData(Gas)(q - l)
+        For i = lastS - l To lastS
+            zData(Gas)(i) = zData(Gas)(lastS - l)
         Next i
 
         Return True
@@ -721,8 +717,8 @@ Partial Module Module1
 
         ' ("cal_vlmetoxy{volume=v3;standard=v4;dew_point=has;water_term=has}")
 
-        Dim FracO2 As Double
-        Dim FracCO2 As Double
+        Dim VO2 As Double
+        Dim VCO2 As Double
 
         Dim i As Integer
 
@@ -746,21 +742,21 @@ Partial Module Module1
 
                 ' 0.7906 is 1 − 0.2094. Example: F = 500, O2 = 0.01, CO2 = 0.008 gives 500 ×
                 ' 0.0083248 / 0.7906 = 5.265.
-                FracO2 = zData(Fnum)(i) * (zData(Onum)(i) - 0.2094 * zData(Cnum)(i)) / 0.7906
+                VO2 = zData(Fnum)(i) * (zData(Onum)(i) - 0.2094 * zData(Cnum)(i)) / 0.7906
 
                 ' With Inum, each sample's own factor replaces H2Ofactor in the same formula.
                 If Inum >= 0 Then
-                    FracCO2 = zData(Fnum)(i) * (zData(Cnum)(i) + zData(Inum)(i) * zData(Onum)(i)) / (1.0! + zData(Inum)(i))
+                    VCO2 = zData(Fnum)(i) * (zData(Cnum)(i) + zData(Inum)(i) * zData(Onum)(i)) / (1.0! + zData(Inum)(i))
                 Else
-                    FracCO2 = zData(Fnum)(i) * (zData(Cnum)(i) + H2Ofactor * zData(Onum)(i)) / (1.0! + H2Ofactor)
+                    VCO2 = zData(Fnum)(i) * (zData(Cnum)(i) + H2Ofactor * zData(Onum)(i)) / (1.0! + H2Ofactor)
                 End If
 
                 ' Both results are computed from the incoming O2 and CO2 values before either
                 ' channel is overwritten. Writing Onum any earlier would feed the converted O2
                 ' into the CO2 formula.
-                zData(Onum)(i) = CSng(FracO2)
+                zData(Onum)(i) = CSng(VO2)
 
-                zData(Cnum)(i) = CSng(FracCO2)
+                zData(Cnum)(i) = CSng(VCO2)
 
                 If i Mod 10000 = 0 Then
                     UpdateProgressBar(CInt((100 * (i / ALVAREL.Samples))))
@@ -781,7 +777,6 @@ Partial Module Module1
     Public Function Do_VH2O(ByVal Fnum As Integer, ByVal Wnum As Integer, Optional ByVal Inum As Integer = -1) As Boolean
         ' F = Flow
 
-        Dim dH2O As Double
 
         Dim i As Integer
 
@@ -831,9 +826,8 @@ Partial Module Module1
 
                 ' Example: a product of 100 becomes 100 × 0.803 × 60 / 1000 = 4.818. Progress is
                 ' reported only during the first pass.
-                dH2O = zData(Wnum)(i) * 0.803 * 60.0 / 1000.0 ' convert mg/min to kg/h (= liters/h)
+                zData(Wnum)(i) = CSng(zData(Wnum)(i) * 0.803 * 60.0 / 1000.0) ' convert mg/min to kg/h (= liters/h)
 
-                zData(Wnum)(i) = CSng(dH2O)
 
             Next
 

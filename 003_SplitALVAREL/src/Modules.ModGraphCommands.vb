@@ -121,8 +121,7 @@ Module ModGraphCommands
         ' Division is sent as a linear transform by the reciprocal. A divisor of 100 gives slope
         ' 0.01, and a divisor of 3 gives Single 0.3333333.
         divisor = 1 / divisor
-        Dim j As String = "transform linear all_samples slope " & Format(divisor, "") & "  intercept 0"
-        Return j
+        Return "transform linear all_samples slope " & Format(divisor, "") & "  intercept 0"
     End Function
 
     <GraphCommandAttribute("Transform.Common.Multiply")>
@@ -547,10 +546,10 @@ Module ModGraphCommands
     <GraphCommandAttribute("Transform.Selection.Span Selected")>
     Public Function TransformSpan(ByVal sender As Object, ByVal args As GraphEventArgs) As String
 
-        Dim ChRight As New DlgSimpleInput("Change Selection Right (End)", "Samples")
-        ChRight.TextBox1.Text = "0.2094"
-        If ChRight.ShowDialog() <> DialogResult.OK Then Return ""
-        Return String.Format("correction span_channel selected span_value {0}", ChRight.Read())
+        Dim SpanInput As New DlgSimpleInput("Change Selection Right (End)", "Samples")
+        SpanInput.TextBox1.Text = "0.2094"
+        If SpanInput.ShowDialog() <> DialogResult.OK Then Return ""
+        Return String.Format("correction span_channel selected span_value {0}", SpanInput.Read())
     End Function
 #End Region
 #Region "Replace With Constant (Add)"
