@@ -10,17 +10,6 @@ Imports LibExpeDataUI
 <TestClass>
 Public Class GraphAnalyzeJobsTests
 
-    ''' <summary>The menu item at a dotted path of a form's menu.</summary>
-    Private Shared Function Item(form As Form, path As String) As ToolStripMenuItem
-        Dim items = form.Controls.OfType(Of MenuStrip)().First().Items
-        Dim found As ToolStripMenuItem = Nothing
-        For Each part In path.Split("."c)
-            found = items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = part)
-            items = found.DropDownItems
-        Next
-        Return found
-    End Function
-
     Private Shared Function OpenGraph(name As String, channels As String(), value As Func(Of Integer, Integer, Single),
                                       Optional markers As (Integer, Char)() = Nothing) As ExpeDataChart
         OpenDataFile(MakeDataFile(name, channels, 200, value, markers))

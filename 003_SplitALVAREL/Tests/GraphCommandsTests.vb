@@ -30,25 +30,15 @@ Public Class GraphCommandsTests
         OpenDataFile(MakeDataFile("graphmenus", {"Alpha", "Beta"}, 50, Function(c, s) c * 100 + s))
         Assert.IsTrue(Interpret("active channel Alpha"))
         FrmSplitALVAREL.GraphToolStripMenuItem.PerformClick()
-        Dim menu = Graph.Controls.OfType(Of MenuStrip)().First()
-        Dim item = Function(path As String) As ToolStripMenuItem
-                       Dim items = menu.Items
-                       Dim found As ToolStripMenuItem = Nothing
-                       For Each part In path.Split("."c)
-                           found = items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = part)
-                           items = found.DropDownItems
-                       Next
-                       Return found
-                   End Function
 
         FrmSplitALVAREL.ChkRecMacro.Checked = True
-        item("Transform.Common.Flip").PerformClick()
+        Item(Graph, "Transform.Common.Flip").PerformClick()
         FrmSplitALVAREL.ChkRecMacro.Checked = False
         AssertChannel(Enumerable.Range(0, 50).Select(Function(s) CSng(-s)).ToArray(), Channel(0), "Flip")
         StringAssert.Contains(FrmSplitALVAREL.TxtMacro.Text, "'RecordMacroCommand: " & vbCrLf & "transform linear all_samples slope -1 intercept 0")
 
         AnswerSimpleInput("Gamma")
-        item("Tools.Create.New Channel").PerformClick()
+        Item(Graph, "Tools.Create.New Channel").PerformClick()
         Assert.AreEqual(3, ALVAREL.Channels)
         Assert.IsTrue(GetChannelNumber("Gamma") >= 0)
         Graph.Close()

@@ -55,6 +55,17 @@ Public Module TestSupport
     ''' <summary>The text of the last message box that was closed.</summary>
     Public LastMessage As String
 
+    ''' <summary>The menu item at a dotted path of a form's menu.</summary>
+    Public Function Item(form As Form, path As String) As ToolStripMenuItem
+        Dim items = form.Controls.OfType(Of MenuStrip)().First().Items
+        Dim found As ToolStripMenuItem = Nothing
+        For Each part In path.Split("."c)
+            found = items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = part)
+            items = found.DropDownItems
+        Next
+        Return found
+    End Function
+
     ''' <summary>When a T (of the named type, if given) is shown, lets fill set its controls and clicks the button.</summary>
     Public Sub Answer(Of T As Form)(fill As Action(Of T), Optional button As String = "OK_Button", Optional type As String = Nothing)
         Dim tm As New Timer With {.Interval = 100}
