@@ -25,7 +25,7 @@ Public Class FrmImport1
         ' Assemble the fully qualified file name of the data import file (in .csv format)
         Me.OpenFileDialog1.InitialDirectory = ALVAREL.PathName
         Me.OpenFileDialog1.Filter = "Text files (*.txt, *.asc, *.csv)|*.txt;*.asc;*.csv|" & "All files (*.*)|*.*"
-        Me.OpenFileDialog1.ShowDialog()
+        If Me.OpenFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         Dim Afile As String = Me.OpenFileDialog1.FileName
         If Afile = "" Then Exit Sub   ' bail out if no filename selected
         Dim M1 As String
@@ -164,7 +164,8 @@ Public Class FrmImport1
         End If
 
         ' Find the last completely valid timestamp in the import file, DT4
-        M1 = LL(UBound(LL) - 2)
+        M1 = ""
+        If UBound(LL) >= 2 Then M1 = LL(UBound(LL) - 2)
         N = InStr(M1, "/")
         If N > 1 And N <= 5 Then
             ' block of timestamped data found
