@@ -186,7 +186,7 @@ Public Class FrmSelectChannels
             unit = LCase(CheckedListBox1.Items.Item(i).ToString())
             pivot = InStrRev(unit, searchstring)
             ' Example: "vo2_3" with "_3" needs the match at 5 - 2 + 1 = 4.
-            If pivot = (Len(unit) - Len(searchstring) + 1) Then CheckedListBox1.SetItemChecked(i, True)
+            If (pivot > 0) AndAlso (pivot = (Len(unit) - Len(searchstring) + 1)) Then CheckedListBox1.SetItemChecked(i, True)
         Next
     End Sub
 
