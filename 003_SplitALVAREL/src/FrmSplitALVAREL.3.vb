@@ -77,9 +77,9 @@ Partial Public Class FrmSplitALVAREL
         ToolStripStatusLabel1.Text = "Saving..."
         Application.DoEvents()
 
-        ' The first dot splits the name. At most five characters from the dot on are kept as the
+        ' The last dot splits the name. At most five characters from the dot on are kept as the
         ' extension. For example, "run.txt" becomes "run_m.txt".
-        ch = InStr(ALVAREL.FileName, ".")
+        ch = InStrRev(ALVAREL.FileName, ".")
         ' When the dot is the first or last character, or there is no dot, "_m" is appended to the
         ' whole name with no extension.
         If ch > 1 And ch < Len(ALVAREL.FileName) Then
