@@ -141,7 +141,7 @@ Partial Public Class FrmSplitALVAREL
 
             ' The header reader is closed at End Using before the samples are read through this
             ' separate stream.
-            Using fsinput As New FileStream(ALVAREL.Name, FileMode.Open)
+            Using fsinput As New FileStream(ALVAREL.Name, FileMode.Open, FileAccess.Read)
                 Using bin As New BinaryReader(fsinput)
                     ' Read in all pairs.
                     bin.BaseStream.Seek(20, SeekOrigin.Begin)
@@ -350,7 +350,7 @@ Partial Public Class FrmSplitALVAREL
         ReDim hist(n * 10 + 20)
         For i = 0 To ALVAREL.Samples - 1
             v = too_dt(i)
-            If v >= sv Then
+            If v >= sv And v <= lv Then
                 ' Bins are 0.1 units wide and are counted from the smallest in-range value sv. The
                 ' 0.001 keeps values that sit exactly on a bin edge in the upper bin.
                 n = CInt((v - sv + 0.001) * 10.0)
@@ -416,6 +416,7 @@ Partial Public Class FrmSplitALVAREL
 
                     'Median of the low values after the gap.
                     n = GapEnd
+                    f = 0
                     ' Collects up to about 121 below-threshold samples after the gap for a median.
                     ' A median is used only when more than 5 were found.
                     Do
@@ -431,12 +432,14 @@ Partial Public Class FrmSplitALVAREL
                                 If f > 120 Then Exit Do
                                 If t2(n) = 0 Then Exit Do
                             Loop
+                            Exit Do
                         End If
                     Loop
                     If f > 5 Then too = QuickMedian(downv, f - 1)
 
                     'Median of the low values before the gap.
                     n = GapStart
+                    f = 0
                     Do
                         n -= 1
                         If n < 1 Then Exit Do
@@ -450,6 +453,7 @@ Partial Public Class FrmSplitALVAREL
                                 If f > 120 Then Exit Do
                                 If t2(n) = 0 Then Exit Do
                             Loop
+                            Exit Do
                         End If
                     Loop
                     If f > 5 Then too2 = QuickMedian(downv, f - 1)
