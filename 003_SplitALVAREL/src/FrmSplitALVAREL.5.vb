@@ -59,7 +59,7 @@ Partial Public Class FrmSplitALVAREL
         Dim FileName As String
 
         OpenFileDialog1.Filter = "CSV, TXT Files (*.csv, *.txt) |*.csv;*.txt|All files (*.*) |*.*"
-        OpenFileDialog1.ShowDialog()
+        If OpenFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Return
         FileName = OpenFileDialog1.FileName
         If FileName = "" Then Return
 
@@ -175,7 +175,7 @@ Partial Public Class FrmSplitALVAREL
             OpenFileDialog1.FileName = Setup.LastMacroName
         End If
         OpenFileDialog1.Filter = "*.mac|*.mac|*.*|*.*"
-        OpenFileDialog1.ShowDialog()
+        If OpenFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         filename = OpenFileDialog1.FileName
         If filename = "" Then Exit Sub
 
@@ -288,7 +288,7 @@ Partial Public Class FrmSplitALVAREL
 
         SaveFileDialog1.FileName = Macro.FileName
         SaveFileDialog1.Filter = " * .mac|*.mac|*.*|*.*"
-        SaveFileDialog1.ShowDialog()
+        If SaveFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         FullPathName = SaveFileDialog1.FileName
         If FullPathName = "" Then Exit Sub
 
