@@ -31,16 +31,20 @@ Partial Public Class FrmSplitALVAREL
             Dim okay = ImportASCII(ALVAREL.Name)
             If Not okay Then Exit Sub
         Else
-            Dim fs As New FileStream(ALVAREL.Name, FileMode.Open)
+            Dim fs As New FileStream(ALVAREL.Name, FileMode.Open, FileAccess.Read)
             Dim bin1 As New BinaryReader(fs)
 
 
             ' The first four bytes are read as a Single. Only a value of 1003 takes the binary
             ' route; any other value falls back to ImportASCII.
-            Dim lValue As Single = bin1.ReadSingle() ' this is the first four bytes in the .exp file
-            ' Closing the reader also closes the FileStream, so the file is no longer held open
-            ' when it is pre-processed and read.
-            bin1.Close()
+            Dim lValue As Single
+            Try
+                lValue = bin1.ReadSingle() ' this is the first four bytes in the .exp file
+            Finally
+                ' Closing the reader also closes the FileStream, so the file is no longer held open
+                ' when it is pre-processed and read.
+                bin1.Close()
+            End Try
 
             If lValue = 1003 Then
 
@@ -247,11 +251,9 @@ Partial Public Class FrmSplitALVAREL
 
         For Each myFile In OpenFileDialog1.FileNames
 
-            ALVAREL_PreProcess_DataFile(myFile, True, fileProperties)
-
-            ' Year being set is the test for a corrupt file, so only files with no Year reach
-            ' fileList. In batch mode no date dialog is shown.
-            If Not fileProperties.Year Is Nothing Then
+            ' A failed pre-processing or a set Year marks a corrupt file, so only files that
+            ' pre-process with no Year reach fileList. In batch mode no date dialog is shown.
+            If Not ALVAREL_PreProcess_DataFile(myFile, True, fileProperties) OrElse Not fileProperties.Year Is Nothing Then
                 invalidFileList.Add(Path.GetFileName(myFile))
             Else
                 fileList.Add(myFile)
@@ -344,8 +346,8 @@ Partial Public Class FrmSplitALVAREL
 
     ''' <summary>
     ''' Replaces preProcResults with the file's metadata. Returns False only when the user cancels
-    ''' the date dialog. An ExpeDataException is shown to the user but still returns True, and other
-    ''' exceptions are not caught here.
+    ''' the date dialog, or when an ExpeDataException occurs in batch mode. An ExpeDataException is
+    ''' shown to the user and otherwise still returns True, and other exceptions are not caught here.
     ''' </summary>
     Private Function ALVAREL_PreProcess_DataFile(fileName As String, batchMode As Boolean, ByRef preProcResults As LibExpeData.ExpeMetaData) As Boolean
 
@@ -394,6 +396,7 @@ Partial Public Class FrmSplitALVAREL
         Catch ex As LibExpeData.ExpeDataException
             _fileLog.Trace($"Caught ExpeDataException: {ex.Message}.")
             MsgBox(ex.Message)
+            If batchMode Then retVal = False
         End Try
         Return retVal
 
