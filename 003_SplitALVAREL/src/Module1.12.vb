@@ -373,10 +373,10 @@ BCL1:
                     tmpData(i, CodeCol) = tmpData(i + [Step], CodeCol)
                     tmpData(i + [Step], SampleCol) = sampleIndex
                     tmpData(i + [Step], CodeCol) = markerCode
-                    j = i
+                    j = i + 1
                 End If
             Next i
-            Step0 = j - [Step]
+            Step0 = j
             If j <> 0 Then GoTo BCL1
             [Step] = [Step] \ 2
         Loop
@@ -418,8 +418,8 @@ SmallFile:
 
         txt = Mid(TimeString, 1, colon - 1)
         hourSeconds = CInt(Val(txt)) * 3600
-        ' Any "p" adds 12 hours: "1:30 pm" gives 48600.
-        If InStr(LCase(TimeString), "p") > 0 Then
+        ' A "p" adds 12 hours outside the noon hour: "1:30 pm" gives 48600.
+        If InStr(LCase(TimeString), "p") > 0 And hourSeconds <> 12 * 3600 Then
             hourSeconds = hourSeconds + 12 * 3600
         End If
         If colon < Len(TimeString) Then
@@ -532,8 +532,8 @@ Done:
             Do
                 i = i + 1
                 If i >= FrmSplitALVAREL.DGV1.RowCount Then Exit Do
-            Loop While FrmSplitALVAREL.DGV1.Rows(0).Cells(i).Value IsNot Nothing
-            StartRow = i - 1
+            Loop While FrmSplitALVAREL.DGV1.Rows(i).Cells(0).Value IsNot Nothing
+            StartRow = i
             If StartRow < 0 Then StartRow = 0
         Else
             StartRow = 0
@@ -559,6 +559,8 @@ Done:
             newline = Split(a, vbCr)
         ElseIf InStr(a, vbLf) > 0 Then
             newline = Split(a, vbLf)
+        Else
+            newline = New String() {a}
         End If
 
         If newline Is Nothing Then Return False
@@ -595,7 +597,7 @@ Done:
         For k = j To UBound(newline)
             ' Rows are added 100 at a time and columns one at a time, keeping 5 spare of each
             ' ahead of the paste.
-            If k >= FrmSplitALVAREL.DGV1.RowCount - 5 Then
+            If StartRow + k - j >= FrmSplitALVAREL.DGV1.RowCount - 5 Then
                 FrmSplitALVAREL.DGV1.Rows.Add(100)
             End If
             newrow = Split(newline(k), delimiter)
@@ -604,9 +606,9 @@ Done:
                 If i >= FrmSplitALVAREL.DGV1.ColumnCount - 5 Then
                     FrmSplitALVAREL.DGV1.Columns.Add("", "")
                 End If
-                ' With a header, data line k goes to grid row k - 1, so the header takes no grid
-                ' row.
-                FrmSplitALVAREL.DGV1.Rows(k - j).Cells(i).Value = Trim(newrow(i))
+                ' With a header, data line k goes to grid row StartRow + k - 1, so the header
+                ' takes no grid row.
+                FrmSplitALVAREL.DGV1.Rows(StartRow + k - j).Cells(i).Value = Trim(newrow(i))
             Next i
         Next k
         ' After the loop k is one past the last line index.
