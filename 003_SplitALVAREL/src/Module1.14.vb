@@ -38,7 +38,7 @@ Partial Public Module Module1
             ' expression.
             If InStr(zCh_Name, " ") > 0 Then GoTo NoChannel
             ' A ">" or "<" right before "=" makes it a comparison, not an assignment.
-            If Mid(zCh_Name, i - 1, 1) = ">" Or Mid(zCh_Name, i - 1, 1) = "<" Then GoTo NoChannel
+            If Mid(Operation, i - 1, 1) = ">" Or Mid(Operation, i - 1, 1) = "<" Then GoTo NoChannel
 
             For j = 0 To ALVAREL.Channels - 1
                 If LCase(ALVAREL.Units(j)) = LCase(zCh_Name) Then
@@ -115,7 +115,7 @@ NoChannel:
                             zText = Mid(Operation, j - 1, 1)
                             If InStr("^*/\+-=><( ", zText) < 1 Then zSub = False
                         End If
-                        If j < Len(Operation) - Len(UCh_Name) Then
+                        If j <= Len(Operation) - Len(UCh_Name) Then
                             zText = Mid(Operation, j + Len(UCh_Name), 1)
                             If InStr("^*/\+-=><) ", zText) < 1 Then zSub = False
                         End If
@@ -199,7 +199,7 @@ NoChannel:
                                     zText = Mid(Operation, j - 1, 1)
                                     If InStr("^*/\+-=><( ", zText) < 1 Then zSub = False
                                 End If
-                                If j < Len(Operation) - Len(UCh_Name) Then
+                                If j <= Len(Operation) - Len(UCh_Name) Then
                                     zText = Mid(Operation, j + Len(UCh_Name), 1)
                                     If InStr("^*/\+-=><) ", zText) < 1 Then zSub = False
                                 End If
@@ -547,7 +547,14 @@ Evaluate:
             j = InStr("VCK", Mid$(e, Begin, 1))
             k = Val(c)
             If j = 1 Then e1 = v(k)
-            If j = 2 Then e1 = zData(k)(Index)
+            If j = 2 Then
+                If k > ALVAREL.Channels - 1 Then
+                    OK = False
+                    e1 = 0
+                Else
+                    e1 = zData(k)(Index)
+                End If
+            End If
             If j = 3 Then e1 = ALVAREL.UserVars(k)
         End If
         c = Mid$(e, P + FLen, 3)
