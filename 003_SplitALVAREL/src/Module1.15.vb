@@ -80,7 +80,7 @@ Partial Public Module Module1
         k = InStr(e, "INT")
         If k > 0 Then
             m = Val(Mid(e, k + 4, 3))
-            v(m) = CInt(v(m))
+            v(m) = Int(v(m))
             Arrange2(k, e, 3)
         End If
 
@@ -139,6 +139,13 @@ Partial Public Module Module1
 
         End If
     End Sub
+    Private Function FindLoneX(ByVal e As String) As Integer
+        Dim p As Integer = InStr(e, "X")
+        Do While p > 1 AndAlso Mid(e, p - 1, 3) = "EXP"
+            p = InStr(p + 1, e, "X")
+        Loop
+        Return p
+    End Function
     ''' <summary>
     ''' Normalises formula e in place and replaces each numeric literal with Vnnn, storing its value
     ''' in zVars(nnn) from index 1 up. Var returns the literal count. For example, "-2*C5+1.5"
@@ -258,10 +265,10 @@ Partial Public Module Module1
             ElseIf pos > 1 Then
                 e = Left(e, pos - 1) & "3.14159" & Mid(e, pos + 2, Len(e))
             Else
-                ' A lone X is replaced only while no EXP or XX remains, so the X inside those
-                ' tokens is not consumed first.
-                If InStr(e, "EXP") = 0 And InStr(e, "XX") = 0 Then
-                    pos = InStr(e, "X")
+                ' A lone X is replaced only while no XX remains, and the X inside EXP is skipped,
+                ' so the X inside those tokens is not consumed first.
+                If InStr(e, "XX") = 0 Then
+                    pos = FindLoneX(e)
                 Else
                     pos = 0
                 End If
