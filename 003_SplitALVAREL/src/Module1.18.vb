@@ -11,6 +11,7 @@ Partial Module Module1
         Dim SubStartText As Integer
         Dim SubEndTag As Integer
         Dim MacroTrim As String
+        Dim CallEnd As Integer
 
         If InStr(LCase(e), "call_sub", CompareMethod.Binary) < 1 Then Return e
         If MacroNumber = 0 Then MacroNumber = Macro.ThisMacro
@@ -29,7 +30,7 @@ Partial Module Module1
                     ' under 15 characters and contains an apostrophe, which treats it as commented
                     ' out. Any other match is expanded.
                     If Offset - SubStartTag < 15 And Offset - SubStartTag > 0 Then
-                        Dim SubCommapart As String = Mid(e, SubStartTag, Offset - SubStartTag)
+                        Dim SubCommapart As String = Mid(e, SubStartTag + 1, Offset - SubStartTag - 1)
                         If InStr(SubCommapart, "'", CompareMethod.Binary) < 1 Then
                             Exit Do
                         End If
@@ -48,6 +49,7 @@ Partial Module Module1
                 ALVAREL.ErrorString = "Subroutine error. Cannot continue."
                 Return "" 'CANCELS MACRO!
             End If
+            CallEnd = SubStartTag
             SubLabel = Trim(Mid(e, Offset + 8, SubStartTag - (Offset + 8)))
             SubStartTag = InStr(LCase(MacroTrim), "sub " & LCase(SubLabel) & ":", CompareMethod.Binary)
             If SubStartTag < 1 Then
@@ -71,9 +73,9 @@ Partial Module Module1
                 Return "" 'CANCELS MACRO!
             End If
             SubText = Mid(MacroTrim, SubStartText, SubEndTag - SubStartText)
-            ' Every occurrence of this call is replaced, ignoring case. The outer loop then
+            ' This call, up to its line break, is replaced. The outer loop then
             ' searches again, so calls inside the inserted body are expanded on later passes.
-            e = Replace(e, "call_sub " & SubLabel, SubText, 1, -1, CompareMethod.Text)
+            e = Left(e, Offset - 1) & SubText & Mid(e, CallEnd)
         Loop
 
         ' Sub definitions must follow the main body. Everything from the first line starting with
@@ -506,7 +508,7 @@ Partial Module Module1
                                     ' inside "AIRFLOW" untouched.
                                     If InStr("^*/\+-=><( ", TC, CompareMethod.Binary) < 1 Then IsOK = False
                                 End If
-                                If QQ < Len(MyString) - Len(TestCommand) Then
+                                If QQ <= Len(MyString) - Len(TestCommand) Then
                                     TC = Mid(MyString, QQ + Len(TestCommand), 1)
                                     If InStr("^*/\+-=><) ", TC, CompareMethod.Binary) < 1 Then IsOK = False
                                 End If
