@@ -223,11 +223,12 @@ Do_Expo_CD_Sub1:
         SourceString = Replace(SourceString, "  ", " ")
         Dim ValueText As String
         Dim SpacePos As Integer
-        ' In multi-line text the name may start a line, so no leading space is required. In
-        ' single-line text it needs a space on both sides, so a name at the very start is not
-        ' found.
+        ' In multi-line text the name may also start a line or the text instead of following a
+        ' space. In single-line text it needs a space on both sides, so a name at the very start
+        ' is not found.
         If InStr(SourceString, vbCrLf) > 0 Then
-            SpacePos = InStr(LCase(SourceString), LCase(a) & " ")
+            SpacePos = InStr(LCase(Replace(vbLf & SourceString, vbLf, " ")), " " & LCase(a) & " ")
+            If SpacePos > 1 Then SpacePos = SpacePos - 1
         Else
             SpacePos = InStr(LCase(SourceString), " " & LCase(a) & " ")
         End If
@@ -421,12 +422,14 @@ Bottom:
         Next I
         ' Same at the far end: a line joins the last two means, and the last mean is then held to
         ' the final sample.
-        Dif = Locs(MeanCount) - Locs(MeanCount - 1)
-        NowInit1 = (Means(MeanCount) - Means(MeanCount - 1)) / Dif
-        For I = Locs(MeanCount - 1) To Locs(MeanCount) - 1
-            NowY = CType(Means(MeanCount - 1) + ((I - Locs(MeanCount - 1)) * NowInit1), Single)
-            zData(TargChan)(I) = NowY
-        Next I
+        If MeanCount > 1 Then
+            Dif = Locs(MeanCount) - Locs(MeanCount - 1)
+            NowInit1 = (Means(MeanCount) - Means(MeanCount - 1)) / Dif
+            For I = Locs(MeanCount - 1) To Locs(MeanCount) - 1
+                NowY = CType(Means(MeanCount - 1) + ((I - Locs(MeanCount - 1)) * NowInit1), Single)
+                zData(TargChan)(I) = NowY
+            Next I
+        End If
         For I = Locs(MeanCount) To ALVAREL.Samples - 1
             zData(TargChan)(I) = Means(MeanCount)
         Next I
