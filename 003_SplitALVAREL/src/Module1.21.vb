@@ -115,9 +115,8 @@ Partial Module Module1
 
             ' When argv(1) is not a source keyword, it is the target for Do_Write (cut to 24
             ' characters) or a kNN user constant, argv(2) is the source and argv(3) its argument.
-            ' Otherwise argv(1) is the source and argv(2) its argument. Only this branch
-            ' lowercases s3; the other keeps argv(1) as typed, and Select Case s3 compares
-            ' case-sensitively.
+            ' Otherwise argv(1) is the source and argv(2) its argument. Both branches
+            ' lowercase s3, since Select Case s3 compares case-sensitively.
             If (Not spr) Then
 
                 s2 = Trim(Left(s2, 24))
@@ -128,7 +127,7 @@ Partial Module Module1
                 End If
 
             Else
-                s3 = s2
+                s3 = LCase(s2)
                 sa = Trim(LCase(argv(2)))
             End If
 
@@ -269,6 +268,7 @@ Partial Module Module1
                             ' instrument probe, parameter 2 gives "rh".
                             For m = 1 To paramindx
                                 k = InStr(k + 1, ALVAREL.Remarks, "[")
+                                If k < 1 Then Exit For
                             Next m
 
                             ' At this point, k is the start of the description of the parameter
@@ -627,11 +627,13 @@ Partial Module Module1
                                 j = InStr(s6, sa)
 
                                 ' A names line matches when it starts with "k", is longer than 3
-                                ' characters and ends with sa; the index comes from its 2nd and
+                                ' characters and ends with sa as a whole name (at position 4 or
+                                ' after a character that is not a letter, digit or underscore);
+                                ' the index comes from its 2nd and
                                 ' 3rd characters. Example: "k05 gain" with sa "gain" reads
                                 ' UserVars(5). Only the first occurrence of sa in the line is
                                 ' tested, so sa must not appear earlier in that line.
-                                If j = Len(s6) - Len(sa) + 1 Then
+                                If j > 0 AndAlso j = Len(s6) - Len(sa) + 1 AndAlso (j <= 4 OrElse Not (Char.IsLetterOrDigit(s6(j - 2)) OrElse s6(j - 2) = "_"c)) Then
 
                                     k = Val(Mid(s6, 2, 2))
 
