@@ -230,6 +230,11 @@ Partial Public Module Module1
 
         InitProgressBar()
 
+        If ss < 1 Then
+            HideProgressBar()
+            Return False
+        End If
+
         If ss < 5 Then
             ' Too few sections for a spline
             If keep Then
@@ -376,18 +381,18 @@ Partial Public Module Module1
             ' Otherwise each sample is scaled by span / baseline. For example, span 100 on a
             ' baseline of 50 doubles the sample.
             Case 0
-                For k = 0 To ALVAREL.Samples - 1
+                For k = FromSample To ToSample
                     zData(channel)(k) -= interp(k)
                 Next
                 If invert Then
-                    For k = 0 To ALVAREL.Samples - 1
+                    For k = FromSample To ToSample
                         zData(channel)(k) *= -1
                     Next
                 End If
 
             Case Else
 
-                For k = 0 To ALVAREL.Samples - 1
+                For k = FromSample To ToSample
 
                     zData(channel)(k) *= (SpanValue / interp(k))
                 Next
@@ -417,7 +422,7 @@ Partial Public Module Module1
         Dim b() As String
         b = Split(a, " ")
         Dim di0 As Integer = UBound(b)
-        ReDim Preserve b(di0 * 2)
+        ReDim Preserve b(di0 * 2 + 1)
 
         FromSample = -1
         ToSample = -1
