@@ -341,18 +341,19 @@ Partial Module Module1
     End Function
 
     Public Function Interpret_Rollover(ByVal a As String) As Boolean
-        Dim j, Lowest, i As Integer
+        Dim j, i As Integer
+        Dim Lowest As Long
         Dim Rollover As Boolean
-        Dim IntR() As Integer
+        Dim IntR() As Long
         ReDim IntR(ALVAREL.Samples)
         Dim InInteger As Boolean
         InInteger = True
         For i = 0 To ALVAREL.Samples - 1
-            If zData(ALVAREL.Active)(i) > 147483650 Or zData(ALVAREL.Active)(i) < -2147483650 Then
+            If zData(ALVAREL.Active)(i) >= Integer.MaxValue Or zData(ALVAREL.Active)(i) < Integer.MinValue Then
                 InInteger = False
                 Exit For
             End If
-            ' Conversion to Integer rounds, so fractional parts are lost when the data is written
+            ' Conversion to Long rounds, so fractional parts are lost when the data is written
             ' back.
             IntR(i) = zData(ALVAREL.Active)(i)
         Next i
@@ -416,7 +417,7 @@ Partial Module Module1
         DerivativeTrigger = 75
         deSpikes = 0.0#
         TC = ALVAREL.Active
-        For Jr = 2 To bL - 1
+        For Jr = 2 To bL
             w0 = b(Jr)
             Select Case w0
                 Case "max_spike_width", "max_width", "maxwidth"
