@@ -127,7 +127,10 @@ Partial Module Module1
                     j += 1
                     originalZ = GetValue(b(j), 0)
                     operation = 2
-                    If originalZ <= 0 Then MsgBox("Bad Z value: " & Str(originalZ))
+                    If originalZ <= 0 Then
+                        MsgBox("Bad Z value: " & Str(originalZ))
+                        Return False
+                    End If
 
                 Case Else
                     MsgBox("Bad parameter: " & b(j))
