@@ -304,7 +304,7 @@ Partial Public Module Module1
                 Exit Function
             End If
         End If
-        If J > 0 Then
+        If J = 0 Then
             J = InStr(I, Express, "col")
             If J > I Then
                 If Len(Express) - J < 6 Then
@@ -329,17 +329,21 @@ Partial Public Module Module1
                 End If
             End If
         End If
-        If J > 0 Then
+        If J = 0 Then
             J = InStr(I, Express, "k")
             If J > I Then
                 If Len(Express) - J < 4 Then
+                    Fernct = Missing
                     Exit Function
                 End If
                 Operand1 = Val(Mid(Express, J + 1, 3))
                 Operand1 = ALVAREL.UserVars(Operand1)
             End If
         End If
-        If Operand1 = Missing Then Exit Function
+        If Operand1 = Missing Then
+            Fernct = Missing
+            Exit Function
+        End If
         Resultat = Missing
         Select Case Operateur
 
