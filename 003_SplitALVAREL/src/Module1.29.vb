@@ -59,7 +59,7 @@ Partial Public Module Module1
             If tBeg > FirstChr Then FirstChr = tBeg + 3
             If tEnd > FirstChr Then FirstChr = tEnd + 1
             If FirstChr < 1 Then Return Missing
-            If Len(Express) > FirstChr Then
+            If Len(Express) >= FirstChr Then
                 Col = CSng(Val(Mid(Express, FirstChr, 3)))
                 If Pos > 0 Then
                     ' An empty cell reads as "", which Val turns into 0. Only "." is treated as
@@ -106,7 +106,7 @@ Partial Public Module Module1
             If Col > Pos Then If Col < LastChr Then LastChr = Col + 5
             If tBeg > Pos Then If tBeg < LastChr Then LastChr = tBeg + 5
             If tEnd > Pos Then If tEnd < LastChr Then LastChr = tEnd + 3
-            s1 = Mid(Express, FirstChr, LastChr)
+            s1 = Mid(Express, Math.Max(FirstChr, 1), LastChr - Math.Max(FirstChr, 1) + 1)
             Value = EvaluateOperator(s1, Index)
             If Value <> Missing Then
                 ' The result is stored in the next Var slot and the whole subexpression is
@@ -174,7 +174,7 @@ Partial Public Module Module1
             If Col > tBeg Then If Col < LastChr Then LastChr = Col + 5
             If Start > tBeg Then If Start < LastChr Then LastChr = Start + 5
             If tEnd > tBeg Then If tEnd < LastChr Then LastChr = tEnd + 3
-            s1 = Mid(Express, FirstChr, LastChr)
+            s1 = Mid(Express, Math.Max(FirstChr, 1), LastChr - Math.Max(FirstChr, 1) + 1)
             Value = EvaluateOperator(s1, Index)
             If Value <> Missing Then
                 SpreadSheet.VarNum += 1
@@ -228,7 +228,7 @@ Partial Public Module Module1
             If Col > Pos Then If Col < LastChr Then LastChr = Col + 5
             If tBeg > Pos Then If tBeg < LastChr Then LastChr = tBeg + 5
             If tEnd > Pos Then If tEnd < LastChr Then LastChr = tEnd + 3
-            s1 = Mid(Express, FirstChr, LastChr)
+            s1 = Mid(Express, Math.Max(FirstChr, 1), LastChr - Math.Max(FirstChr, 1) + 1)
             Value = EvaluateOperator(s1, Index)
             If Value <> Missing Then
                 SpreadSheet.VarNum += 1
@@ -292,7 +292,7 @@ Partial Public Module Module1
             If Col > tBeg Then If Col < LastChr Then LastChr = Col + 5
             If Start > tBeg Then If Start < LastChr Then LastChr = Start + 5
             If tEnd > tBeg Then If tEnd < LastChr Then LastChr = tEnd + 3
-            s1 = Mid(Express, FirstChr, LastChr)
+            s1 = Mid(Express, Math.Max(FirstChr, 1), LastChr - Math.Max(FirstChr, 1) + 1)
             Value = EvaluateOperator(s1, Index)
             If Value <> Missing Then
                 SpreadSheet.VarNum += 1
@@ -325,8 +325,8 @@ Partial Public Module Module1
         InVar = True
         Pos = 1
         Do
-            FirstChr = InStr(Pos, Express, "And")
-            tBeg = InStr(Pos, Express, "Or")
+            FirstChr = InStr(Pos, Express, "and")
+            tBeg = InStr(Pos, Express, "or")
             If FirstChr = 0 And tBeg = 0 Then Exit Do
             LastChr = Len(Express)
             If FirstChr > 0 And FirstChr < LastChr Then LastChr = FirstChr
@@ -350,7 +350,7 @@ Partial Public Module Module1
             If Col > Pos Then If Col < LastChr Then LastChr = Col + 5
             If Start > Pos Then If Start < LastChr Then LastChr = Start + 5
             If tEnd > Pos Then If tEnd < LastChr Then LastChr = tEnd + 3
-            s1 = Mid(Express, tBeg, LastChr)
+            s1 = Mid(Express, Math.Max(tBeg, 1), LastChr - Math.Max(tBeg, 1) + 1)
             Value = EvaluateOperator(s1, Index)
             If Value <> Missing Then
                 SpreadSheet.VarNum += 1
@@ -455,8 +455,8 @@ Partial Public Module Module1
         For tRow = RowStart To LastFullRow
             ' Var(101) holds the current row index for the expression.
             SpreadSheet.Var(101) = tRow
-            tExpression = TranslateExpression(AssignExpress)
-            Value = Evaluate(AssignExpress, tRow)
+            tExpression = TranslateExpression(BoolExpress)
+            Value = Evaluate(tExpression, tRow)
             ' Any nonzero result counts as true for this row.
             Actuator(tRow) = Value <> 0
         Next tRow
