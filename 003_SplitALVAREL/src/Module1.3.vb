@@ -98,6 +98,7 @@ Partial Public Module Module1
             value = InStr(LCase(SourceString), " " & LCase(a) & " ")
         End If
         If value < 1 Then Return ReturnList
+        value = value + Len(a)
         width = InStr(value, SourceString, " ")
         If width < 1 Or width = Len(SourceString) Or width - value > Len(a) + 5 Then Return ReturnList
 
@@ -242,12 +243,12 @@ Partial Public Module Module1
             End If
         Next
 
-        ' NewMarkers holds ALVAREL.Markers + 1 entries, so Markers must not have more entries than
-        ' that.
+        ' Only the first ALVAREL.Markers entries are markers, so spare slots past them are not
+        ' copied.
         ReDim NewMarkers(ALVAREL.Markers)
 
         s = 0
-        For i = 0 To UBound(Markers)
+        For i = 0 To Math.Min(UBound(Markers), ALVAREL.Markers - 1)
             If Markers(i) >= 0 Then
                 NewMarkers(s) = Markers(i) : s = s + 1
             End If
@@ -255,11 +256,11 @@ Partial Public Module Module1
 
         ' When no entry was dropped, Markers is left as it was.
         If s = ALVAREL.Markers Then Exit Sub
-        For i = 0 To s
+        For i = 0 To s - 1
             Markers(i) = NewMarkers(i)
         Next
-        ReDim Preserve Markers(s)
-        ALVAREL.Markers = s + 1
+        ReDim Preserve Markers(s - 1)
+        ALVAREL.Markers = s
     End Sub
 
     Public Function GetMarkerPosition(ByVal ScanFrom As Integer, ByVal ASCIICode As Integer, Optional ByVal ScanTo As Integer = 0, Optional ByVal AnyCase As Boolean = False) As Integer
@@ -322,8 +323,8 @@ Partial Public Module Module1
         ' The count is clamped so the copy stays inside StoredMarkers.
         If UBound(StoredMarkers) < ALVAREL.StoredMarkers Then ALVAREL.StoredMarkers = UBound(StoredMarkers)
 
-        ReDim Markers(ALVAREL.StoredMarkers + 5)
-        For i = 1 To ALVAREL.StoredMarkers
+        ReDim Markers(ALVAREL.StoredMarkers - 1)
+        For i = 0 To ALVAREL.StoredMarkers - 1
             Markers(i) = StoredMarkers(i)
         Next
         ALVAREL.Markers = ALVAREL.StoredMarkers
@@ -388,6 +389,7 @@ Partial Public Module Module1
             End If
 
             'if minimum distance <> 0 then Compare distance to minimum distance
+            Dim Distances(ALVAREL.Samples - 1) As Single
             TotalDistance = 0.0
             For p = 1 To ALVAREL.Samples - 1
                 Re = zData(NumberX)(p - 1) * Factor
@@ -405,7 +407,10 @@ Partial Public Module Module1
                     If TempDistance >= MinimumDistance Then TotalDistance += TempDistance
                 End If
                 ' Sample 0 of the destination is never written.
-                zData(DestNumber)(p) = TotalDistance
+                Distances(p) = TotalDistance
+            Next
+            For p = 1 To ALVAREL.Samples - 1
+                zData(DestNumber)(p) = Distances(p)
             Next
             Interpret_XY_To_Distance = True
 
