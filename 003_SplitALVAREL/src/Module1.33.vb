@@ -19,10 +19,12 @@ Partial Module Module1
     ''' </summary>
     Function Interpret_Equalize_Channels(a As String) As Boolean
 
-        ' Tabs become spaces and double spaces are collapsed once. Longer runs leave empty tokens,
-        ' which the keyword loop ignores.
+        ' Tabs become spaces and runs of spaces are collapsed to one. Leading or trailing spaces
+        ' still leave empty tokens, which the keyword loop ignores.
         a = Replace(a, vbTab, " ")
-        a = Replace(a, "  ", " ")
+        Do While InStr(a, "  ") > 0
+            a = Replace(a, "  ", " ")
+        Loop
 
         Dim i, j, k, MaxT, SyncMarker1, SyncMarker2, SyncMarkerA As Integer
         Dim V1 As String
@@ -312,7 +314,7 @@ Partial Module Module1
         ReDim ZZZA(ALVAREL.Samples)
         ' The spline needs a knot on each side of a segment, so fewer than five sections always
         ' use linear.
-        If pp1 < 5 Then Method = "linear"
+        If pp1 < 5 Or Method = "" Then Method = "linear"
         Select Case LCase(Method)
             Case "catmull_rom_spline"
                 ReDim ZZX(ALVAREL.Samples)
@@ -333,7 +335,7 @@ Partial Module Module1
                         If VV <= ALVAREL.Samples - 1 Then
                             ZZZ(0)(VV) = VV1
                         End If
-                        p1 = p1 + 0.0001
+                        p1 = p1 + Math.Min(0.0001, 1 / (S2 - S1))
                     Loop Until p1 > 1
                 Next j
                 p1 = 1
@@ -343,7 +345,7 @@ Partial Module Module1
                     If VV <= ALVAREL.Samples - 1 Then
                         ZZZ(0)(VV) = VV1
                     End If
-                    p1 = p1 + 0.0001
+                    p1 = p1 + Math.Min(0.0001, 1 / (S2 - S1))
                 Loop Until p1 > 2
                 ' The first segment has no knot before it, so it is drawn as a straight line. This
                 ' runs after the spline so it overwrites whatever was written there.
@@ -383,7 +385,7 @@ Partial Module Module1
                         If VV <= ALVAREL.Samples - 1 Then
                             ZZZ(1)(VV) = VV1
                         End If
-                        p1 = p1 + 0.0001
+                        p1 = p1 + Math.Min(0.0001, 1 / (S2 - S1))
                     Loop Until p1 > 1
                 Next j
                 p1 = 1
@@ -393,7 +395,7 @@ Partial Module Module1
                     If VV <= ALVAREL.Samples - 1 Then
                         ZZZ(1)(VV) = VV1
                     End If
-                    p1 = p1 + 0.0001
+                    p1 = p1 + Math.Min(0.0001, 1 / (S2 - S1))
                 Loop Until p1 > 2
                 q = ZZY(2) - ZZY(1)
                 p1 = (ZZD(1)(2) - ZZD(1)(1)) / q
@@ -440,7 +442,7 @@ Partial Module Module1
                     Next j
                     If VVV = True Then
                         ' Fills only the samples strictly between two consecutive nonzero knots.
-                        VV = (ZZZ(0)(MarkerX2) - ZZZ(0)(MarkerX1)) / (MarkerX2 - MarkerX1 + 1)
+                        VV = (ZZZ(0)(MarkerX2) - ZZZ(0)(MarkerX1)) / (MarkerX2 - MarkerX1)
                         For k = MarkerX1 + 1 To MarkerX2 - 1
                             ZZZ(0)(k) = ZZZ(0)(MarkerX1) + VV * (k - MarkerX1)
                         Next k
@@ -495,7 +497,7 @@ Partial Module Module1
                         End If
                     Next j
                     If VVV = True Then
-                        VV = (ZZZ(1)(MarkerX2) - ZZZ(1)(MarkerX1)) / (MarkerX2 - MarkerX1 + 1)
+                        VV = (ZZZ(1)(MarkerX2) - ZZZ(1)(MarkerX1)) / (MarkerX2 - MarkerX1)
                         For k = MarkerX1 + 1 To MarkerX2 - 1
                             ZZZ(1)(k) = ZZZ(1)(MarkerX1) + VV * (k - MarkerX1)
                         Next k
