@@ -20,22 +20,22 @@ Partial Public Module Module1
             ' stored name is uppercase apart from the inserted text.
             units = UCase(ALVAREL.Units(Ch))
             'in old data, ambient channel names were different. This could be fixed here.
-            If InStr(units, "AMBRH_") > 0 Then ALVAREL.Units(Ch) = Replace(units, "AMBRH_", "EnviroRH_")
-            If InStr(units, "AMBTEMPC_") > 0 Then ALVAREL.Units(Ch) = Replace(units, "AMBTEMPC_", "EnviroTemp_")
-            If InStr(units, "AMBLIGHT_") > 0 Then ALVAREL.Units(Ch) = Replace(units, "AMBLIGHT_", "EnviroLightLux_")
-            If InStr(units, "AMBSOUND_") > 0 Then ALVAREL.Units(Ch) = Replace(units, "AMBSOUND_", "EnviroSound_")
-            If InStr(units, "AMBBP_") > 0 Then ALVAREL.Units(Ch) = Replace(units, "AMBBP_", "EnviroBP_")
-            If InStr(units, "AMBOCCUPANCY_") > 0 Then ALVAREL.Units(Ch) = Replace(units, "AMBOCCUPANCY_", "EnviroOccupancy_")
-            If InStr(units, "WATER_") > 0 Then ALVAREL.Units(Ch) = Replace(units, "WATER_", "WaterA_")
+            If InStr(units, "AMBRH_") > 0 Then units = Replace(units, "AMBRH_", "EnviroRH_") : ALVAREL.Units(Ch) = units
+            If InStr(units, "AMBTEMPC_") > 0 Then units = Replace(units, "AMBTEMPC_", "EnviroTemp_") : ALVAREL.Units(Ch) = units
+            If InStr(units, "AMBLIGHT_") > 0 Then units = Replace(units, "AMBLIGHT_", "EnviroLightLux_") : ALVAREL.Units(Ch) = units
+            If InStr(units, "AMBSOUND_") > 0 Then units = Replace(units, "AMBSOUND_", "EnviroSound_") : ALVAREL.Units(Ch) = units
+            If InStr(units, "AMBBP_") > 0 Then units = Replace(units, "AMBBP_", "EnviroBP_") : ALVAREL.Units(Ch) = units
+            If InStr(units, "AMBOCCUPANCY_") > 0 Then units = Replace(units, "AMBOCCUPANCY_", "EnviroOccupancy_") : ALVAREL.Units(Ch) = units
+            If InStr(units, "WATER_") > 0 Then units = Replace(units, "WATER_", "WaterA_") : ALVAREL.Units(Ch) = units
             'fix for old versions of DPA
-            If InStr(units, "_1_A") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_1_A", "_A")
-            If InStr(units, "_1_B") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_1_B", "_B")
-            If InStr(units, "_2_A") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_2_A", "_C")
-            If InStr(units, "_2_B") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_2_B", "_D")
-            If InStr(units, "_3_A") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_3_A", "_E")
-            If InStr(units, "_3_B") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_3_B", "_F")
-            If InStr(units, "_4_A") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_4_A", "_G")
-            If InStr(units, "_4_B") > 0 Then ALVAREL.Units(Ch) = Replace(units, "_4_B", "_H")
+            If InStr(units, "_1_A") > 0 Then units = Replace(units, "_1_A", "_A") : ALVAREL.Units(Ch) = units
+            If InStr(units, "_1_B") > 0 Then units = Replace(units, "_1_B", "_B") : ALVAREL.Units(Ch) = units
+            If InStr(units, "_2_A") > 0 Then units = Replace(units, "_2_A", "_C") : ALVAREL.Units(Ch) = units
+            If InStr(units, "_2_B") > 0 Then units = Replace(units, "_2_B", "_D") : ALVAREL.Units(Ch) = units
+            If InStr(units, "_3_A") > 0 Then units = Replace(units, "_3_A", "_E") : ALVAREL.Units(Ch) = units
+            If InStr(units, "_3_B") > 0 Then units = Replace(units, "_3_B", "_F") : ALVAREL.Units(Ch) = units
+            If InStr(units, "_4_A") > 0 Then units = Replace(units, "_4_A", "_G") : ALVAREL.Units(Ch) = units
+            If InStr(units, "_4_B") > 0 Then units = Replace(units, "_4_B", "_H") : ALVAREL.Units(Ch) = units
 
             ' keep old versions working with new names of variables
             St = "masterfrset"
@@ -308,7 +308,7 @@ Partial Public Module Module1
 
         Dim etc As Integer
         Dim so As String
-        Dim mode As Integer
+        Dim mode As Single
         Dim mod2 As Single
         Dim win As Integer
         Dim winInt As Integer
@@ -444,8 +444,8 @@ Partial Public Module Module1
                 etc = i
             End If
         Next
-        ' mode is an Integer, so the bin value is rounded to a whole unit: bin 237 with min 15
-        ' gives 38.7, stored as 39, and tol 1 keeps deltas from 38 to 40.
+        ' mode keeps the bin value: bin 237 with min 15 gives 38.7, and tol 1 keeps deltas
+        ' from 37.7 to 39.7.
         mode = min + etc / 10
         mi = mode - tol
         ma = mode + tol
