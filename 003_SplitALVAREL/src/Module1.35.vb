@@ -292,6 +292,7 @@ Partial Public Module Module1
                         Else
                             ' A token with nothing after ':' gets the mean statistic.
                             tmpStr2 = "mean"
+                            tmpStr = Mid(tmpStr, 1, Col - 1)
                         End If
 
                         Cnt = Cnt + 1
@@ -580,7 +581,7 @@ Partial Public Module Module1
             For T = FromSample To ToSample
                 If zData(varMass)(T) - MassNadir > 10 Then
                     TA = T
-                    For TC = T To ToSample - 11
+                    For TC = T To ToSample - Math.Max(11, CInt(Math.Ceiling(MinMassSec)) + 1)
                         If zData(varMass)(TC) - MassNadir < 10 Then
                             SlngeX = True
                             ' The quiet run that closes a mass bout is MinMassSec + 1 samples
@@ -643,8 +644,8 @@ Partial Public Module Module1
         If varWaterA >= 0 Then
             MakeSlidingSD(5, varWaterA, tTmp)
             For T = FromSample To ToSample
-                ' The bout start uses the literal 0.02, so water_sd only moves where bouts end.
-                If tTmp(T) > 0.02 Then
+                ' Bouts start and end at the water_sd threshold.
+                If tTmp(T) > MinWater Then
                     TA = T
                     For TC = T To ToSample - 11
                         If tTmp(TC) < MinWater Then
@@ -672,8 +673,8 @@ Partial Public Module Module1
                         vdB = (vdA + vdB) / 2
                         vdB = Math.Sqrt(vdB)
                         If Math.Abs(vdB) > 0.00000000000000000001 Then
-                            ' The scale term here uses nA + nB, where the food test uses nA alone.
-                            vsX = vdX / (vdB * Math.Sqrt(2 / (vnA + vnB)))
+                            ' The scale term here uses nA, as the food test does.
+                            vsX = vdX / (vdB * Math.Sqrt(2 / vnA))
                         Else
                             vsX = 0
                         End If
@@ -701,7 +702,7 @@ Partial Public Module Module1
         If varWaterB >= 0 Then
             MakeSlidingSD(5, varWaterB, tTmp)
             For T = FromSample To ToSample
-                If tTmp(T) > 0.02 Then
+                If tTmp(T) > MinWater Then
                     TA = T
                     For TC = T To ToSample - 11
                         If tTmp(TC) < MinWater Then
@@ -729,7 +730,7 @@ Partial Public Module Module1
                         vdB = (vdA + vdB) / 2
                         vdB = Math.Sqrt(vdB)
                         If Math.Abs(vdB) > 0.00000000000000000001 Then
-                            vsX = vdX / (vdB * Math.Sqrt(2 / (vnA + vnB)))
+                            vsX = vdX / (vdB * Math.Sqrt(2 / vnA))
                         Else
                             vsX = 0
                         End If
