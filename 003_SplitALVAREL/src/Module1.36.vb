@@ -56,8 +56,8 @@ Partial Public Module Module1
             QS.Mean = zMean : QS.SD = zSd : QS.n = nSamples
         Else
             ' Each window spans Samples+1 points, from i to i+Samples. For StartAt 0, EndAt 99 and
-            ' Samples 10, windows start at 0..88 and are averaged over 11 points.
-            For i = StartAt To EndAt - Samples - 1
+            ' Samples 10, windows start at 0..89 and are averaged over 11 points.
+            For i = StartAt To EndAt - Samples
                 zMean = 0 : zTest = 0
                 For j = i To i + Samples
                     X = zData(Channel)(j)
@@ -109,7 +109,7 @@ Partial Public Module Module1
             Case 9 : Icolor = MyViolet
             Case 10 : Icolor = MyBlueGrey
             Case 11 : Icolor = MyLavender
-            Case 12 : Icolor = MyPink
+            Case 12 : Icolor = MyDarkRed
             Case 13 : Icolor = MyLightOrange
             Case 14 : Icolor = MyPaleBlue
             Case 15 : Icolor = MyTeal
@@ -396,12 +396,11 @@ Partial Public Module Module1
     Function IsPromethion() As Boolean
         Dim zScore As Integer = 0
 
-        ' A marker has to appear after the first character of the remarks. The last three checks
-        ' add a leading space so that a marker at the very start still counts. Any single marker
-        ' is enough.
-        If InStr(LCase(ALVAREL.Remarks), "promethion live") > 1 Then zScore += 1 'various signs of a Promethion file
-        If InStr(LCase(ALVAREL.Remarks), "im-3") > 1 Then zScore += 1
-        If InStr(LCase(ALVAREL.Remarks), "im3") > 1 Then zScore += 1
+        ' Every check adds a leading space to the remarks so that a marker at the very start
+        ' still counts. Any single marker is enough.
+        If InStr(" " & LCase(ALVAREL.Remarks), "promethion live") > 1 Then zScore += 1 'various signs of a Promethion file
+        If InStr(" " & LCase(ALVAREL.Remarks), "im-3") > 1 Then zScore += 1
+        If InStr(" " & LCase(ALVAREL.Remarks), "im3") > 1 Then zScore += 1
         If InStr(" " & LCase(ALVAREL.Remarks), "caloscreen") > 1 Then zScore += 1
         If InStr(" " & LCase(ALVAREL.Remarks), "metascreen") > 1 Then zScore += 1
         If InStr(" " & LCase(ALVAREL.Remarks), "sablescreen") > 1 Then zScore += 1
