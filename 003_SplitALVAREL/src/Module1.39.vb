@@ -408,7 +408,7 @@ Partial Public Module Module1
             ' distance, which is divided by 100 to report meters.
             If UBound(vParsed) > 10 Then
                 vFoundBehavior = LCase(vParsed(6))
-                If vNumericCodes Then
+                If vHasNumericCodes Then
                     vBehav = Val(vFoundBehavior)
                 Else
                     For vBehav = 1 To 13
