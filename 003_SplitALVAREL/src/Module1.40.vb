@@ -105,6 +105,9 @@ Partial Module Module1
             releaseObject(xlWorkSheet)
             releaseObject(xlWorkBook)
             releaseObject(xlApp)
+            xlWorkSheet = Nothing
+            xlWorkBook = Nothing
+            xlApp = Nothing
         Catch ex As Exception
             MsgBox(ex.ToString)
             Return False
@@ -194,9 +197,10 @@ Partial Module Module1
             msg &= "(Unfortunately this can only be solved by rebooting & starting over." & vbCrLf
             msg &= "This is a Microsoft language bug, not a Macro Interpreter bug.)" & vbCrLf
             MsgBox(msg & "Complete MSFT error message:" & vbCrLf & ex.ToString)
+            Return False
         End Try
-        ' True is also returned after an exception was reported above; only a missing Excel
-        ' instance or a naming conflict gives False.
+        ' False is returned after an exception reported above, a missing Excel instance or a
+        ' naming conflict.
         Return True
     End Function
 
@@ -264,6 +268,10 @@ Partial Module Module1
             Tem2 = Replace(Tem2, "_behav.exp", "_m.exp")
             P = InStrRev(Tem2, "_m.exp")
             If P > 0 Then
+                If Not File.Exists(Tem2) Then
+                    MsgBox("Processed file " & Tem2 & " not found!")
+                    Return False
+                End If
                 ALVAREL.Name = Tem2
                 FrmSplitALVAREL.ALVAREL_Read_DataFile(Nothing)
                 Temp = ""
@@ -318,6 +326,7 @@ Partial Module Module1
                     FrmSplitALVAREL.TxtAnalyze.Text = Temp
                     Return True
                 End If
+                Tem2 = Orig
             End If
             ' From the plain name this gives e.g. "run.exp" to "run_behav.exp".
             Tem2 = Replace(Tem2, ".exp", "_behav.exp")
