@@ -159,7 +159,7 @@ Partial Public Module Module1
                         RootPercents(RootCycleNo) = 100
                         Select Case Labels(RootCycleNo)
                             Case MostLevel, "zenith", "nadir"
-                                If k < Len(s) Then  ' test if a value is present for min
+                                If (k > j) And (k < Len(s)) Then  ' test if a value is present for min
                                     ' Only the three characters after the mode are read, with "%"
                                     ' blanked: "50%" gives 50 and "100%" gives 100. Without a
                                     ' value the mode keeps 100.
@@ -290,7 +290,7 @@ Partial Public Module Module1
                             RootChannelNumbers(i) = GetChannelNumber(s1 & Format(j))  ' find the first crit channel
                             If RootChannelNumbers(i) >= 0 Then Exit For
                         Next
-                        If RootChannelNumbers(i) > 0 Then
+                        If RootChannelNumbers(i) >= 0 Then
                             RootNoNumber(i) = 2
                         End If
                     End If
@@ -320,8 +320,10 @@ Partial Public Module Module1
                     s = "R"
                 Case "mean"
                     s = "M"
-                Case "stddev"
+                Case "stddev", "std_dev"
                     s = "SD"
+                Case Else
+                    s = "M"
             End Select
             If RootWholeCycle(i) Then s = s + "wc"
             If RootNoZeros(i) Then s = s + "nz"
@@ -358,10 +360,9 @@ Partial Public Module Module1
         '
         ' --- loop over all animals
         '
-        For i = 0 To k
-            ' k counts the filled slots, so slot k still holds the 0 set when the array was
-            ' created and ends the loop.
-            If CriterionFound(i) < 1 Then Exit For
+        For i = 0 To k - 1
+            ' k counts the filled slots, so the loop stops at the last filled slot.
+            If CriterionFound(i) < 0 Then Exit For
             '
             ' --- loop over specified sections for each animal
             '
@@ -428,7 +429,7 @@ Partial Public Module Module1
                                 Case 1
                                     s1 = RootNames(k)
                                     j = RootChannelNumbers(k)
-                                    If j > 0 Then
+                                    If j >= 0 Then
                                         Value = FindSection(Labels(k), SearchRangeStartSample, SearchRangeEndSample, RootPercents(k), j, RootNoZeros(k), CriterionFound(i), ii, RootWholeCycle(k))
                                         s = vbTab & Format(Value)
                                     Else
