@@ -79,18 +79,18 @@ Partial Module Module1
                 ZStddMin = 1.0E+32
 
                 ZavgMin = StartAt
-                ' Each window starting between StartAt and EndAt - Samples is scored by its sum of
-                ' squared deviations. Only a strictly smaller score replaces the best, so ties
+                ' Each window starting between StartAt and EndAt - Samples + 1 is scored by its sum
+                ' of squared deviations. Only a strictly smaller score replaces the best, so ties
                 ' keep the earliest window.
-                For z = StartAt To (EndAt - Samples)
+                For z = StartAt To (EndAt - Samples + 1)
                     Zavg = 0
                     ZStddev = 0
                     For Zc = z To (z + Samples - 1)
                         Zs = zData(Channel)(Zc)
                         Zavg = Zavg + Zs
                     Next
-                    Zavg = Zavg / (Samples + 1)
-                    For Zc = z To (z + Samples)
+                    Zavg = Zavg / Samples
+                    For Zc = z To (z + Samples - 1)
                         Zs = zData(Channel)(Zc)
                         ZStddev = ZStddev + ((Zs - Zavg) ^ 2)
                     Next
@@ -116,7 +116,7 @@ Partial Module Module1
                 Dim Zmin As Single
                 Zmin = 1.0E+32
 
-                For z = StartAt To (EndAt - Samples)
+                For z = StartAt To (EndAt - Samples + 1)
                     pD1 = 0
                     For Zc = z To (z + Samples - 1) 'Get the Average for this Section
                         Zs = zData(Channel)(Zc)
@@ -131,7 +131,7 @@ Partial Module Module1
             Case "zenith"
                 Dim Zmax As Single
                 Zmax = -1.0E+32
-                For z = StartAt To (EndAt - Samples)
+                For z = StartAt To (EndAt - Samples + 1)
                     pD1 = 0
                     For Zc = z To (z + Samples - 1) 'Get the Average for this Section
                         Zs = zData(Channel)(Zc)
