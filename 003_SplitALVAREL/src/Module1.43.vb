@@ -53,6 +53,7 @@ Partial Public Module Module1
         Dim Param_Offset As Integer
         Dim ExportFileName As String
         Dim bTimeStampFound As Boolean
+        Dim bTypeWarned As Boolean
 
         Interpret_Extract_By_Interval = False
 
@@ -152,8 +153,8 @@ Partial Public Module Module1
         Primary_Sources = Split(Destination, vbCrLf)
         For i = 0 To UBound(Primary_Sources)
             Param = Trim(Primary_Sources(i))
-            ' Only lines that start with ":" and are longer than 3 characters are kept. All
-            ' other lines, including those starting with "{", are cleared. A name ending in
+            ' Lines that start with ":" and are longer than 3 characters are checked, lines
+            ' starting with "{" are kept as remarks, and all others are cleared. A name ending in
             ' "_" must match an existing prefix, and any other name must be a known channel.
             If Mid(Param, 1, 1) = ":" And Len(Param) > 3 Then
                 '   here seeking the first column name
@@ -171,6 +172,8 @@ Partial Public Module Module1
                         End If
                     End If
                 End If
+            ElseIf Mid(Param, 1, 1) = "{" And InStr(Param, "}") > 2 Then
+                Primary_Sources(i) = Mid(Param, 1, InStr(Param, "}"))
             Else
                 Primary_Sources(i) = ""
             End If
@@ -468,7 +471,7 @@ Partial Public Module Module1
                             Case 1
                                 zCol = ColumnHeadings(i)
                                 zChan = ChannelNumber(i)
-                                If zChan > 0 Then
+                                If zChan >= 0 Then
                                     SectionValue = FindSection(ExtractMethod(i), StartIntervalSS, IntervalEnd, PercentmostValue(i), zChan,
                                                                SuppressZeros(i), 0, 0, False)
                                     ExtractTime = "" & vbTab & Format(SectionValue, "")
@@ -487,7 +490,10 @@ Partial Public Module Module1
                                 End If
                                 ctxt.Append(ExtractTime)
                             Case Else
-                                MsgBox("unknown column type " & Str(SourceContent(i)))
+                                If Not bTypeWarned Then
+                                    MsgBox("unknown column type " & Str(SourceContent(i)))
+                                    bTypeWarned = True
+                                End If
                                 ExtractTime = "" & vbTab & "."
                                 ctxt.Append(ExtractTime)
                         End Select
