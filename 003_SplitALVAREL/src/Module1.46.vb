@@ -141,6 +141,7 @@ Partial Module Module1
                                 pString = Mid(pString, 1, di - 1)
                             Else
                                 fString = "mean"
+                                pString = Mid(pString, 1, di - 1)
                             End If
                             ip = ip + 1
                             If ip > UBound(read_channels) Then
