@@ -28,7 +28,7 @@ Partial Public Module Module1
         ' This eliminates the problem of getting zapped by hidden characters (usually in pasted text)
         a = Replace(a, Chr(9), " ")
         a = Replace(a, " = ", " ")
-        a = Replace(a, "  ", " ")
+        a = System.Text.RegularExpressions.Regex.Replace(a, " {2,}", " ")
         T = Split(LCase(a), " ")
         ParsAll = UBound(T)
         ' A command needs at least five tokens: command word, operation name and at least one
@@ -156,10 +156,10 @@ Partial Public Module Module1
                     ' 1 kcal/hr = 4184 J / 3600 s, which is about 1.1622 W.
                     ConvKcalHr = 1.162222222
                 Case "joules_hr"
-                    ConvKcalHr = 4.184
+                    ConvKcalHr = 4184.0
                 Case "joules_min"
                     ' joules_min is joules_hr divided by 60.
-                    ConvKcalHr = 0.069733333
+                    ConvKcalHr = 69.733333
                 Case Else
                     MsgBox("Unknown channel parameter in DO command - " & T(i))
                     Return False
@@ -231,7 +231,7 @@ Partial Public Module Module1
                         End If
                     End If
                 Loop
-                If spots < UBound(Increments) Then ReDim Preserve Increments(0 To spots - 1)
+                If spots <= UBound(Increments) Then ReDim Preserve Increments(0 To spots - 1)
                 ' The reported Z is the median of the positive asymptotes found, so a few badly
                 ' fitted breaths shift it little.
                 MaxAmp = QuickMedian(Increments, 0)
