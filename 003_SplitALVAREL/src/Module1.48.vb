@@ -458,7 +458,7 @@ Partial Public Module Module1
         StatsStuff(3).NumValue = Cend - Start + 1
         StatsStuff(4).NumValue = Ar(1, iMax)
         StatsStuff(5).NumValue = Ar(4, iMax)
-        Prob = fprob(Ffit, 1, Cend - Start + 1 - 2)
+        Prob = fprob(Ar(4, iMax), 1, Cend - Start + 1 - 2)
         StatsStuff(6).NumValue = Prob
         StatsStuff(8).NumValue = Ar(5, iMax)
         StatsStuff(9).NumValue = Ar(6, iMax)
@@ -506,7 +506,7 @@ Partial Public Module Module1
         Dim flag As Boolean = 0
         ch = Channel
         If ch < 0 Then
-            MsgBox("Criterion channel not found (" & ALVAREL.Units(ch) & "!", vbExclamation)
+            MsgBox("Criterion channel not found (" & ch & ")!", vbExclamation)
             Return -1
         End If
 
@@ -605,11 +605,11 @@ Partial Public Module Module1
         Dim u, i, m As Integer
         If size > 0 Then
             u = size
-            If u > UBound(arrx) Then u = UBound(arrx)
+            If u > UBound(arrx) + 1 Then u = UBound(arrx) + 1
         Else
-            u = UBound(arrx)
+            u = UBound(arrx) + 1
         End If
-        ' Fewer than two usable elements gives 0.
+        ' A count below one gives 0.
         If u < 1 Then
             QuickMedian = 0
             Exit Function
@@ -618,16 +618,12 @@ Partial Public Module Module1
         Dim l, j, k As Integer
         Dim a As Single
         l = 0
-        ' u / 2 is rounded half to even and then forced odd. For example, u = 10 gives k = 5, u =
-        ' 4 gives 2 then 3, and u = 5 gives 2 then 3. Selection then runs over indices 0 to u - 1.
-        k = u / 2
+        ' u is the element count and k = u \ 2 is the middle index. For example, u = 5 gives k = 2
+        ' and u = 4 gives k = 2. Selection then runs over indices 0 to u - 1.
+        k = u \ 2
         u = u - 1
 
 
-        ' -----If an even number, increment so it is odd
-        If k Mod 2 = 0 Then
-            k = k + 1
-        End If
         Do While u > l + 1
             m = (l + u) >> 1
             Swap(arrx(m), arrx(l + 1))
@@ -702,7 +698,7 @@ Partial Public Module Module1
             Case "clipboard"
                 Dim a As String = Clipboard.GetText
                 Do_Americanize(a)
-                Clipboard.SetText(a)
+                If a <> "" Then Clipboard.SetText(a)
             Case Else
                 MsgBox("Americanize: " & InputString & " is not a valid parameter")
                 Return False
@@ -728,6 +724,10 @@ Partial Public Module Module1
 
         '----interpret each one
         For i = 1 To UBound(iArray)
+            If i = UBound(iArray) AndAlso (iArray(i) = "suffix" Or iArray(i) = "source" Or iArray(i) = "file_type") Then
+                MsgBox("Save_CSV: No value for parameter " & iArray(i))
+                Return False
+            End If
             Select Case iArray(i)
                 Case "suffix"
                     i = i + 1
@@ -773,10 +773,11 @@ Partial Public Module Module1
         Try
             ' File.CreateText overwrites an existing file of the same name. The whole input was
             ' lowercased, so suffix and file type are lowercase too.
-            Dim SW As StreamWriter = File.CreateText(path)
-            SW.Write(a)
-            SW.Flush()
-            SW.Close()
+            Using SW As StreamWriter = File.CreateText(path)
+                SW.Write(a)
+                SW.Flush()
+                SW.Close()
+            End Using
         Catch ex As Exception
             MsgBox("Could not write file " & b)
             Return False
