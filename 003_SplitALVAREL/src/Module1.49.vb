@@ -199,10 +199,13 @@ Partial Public Module Module1
         If System.IO.File.Exists(zDir) Then
             Dim ser_decerial As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
             Dim mstr As New System.IO.FileStream(zDir, IO.FileMode.OpenOrCreate)
-            Dim ResParams As RegressParams = CType(ser_decerial.Deserialize(mstr), RegressParams)
-            mstr.Flush()
-            mstr.Dispose()
-            RegParams = ResParams
+            Try
+                Dim ResParams As RegressParams = CType(ser_decerial.Deserialize(mstr), RegressParams)
+                mstr.Flush()
+                RegParams = ResParams
+            Finally
+                mstr.Dispose()
+            End Try
         End If
     End Sub
 
@@ -226,9 +229,12 @@ Partial Public Module Module1
         If System.IO.File.Exists(zDir) Then
             Dim ser_decerial As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
             Dim mstr As New System.IO.FileStream(zDir, IO.FileMode.OpenOrCreate)
-            IP = CType(ser_decerial.Deserialize(mstr), IntegrateParams)
-            mstr.Flush()
-            mstr.Dispose()
+            Try
+                IP = CType(ser_decerial.Deserialize(mstr), IntegrateParams)
+                mstr.Flush()
+            Finally
+                mstr.Dispose()
+            End Try
             IntParams = IP
         End If
     End Sub
@@ -252,9 +258,12 @@ Partial Public Module Module1
         If System.IO.File.Exists(zDir) Then
             Dim z1(42) As zStats, ser_decerial As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
             Dim mstr As New System.IO.FileStream(zDir, IO.FileMode.OpenOrCreate)
-            z1 = CType(ser_decerial.Deserialize(mstr), zStats())
-            mstr.Flush()
-            mstr.Dispose()
+            Try
+                z1 = CType(ser_decerial.Deserialize(mstr), zStats())
+                mstr.Flush()
+            Finally
+                mstr.Dispose()
+            End Try
             List1.Items.Clear()
             For b = 0 To 42
                 a = z1(b).Description
