@@ -135,7 +135,7 @@ Partial Module Module1
             s2 = DateAdd("s", secs, s1)
             zDate = Format(s2, "Long Time")
             ' The culture's long-time pattern may carry an AM/PM designator. "pm" found after the
-            ' first character marks an afternoon time, which gets 12 added to the hour below.
+            ' first character marks an afternoon time, which is moved to the 24-hour clock below.
             If InStr(LCase(zDate), "pm") > 1 Then 'MIDNIGHT TO NOON=0;NOON TO MIDNIGHT=12
                 TimeType = 12
             Else
@@ -153,10 +153,10 @@ Partial Module Module1
             If ipos < 3 Then
                 zDate = "0" + zDate
             End If
-            If TimeType > 0 Then
+            If TimeType > 0 Or InStr(LCase(Format(s2, "Long Time")), "am") > 1 Then
                 Dim NewHour As Single
-                NewHour = Val(Left(zDate, 2)) + TimeType
-                Mid(zDate, 1, 2) = Trim$(Str(NewHour))
+                NewHour = (Val(Left(zDate, 2)) Mod 12) + TimeType
+                Mid(zDate, 1, 2) = Format(NewHour, "00")
             End If
             Return zDate
         Else
@@ -164,7 +164,7 @@ Partial Module Module1
         End If
     End Function
 
-    Public Sub TimeStuff(ByVal zDate As String, ByVal zTime As String)
+    Public Sub TimeStuff(ByRef zDate As String, ByRef zTime As String)
         ' Under On Error Resume Next, an invalid date from the ALVAREL fields does not raise an
         ' error. The Err.Number check below turns it into the placeholder.
         On Error Resume Next
