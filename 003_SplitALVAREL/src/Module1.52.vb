@@ -520,8 +520,9 @@ Partial Public Module Module1
             k2 = kka(1)
         Else
             k2 = 0
+            foodMatrix(k2) = New Single(BinCount + 1) {}
+            waterMatrix(k2) = New Single(BinCount + 1) {}
         End If
-        If Not foodMatrix.ContainsKey(k2) Then foodMatrix.Add(k2, New Single(BinCount + 1) {}) : waterMatrix.Add(k2, New Single(BinCount + 1) {})
         ct = 0
         ' Converts per-bin amounts to running totals. For example, 0.2, 0, 0.5 becomes 0.2, 0.2,
         ' 0.7.
