@@ -13,6 +13,7 @@ Partial Public Module Module1
         Dim SDThreshold, Mass As Single
         Dim FirstAt As Int32
         Dim ChannelName As String = ""
+        Dim MassName As String = ""
         Dim MinMass As Single = 5
         Dim MaxMass As Single = 1000
         Dim NoExtrapolation As Boolean = False
@@ -68,8 +69,8 @@ Partial Public Module Module1
                     i += 1
                     ' Animal comes from an earlier "channel" token (default 0), so that token must
                     ' precede this one. "weight" with Animal 2 gives "weight_2".
-                    ChannelName = ls(i) & "_" & Format(Animal, "")
-                    Mass = GetStringParameterFloat(ALVAREL.Remarks, ChannelName)
+                    MassName = ls(i) & "_" & Format(Animal, "")
+                    Mass = GetStringParameterFloat(ALVAREL.Remarks, MassName)
                     If Mass < 0 Then Mass = 0
                     ' Values above 1e6 in magnitude are treated as no mass.
                     If Math.Abs(Mass) > 1000000.0 Then Mass = 0
@@ -282,8 +283,8 @@ Partial Public Module Module1
         ReDim Preserve ls(ua * 2)
 
         i = 1
-        ' Only tokens 1 to ua - 1 are examined, so the last token is never parsed.
-        Do While i <= (ua - 1)
+        ' Tokens 1 to ua are examined.
+        Do While i <= ua
             Select Case ls(i)
                 Case "constant"
                     Method = 0
@@ -311,7 +312,7 @@ Partial Public Module Module1
                 Case "to"
                     ToAt = GetValue(ls(i + 1), 0)
                     i += 1
-                Case "no_macro"
+                Case "no_macro", ""
                 Case "all_samples"
                     FromAt = 0
                     ToAt = ALVAREL.Samples - 1
