@@ -12,7 +12,7 @@ Partial Public Module Module1
     Public Function Interpret(ByVal InputString As String) As Boolean
 
         FrmSplitALVAREL.TxtMacro.Text &= "'Interpret: " & InputString & ControlChars.NewLine
-        Dim TrimmedInput As String = Trim(InputString)
+        Dim TrimmedInput As String = InputString.Trim(" "c, ControlChars.Tab)
         ' Lines starting with ', [ or / count as comments or headers and succeed without running
         ' anything. An empty line falls through to the short-token branch and also succeeds.
         Select Case Mid(TrimmedInput, 1, 1)
@@ -26,6 +26,7 @@ Partial Public Module Module1
         ' spaces still leave two, which gives an empty token.
         InputString = Replace(InputString, "  ", " ")
         InputString = Replace(InputString, "  ", " ")
+        InputString = Trim(InputString)
 
         ' Param is lower-cased so commands match regardless of case.
         Dim Param() As String = Split(LCase(InputString), " ")
@@ -65,7 +66,7 @@ Partial Public Module Module1
             Case "interpolate" : Interpret = Interpret_Interpolate(InputString)
 
             Case "use_analysis", "use_parameter"
-                If Param(1) = "" Then
+                If UBound(Param) < 1 OrElse Param(1) = "" Then
                     Interpret = False
                 Else
                     ' The name goes into the first empty slot. If there is none, nothing is added
@@ -79,7 +80,7 @@ Partial Public Module Module1
                     Interpret = True
                 End If
             Case "drop_analysis", "drop_parameter"
-                If Param(1) = "" Then
+                If UBound(Param) < 1 OrElse Param(1) = "" Then
                     Interpret = False
                 Else
                     For a = 0 To UBound(Macro.Analysis)
