@@ -178,7 +178,7 @@ Partial Public Module Module1
                 End If
 
                 ' The position of the last line break decides where the value goes. If it is at or
-                ' after Len-2, the text ends with vbCrLf and the value starts the new row without
+                ' after Len-1, the text ends with vbCrLf and the value starts the new row without
                 ' a delimiter.
                 k = InStrRev(txt, vbCrLf)
                 Select Case k
@@ -186,7 +186,7 @@ Partial Public Module Module1
                         txt = name1 & "_" & ALVAREL.Units(ALVAREL.Active) & "_1" & vbCrLf & value1
                         Clipboard.SetText(txt)
 
-                    Case Is >= Len(txt) - 2
+                    Case Is >= Len(txt) - 1
                         'the last line is empty, so put this in here
                         txt = txt & value1
                         Clipboard.SetText(txt)
@@ -319,7 +319,7 @@ Partial Public Module Module1
                             txt = ColName & vbCrLf & ToWrite
                             Clipboard.SetText(txt)
                             Return True
-                        Case Is >= Len(txt) - 2
+                        Case Is >= Len(txt) - 1
                             'the last line is empty, so put this in here
                             txt = txt & ToWrite
                             Clipboard.SetText(txt)
