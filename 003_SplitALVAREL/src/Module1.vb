@@ -951,7 +951,7 @@ Partial Module Module1
 
             Case Is = "w", "j_sec"
                 For i = 0 To ALVAREL.Samples - 1
-                    zData(EEChan)(i) = CSng(250800.0 * (0.003941 * zData(O2Chan)(i) + 0.001106 * zData(CO2Chan)(i)))
+                    zData(EEChan)(i) = CSng((4180.0 / 60.0) * (0.003941 * zData(O2Chan)(i) + 0.001106 * zData(CO2Chan)(i)))
 
                     If i Mod 10000 = 0 Then UpdateProgressBar(CInt((100 * (i / ALVAREL.Samples))))
                 Next
