@@ -533,8 +533,8 @@ Module ModGraphCommands
         Dim activeTitle = args.SelectedChannels(0)
         Dim activeIndex = GetChannelNumber(activeTitle)
 
+        If (j - i) <= 0 Then Throw New GraphCommandException("Invalid cursor, width is <= 0")
         Dim medianValue As Single = QuickMedian(zData(activeIndex).Skip(CInt(i)).Take(CInt(j - i)).ToArray(), 0)
-        If (j - i) < 0 Then Throw New GraphCommandException("Invalid cursor, width is <= 0")
 
         ' For channel O2 with median 0.5 this produces "transform general expression O2=O2-0.5",
         ' so the selected region is centred on zero.
