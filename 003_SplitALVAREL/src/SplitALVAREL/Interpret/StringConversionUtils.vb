@@ -197,8 +197,9 @@ Namespace SplitALVAREL.Interpret
                 If dataIndex < 0 Then dataIndex = 0
                 If dataIndex > data.Count - 1 Then dataIndex = data.Count - 1
 
-                ' Reaching either end stops the search, and only that end row is tested.
-                If (dataIndex = 0) Or (dataIndex = data.Count - 1) Then
+                ' Reaching the start, or the end with a smaller id there, stops the search, and only
+                ' that end row is tested.
+                If (dataIndex = 0) Or ((dataIndex = data.Count - 1) AndAlso (CInt(data(dataIndex).Split(ChrW(9))(animalIDColumnIndex)) < animalID)) Then
                     If CInt(data(dataIndex).Split(ChrW(9))(animalIDColumnIndex)) = animalID Then
                         result = dataIndex
                     Else
@@ -280,8 +281,8 @@ Namespace SplitALVAREL.Interpret
         End Function
 
         ''' <summary>
-        ''' Fills only output column 0, from field 0 of the leading rows that share the first row's
-        ''' animal id; it stops at the first row with another id.
+        ''' Fills the shared output columns, from the fields before the id column of the leading rows
+        ''' that share the first row's animal id; it stops at the first row with another id.
         ''' </summary>
         Private Shared Sub PopulateGenericData(oldData As List(Of String), newData(,) As String, animalIDColumnIndex As Integer)
             Dim currentAnimalID As Integer = CInt(oldData(0).Split(ChrW(9))(animalIDColumnIndex))
@@ -292,7 +293,9 @@ Namespace SplitALVAREL.Interpret
 
                 'populate animal specific data if the row belongs to the same animal, otherwise don't, and finish the loop
                 If animalID = currentAnimalID Then
-                    newData(counter, 0) = d(0)
+                    For columnCounter As Integer = 0 To animalIDColumnIndex - 1
+                        newData(counter, columnCounter) = d(columnCounter)
+                    Next
                     Continue For
                 End If
 
@@ -306,7 +309,7 @@ Namespace SplitALVAREL.Interpret
         ''' allocated count are dropped.
         ''' </summary>
         Private Shared Sub PopulateAnimalData(oldData As List(Of String), oldColumnNames As List(Of String), newData(,) As String, newColumnNames As List(Of String), animalIDColumnIndex As Integer)
-            Dim oldAnimalID As Integer = 0
+            Dim oldAnimalID As Integer = Integer.MinValue
             Dim newAnimalRowNumber As Integer = 0
 
             'copy data to the output buffer one row/column at a time
@@ -317,7 +320,7 @@ Namespace SplitALVAREL.Interpret
                 Dim animalID As Integer = d(animalIDColumnIndex)
 
                 'set oldAnimalID to animalID if this is the first data row
-                If oldAnimalID = 0 Then oldAnimalID = animalID
+                If oldAnimalID = Integer.MinValue Then oldAnimalID = animalID
 
                 If animalID <> oldAnimalID Then
                     oldAnimalID = animalID
