@@ -302,12 +302,15 @@ Partial Public Class FrmSplitALVAREL
             Dim breader As System.IO.BinaryReader
             Dim idSingle As Single
             Dim result As Boolean
-            fstream = New System.IO.FileStream(ALVAREL.Name, System.IO.FileMode.Open)
+            fstream = New System.IO.FileStream(ALVAREL.Name, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             breader = New System.IO.BinaryReader(fstream)
             ' Only the first 4 bytes are read to identify the format. A file shorter than that
-            ' makes ReadSingle throw.
-            idSingle = breader.ReadSingle
-            breader.Close()
+            ' makes ReadSingle throw, and the file is closed either way.
+            Try
+                idSingle = breader.ReadSingle
+            Finally
+                breader.Close()
+            End Try
 
             ' The exact comparison holds because 1003.0 is exactly representable as a Single and
             ' the save routines write it as is.
