@@ -212,7 +212,7 @@ Partial Public Class FrmSplitALVAREL
         End If
         dlg.Filter = "ExpeData Files (*.exp) |*.exp|All files (*.*) |*.*"
         dlg.Multiselect = True
-        dlg.ShowDialog()
+        If dlg.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         dlg = Nothing
         If OpenFileDialog1.FileName = "" Then Exit Sub
 

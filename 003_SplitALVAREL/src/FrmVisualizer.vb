@@ -132,10 +132,9 @@ Public Class FrmVisualizer
         OpenFileDialog1.Title = "Select visualization script"
         OpenFileDialog1.Filter = "*.py|*.py|*.r|*.r"
         OpenFileDialog1.FileName = Setup.VizScriptName
-        OpenFileDialog1.ShowDialog()
+        ' FileName is preset to the stored script name, so a cancelled dialog clears it here.
+        If OpenFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then OpenFileDialog1.FileName = ""
 
-        ' FileName is preset to the stored script name, so cancelling the dialog keeps that name
-        ' and this check passes whenever it is non-empty.
         If OpenFileDialog1.FileName = "" Then
             MsgBox("Can't proceed without a script to run!", MsgBoxStyle.Exclamation)
             Exit Sub
