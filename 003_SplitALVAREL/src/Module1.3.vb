@@ -143,6 +143,7 @@ Partial Public Module Module1
             ' The search for "[" does not stop at the next instrument's entry, so with too few
             ' brackets a value from later text is read.
             sPosition = InStr(sPosition + 1, s, "[")
+            If sPosition < 1 Then Exit For
         Next
         If sPosition < k Or sPosition = Len(s) Then Return (Missing)
 
