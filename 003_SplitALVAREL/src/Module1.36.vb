@@ -241,7 +241,7 @@ Partial Public Module Module1
                 Case "mass_cv"
                     i += 1 : MassCv = GetValue(zIx(i), 0)
                 Case "min_mass_sec" : i += 1 : MinMassSec = GetValue(zIx(i), 0)
-                Case "numeric_codes"
+                Case "numeric_codes" : nWheelDyn = True
                 Case "read_channel", "read_channels"
                     'reading what the Column header means; i.e. 1:mean name vs name:mean
                     k = 0
