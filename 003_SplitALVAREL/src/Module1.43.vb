@@ -231,7 +231,7 @@ Partial Public Module Module1
                     PercentmostValue(ExtractCount) = 100
                     Select Case ExtractMethod(ExtractCount)
                         Case "most_level", "zenith", "nadir"
-                            If MethodEnd < Len(Destination) Then
+                            If MethodEnd > Param_Offset And MethodEnd < Len(Destination) Then
                                 TempDP = Mid(Destination, MethodEnd + 1, 3)
                                 TempDP = Replace(TempDP, "%", " ")
                                 PercentmostValue(ExtractCount) = Val(TempDP)
@@ -318,8 +318,10 @@ Partial Public Module Module1
                     ExtractTime = "R"
                 Case "mean"
                     ExtractTime = "M"
-                Case "stddev"
+                Case "stddev", "std_dev"
                     ExtractTime = "SD"
+                Case Else
+                    ExtractTime = "M"
             End Select
             If SuppressZeros(i) Then ExtractTime = ExtractTime & "nz"
             ExtractParams(i) = ExtractTime
