@@ -597,7 +597,7 @@ Partial Public Module Module1
             StatsStuff(4).NumValue = bResult(1, bestx)
             StatsStuff(5).NumValue = bResult(4, bestx)
 
-            StatsStuff(6).NumValue = FProb(FStat, 1, EndSample - StartSample + 1 - 2)
+            StatsStuff(6).NumValue = FProb(bResult(4, bestx), 1, EndSample - StartSample + 1 - 2)
             StatsStuff(8).NumValue = bResult(5, bestx)
             StatsStuff(9).NumValue = bResult(6, bestx)
         End If
@@ -779,7 +779,7 @@ Partial Public Module Module1
                 Return 0.0
             End If
 
-            If J1 < UBound(CriteriaArray) Then
+            If J1 <= UBound(CriteriaArray) Then
                 ' Trims unfilled slots so they do not enter the median.
                 ReDim Preserve CriteriaArray(J1 - 1)
             End If
@@ -897,7 +897,7 @@ Partial Public Module Module1
             Return 0
         End If
 
-        If J1 < UBound(CriteriaArray) Then
+        If J1 <= UBound(CriteriaArray) Then
             ReDim Preserve CriteriaArray(J1 - 1)
         End If
 
