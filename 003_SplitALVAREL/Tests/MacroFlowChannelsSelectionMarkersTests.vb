@@ -198,6 +198,13 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         Assert.AreEqual(5, Channel(1).Count(Function(v) v >= 0))
         Assert.AreEqual(-1, RunMacro("assign no_markers" & vbLf & "markers create_from_channel"))
         Assert.AreEqual("A20 B50 A80 B110 C150", MarkerList())
+        Assert.AreEqual(-1, RunMacro("delete marker a"))
+        Assert.AreEqual("B50 B110 C150", MarkerList())
+
+        ' Restored markers come back in sample order.
+        OpenDataFile(MakeDataFile("unsorted", {"a"}, 50, Function(c, s) s, {(30, "C"c), (20, "B"c), (10, "A"c)}))
+        Assert.AreEqual(-1, RunMacro("markers store" & vbLf & "markers restore"))
+        Assert.AreEqual("A10 B20 C30", MarkerList())
     End Sub
 
     <TestMethod>

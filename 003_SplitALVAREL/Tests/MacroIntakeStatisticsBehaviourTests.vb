@@ -104,6 +104,13 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(6, ALVAREL.UserVars(6))
         Assert.AreEqual(44.5, ALVAREL.UserVars(7), 0.001)
         Assert.AreEqual(0, TestSupport.RunMacro("writestats NoSuchStatistic"))
+
+        ' A condition joined by "and" holds only where both sides do.
+        Spread_Delete()
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("assign string a,n" & vbLf & "assign string 1,0" & vbLf & "assign string 2,0" & vbLf & "assign string 3,0" & vbLf &
+                                                 "assign string to spreadsheet" & vbLf & "statcommand if a > 1 and a < 3 then b = 7"))
+        CollectionAssert.AreEqual({".", "7", "."}, {0, 1, 2}.Select(Function(r) Cell(r, "b")).ToArray())
     End Sub
 
     <TestMethod>
@@ -165,6 +172,11 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_by_interval interval_sec 200 suffix_min 1 suffix_max 2 extract_sources :val_ mean destination string"))
         Assert.AreEqual("Animal" & vbTab & "val_M" & vbCrLf & "1" & vbTab & "0.5" & vbCrLf & "1" & vbTab & "1.5" & vbCrLf & "1" & vbTab & "2.5" & vbCrLf &
                         "2" & vbTab & "100" & vbCrLf & "2" & vbTab & "100.5" & vbCrLf & "2" & vbTab & "101" & vbCrLf, Macro.MacroString2)
+
+        ' Zenith without a percentage takes the whole interval; sig is channel 0.
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("extract_by_interval interval_sec 200 suffix_min 1 suffix_max 1 extract_sources :val_ zenith :sig destination string"))
+        StringAssert.StartsWith(Macro.MacroString2, "Animal" & vbTab & "val_Z100M" & vbTab & "sig_M" & vbCrLf & "1" & vbTab & "0.5" & vbTab & "99.5" & vbCrLf)
 
         ' More criterion values than the spreadsheet has columns: columns are added.
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("extractwide", {"v", "k"}, 130, Function(c, s) s))

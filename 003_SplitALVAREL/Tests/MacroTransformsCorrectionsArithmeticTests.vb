@@ -12,8 +12,9 @@ Public Class MacroTransformsCorrectionsArithmeticTests
 
     <TestMethod>
     Public Sub Transforms_EachCommandComputesItsFunction()
-        ' Every channel holds the sample number, except alt (0, 2, 0, 2 ...) and flag (0).
-        Dim names = {"x", "norm", "alt", "deriv", "gen", "flag", "integ", "sd", "zt", "lin", "pow", "log"}
+        ' Every channel holds the sample number, except alt (0, 2, 0, 2 ...) and flag (0). A
+        ' channel named p must not change the p inside pi, and a tab-indented line still runs.
+        Dim names = {"x", "norm", "alt", "deriv", "gen", "flag", "integ", "sd", "zt", "lin", "pow", "log", "p", "circ", "intx"}
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("transforms", names, 10,
             Function(c, s) If(names(c) = "alt", 2 * (s Mod 2), If(names(c) = "flag", 0, s))))
         Assert.AreEqual(-1, TestSupport.RunMacro(
@@ -22,11 +23,13 @@ Public Class MacroTransformsCorrectionsArithmeticTests
             "active channel deriv" & vbLf & "transform derivative timebase minutes" & vbLf &
             "active channel x" & vbLf & "transform general expression gen = x*2+1" & vbLf &
             "transform general expression if x>4 then flag=1 else flag=-1" & vbLf &
+            "transform general expression circ = 2*pi" & vbLf &
+            "transform general expression intx = int(x/2)" & vbLf &
             "active channel integ" & vbLf & "transform integrate" & vbLf &
             "active channel sd" & vbLf & "transform sliding_sd window 3" & vbLf &
             "active channel zt" & vbLf & "transform z_transform z 2" & vbLf &
             "active channel lin" & vbLf & "transform linear slope -0.5 intercept 3 from 2 to 5" & vbLf &
-            "active channel pow" & vbLf & "transform power exponent 2" & vbLf &
+            "active channel pow" & vbLf & vbTab & "transform power exponent 2" & vbLf &
             "active channel log" & vbLf & "transform logarithm base 2"))
 
         Assert.AreEqual(1 / 3.0F, Ch("norm")(3), 0.0001)
@@ -36,6 +39,8 @@ Public Class MacroTransformsCorrectionsArithmeticTests
         Assert.AreEqual(9.0F, Ch("gen")(4), 0.0001)
         Assert.AreEqual(-1.0F, Ch("flag")(4))
         Assert.AreEqual(1.0F, Ch("flag")(5))
+        Assert.AreEqual(2 * Math.PI, Ch("circ")(0), 0.0001)
+        Assert.AreEqual(3.0F, Ch("intx")(7))                    ' int(3.5) drops the fraction
         Assert.AreEqual(10.0F, Ch("integ")(4), 0.0001)          ' 0+1+2+3+4
         Assert.AreEqual(1.0F, Ch("sd")(5), 0.0001)
         Assert.AreEqual(5.5F, Ch("zt")(5), 0.0001)              ' slope 1 over z 2 added
@@ -48,8 +53,9 @@ Public Class MacroTransformsCorrectionsArithmeticTests
     <TestMethod>
     Public Sub Corrections_EachCommandMendsItsChannel()
         ' box and tri: 10 every fifth sample, else 2; poly: s^2; spike: s with 100 at 10;
-        ' gaps: s with 0 at 7 and 8; roll: a counter that wraps at 10; the others: s.
-        Dim names = {"box", "tri", "poly", "spike", "gaps", "roll", "lag", "zero", "span"}
+        ' gaps: s with 0 at 7 and 8; roll: a counter that wraps at 10, bigroll the same in steps
+        ' of 16 from 150,000,000; the others: s.
+        Dim names = {"box", "tri", "poly", "spike", "gaps", "roll", "bigroll", "lag", "zero", "span"}
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("corrections2", names, 20,
             Function(c, s)
                 Select Case names(c)
@@ -58,6 +64,7 @@ Public Class MacroTransformsCorrectionsArithmeticTests
                     Case "spike" : Return If(s = 10, 100, s)
                     Case "gaps" : Return If(s = 7 Or s = 8, 0, s)
                     Case "roll" : Return s Mod 10
+                    Case "bigroll" : Return 150000000 + 16 * (s Mod 10)
                     Case Else : Return s
                 End Select
             End Function))
@@ -68,6 +75,7 @@ Public Class MacroTransformsCorrectionsArithmeticTests
             "active channel spike" & vbLf & "correction despike max_width 3" & vbLf &
             "active channel gaps" & vbLf & "correction dezero" & vbLf &
             "active channel roll" & vbLf & "correction count_rollover" & vbLf &
+            "active channel bigroll" & vbLf & "correction count_rollover" & vbLf &
             "active channel lag" & vbLf & "correction lag shift 2" & vbLf &
             "active channel zero" & vbLf & "correction zero_channel from 0 to 4" & vbLf &
             "active channel span" & vbLf & "correction span_channel span 10 from 0 to 4"))
@@ -79,6 +87,7 @@ Public Class MacroTransformsCorrectionsArithmeticTests
         Assert.AreEqual(10.0F, Ch("spike")(10), 0.0001)
         CollectionAssert.AreEqual({6.0F, 7, 8, 9}, Ch("gaps").Skip(6).Take(4).ToArray())
         Assert.AreEqual(18.0F, Ch("roll")(19))                  ' the wrap holds 9, then counts on
+        Assert.AreEqual(150000288.0F, Ch("bigroll")(19))
         Assert.AreEqual(7.0F, Ch("lag")(5))
         Assert.AreEqual(19.0F, Ch("lag")(19))
         Assert.AreEqual(-2.0F, Ch("zero")(0), 0.0001)           ' minus the mean of samples 0..4
@@ -143,9 +152,10 @@ Public Class MacroTransformsCorrectionsArithmeticTests
     <TestMethod>
     Public Sub ChannelArithmetic_GasExchangeEnergyAndChannelTools()
         ' bp reads 200 (out of range) at sample 3; cnt counts up, msk holds 1 at 20..29;
-        ' wheel_1 turns once a sample at 60..69; xp, yp step 3 and 4 a sample; ramp has a glitch.
+        ' wheel_1 turns once a sample at 60..69; xp, yp and xq, yq step 3 and 4 a sample; ramp has
+        ' a glitch; ip counts up.
         Dim names = {"bp", "wvp", "flow", "o2d", "co2d", "o2c", "flowc", "vo2", "vco2", "vh2o", "rq", "ee",
-                     "prod", "quot", "eq", "xp", "yp", "dist", "cnt", "msk", "wheel_1", "ramp"}
+                     "prod", "quot", "eq", "xp", "yp", "dist", "cnt", "msk", "wheel_1", "ramp", "xq", "yq", "ip"}
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("arithmetic", names, 100,
             Function(c, s)
                 Select Case names(c)
@@ -154,9 +164,9 @@ Public Class MacroTransformsCorrectionsArithmeticTests
                     Case "flow" : Return 500
                     Case "o2d", "o2c" : Return 0.01F
                     Case "co2d" : Return 0.008F
-                    Case "xp" : Return 3 * s
-                    Case "yp" : Return 4 * s
-                    Case "cnt" : Return s
+                    Case "xp", "xq" : Return 3 * s
+                    Case "yp", "yq" : Return 4 * s
+                    Case "cnt", "ip" : Return s
                     Case "msk" : Return If(s >= 20 And s < 30, 1, 0)
                     Case "wheel_1" : Return If(s >= 60 And s < 70, 1, 0)
                     Case "ramp" : Return If(s >= 43 And s <= 46, 1000, s)
@@ -177,9 +187,11 @@ Public Class MacroTransformsCorrectionsArithmeticTests
             "do divide x_channel flow constant 4 target_channel quot" & vbLf &
             "do equate x_channel eq y_channel flow" & vbLf &
             "xy_to_distance x_channel xp y_channel yp destination_channel dist" & vbLf &
+            "xy_to_distance x_channel xq y_channel yq" & vbLf &
             "mask_counter counter_channel cnt mask_if msk == 1" & vbLf &
             "make_wheel_pattern animals all" & vbLf &
-            "active channel ramp" & vbLf & "select data from 40 to 50" & vbLf & "interpolate linear selected"))
+            "active channel ramp" & vbLf & "select data from 40 to 50" & vbLf & "interpolate linear selected" & vbLf &
+            "active channel ip" & vbLf & "interpolate from 40 to 50 value 7 constant"))
 
         Assert.AreEqual(0.01F * 101.325F / 98, Ch("o2c")(3), 0.000001)   ' BP to 101.325 kPa, then dry
         Assert.AreEqual(490.0F, Ch("flowc")(0), 0.001)
@@ -194,6 +206,7 @@ Public Class MacroTransformsCorrectionsArithmeticTests
         Assert.AreEqual(125.0F, Ch("quot")(0))
         Assert.AreEqual(500.0F, Ch("eq")(0))
         Assert.AreEqual(50.0F, Ch("dist")(10), 0.001)
+        Assert.AreEqual(50.0F, Ch("xq")(10), 0.001)                      ' written over x
         ' The counter stands still while masked and the 10 counts gained there come off later.
         Assert.AreEqual(19.0F, Ch("cnt")(25))
         Assert.AreEqual(40.0F, Ch("cnt")(50))
@@ -203,6 +216,7 @@ Public Class MacroTransformsCorrectionsArithmeticTests
         StringAssert.Contains(Macro.MacroString2, vbTab & "11" & vbTab & "10" & vbTab & "0" & vbTab & "3.59" & vbTab)
         ' The selection becomes a ramp from sample 40's value to sample 50's, in steps of 1.
         CollectionAssert.AreEqual({44.0F, 45, 50, 51}, {44, 45, 50, 51}.Select(Function(s) Ch("ramp")(s)).ToArray())
+        Assert.AreEqual(7.0F, Ch("ip")(45))
     End Sub
 
     <TestMethod>
@@ -219,7 +233,11 @@ Public Class MacroTransformsCorrectionsArithmeticTests
                           "do rq o2_channel x co2_channel y",
                           "do divide x_channel y constant 0 target_channel x",
                           "mask_counter counter_channel x mask_if nosuch == 1",
-                          "xy_to_distance x_channel x y_channel nosuch"}
+                          "xy_to_distance x_channel x y_channel nosuch",
+                          "transform general expression x = c9*2",
+                          "transform savitzky_golay window 5 z_value 0",
+                          "correction",
+                          "use_analysis"}
             Assert.IsFalse(Interpret(line), line)
             CollectionAssert.AreEqual(before, TestSupport.Channel(0), line)
         Next

@@ -265,6 +265,16 @@ Public Class MainFormJobsTests
         Dim hum = GetChannelNumber("Hum")
         Assert.AreEqual(3.5, zData(temp)(35), 0.0001)
         Assert.AreEqual(30, zData(hum)(35), 0.0001)
+
+        ' A file of a header and one line is refused with a message.
+        IO.File.WriteAllText(csv, "DateTime,Temperature,Humidity" & vbCrLf & Format(GetSampleDate(10), "yyyy/MM/dd HH:mm:ss") & ",1.5,10")
+        Messages.Clear()
+        Answer("FrmImport1", Sub(f) CType(f, FrmImport1).BtnOK.PerformClick())
+        AnswerFile(csv)
+        AnswerMessage("OK")
+        Answer("FrmImport1", Sub(f) f.Close())
+        FrmSplitALVAREL.GeneralcsvDataToolStripMenuItem.PerformClick()
+        StringAssert.Contains(Messages.Single(), "Invalid data at end of timestamped block")
     End Sub
 
     <TestMethod>
@@ -368,6 +378,11 @@ Public Class MainFormJobsTests
 
         Scratch.IntVar1 = 0
         FrmSplitALVAREL.DeleteRowToolStripMenuItem.PerformClick()
+        Assert.AreEqual("b", FrmSplitALVAREL.DGV1.Rows(0).Cells(0).Value)
+
+        ' Cancelling Open keeps the sheet as it is.
+        Answer("DialogForm", Sub(f) f.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick())
+        FrmSplitALVAREL.OpenSpreadsheetToolStripMenuItem.PerformClick()
         Assert.AreEqual("b", FrmSplitALVAREL.DGV1.Rows(0).Cells(0).Value)
     End Sub
 
