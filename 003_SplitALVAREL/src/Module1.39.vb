@@ -50,7 +50,6 @@ Partial Public Module Module1
 
         ' working variables
         Dim vTab As String                      ' one tab
-        Dim vNumericCodes As Boolean = False    ' numeric codes for the time budget
         Dim vHasNumericCodes As Boolean = False ' if true, use numbers in the suffix fields instead of text names
         Dim vWithWheel As Boolean               ' if true, include the wheel
         Dim vData() As Double                   ' data for reporting
