@@ -108,6 +108,10 @@ Public Class MainFormJobsTests
         Assert.AreEqual("Channels: 2, samples: 150", info(1))
         Assert.AreEqual(249, Channel(1)(149))
         Assert.AreEqual("open.exp", Setup.LastFileName)
+        ' A save under another name goes into the opened file's folder.
+        ALVAREL.FileName = "opencopy.exp"
+        FrmSplitALVAREL.ALVAREL_Write_Entire_Datafile()
+        Assert.IsTrue(IO.File.Exists(Path.Combine(WorkDir, "opencopy.exp")))
     End Sub
 
     <TestMethod>

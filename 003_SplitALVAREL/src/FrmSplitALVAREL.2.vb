@@ -335,8 +335,9 @@ Partial Public Class FrmSplitALVAREL
         'Filenames:
         temp = InStrRev(ALVAREL.Name, "\")
         ALVAREL.FileName = System.IO.Path.GetFileName(ALVAREL.Name)
-        ' GetDirectoryName returns the folder without a trailing separator.
-        ALVAREL.PathName = System.IO.Path.GetDirectoryName(ALVAREL.Name)
+        ' The folder keeps its trailing separator, as the save routines join PathName and
+        ' FileName directly.
+        ALVAREL.PathName = Mid(ALVAREL.Name, 1, Len(ALVAREL.Name) - Len(ALVAREL.FileName))
     End Sub
 
     Private Sub AnalyzeToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AnalyzeToolStripMenuItem.Click
