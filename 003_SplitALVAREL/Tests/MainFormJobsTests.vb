@@ -175,6 +175,14 @@ Public Class MainFormJobsTests
         FrmSplitALVAREL.OpenToolStripMenuItem.PerformClick()
         Assert.AreEqual(55, ALVAREL.Samples)
         Assert.AreEqual(54, zData(0)(54))
+
+        ' Fields separated by spaces only.
+        IO.File.WriteAllLines(file, Enumerable.Range(0, 55).Select(Function(i) $"{i} {i * 2}"))
+        AnswerFile(file)
+        AnswerInterval("1")
+        FrmSplitALVAREL.OpenToolStripMenuItem.PerformClick()
+        Assert.AreEqual(2, ALVAREL.Channels)
+        Assert.AreEqual(108, zData(1)(54))
     End Sub
 
     <TestMethod>

@@ -87,7 +87,7 @@ Partial Public Class FrmSplitALVAREL
             ToolStripStatusLabel1.Text = "Converting file to [CR][LF] format..."
             sString = Replace(sString, vbLf, vbCrLf) 'make sure we have CR/LF at ends of lines
         End If
-        If InStr(sString, """") > 0 Then 'commas & spaces used as separators
+        If InStr(sString, " ") > 0 And InStr(sString, ",") < 1 Then 'spaces used as separators
             If InStr(sString, ",") < 1 And InStr(sString, vbTab) < 1 Then 'replace commas with spaces
                 ToolStripStatusLabel1.Text = "Converting file to standard CSV format..."
                 sString = Replace(sString, "  ", " ")
