@@ -152,6 +152,7 @@ Public Class MacroCollectionRunVisualizerTests
         File.WriteAllText(script, "import sys, shutil" & vbLf & "shutil.copy(sys.argv[1], r'" & ran & "')" & vbLf)
         Setup.DaemonLocation = ""
         Setup.VizScriptName = ""
+        Dim groupsAfterCancel As Boolean = True
         Dim steps As New Timer With {.Interval = 100}
         AddHandler steps.Tick, Sub()
                                    Dim v = Application.OpenForms.OfType(Of FrmVisualizer)().FirstOrDefault(Function(x) x.Visible)
@@ -164,6 +165,10 @@ Public Class MacroCollectionRunVisualizerTests
                                    v.BtnLocateScript.PerformClick()
                                    Answer(data)
                                    v.BtnLocateData.PerformClick()
+                                   ' Cancel on the folder name sets no destination.
+                                   Answer("Cancel")
+                                   v.BtnDestination.PerformClick()
+                                   groupsAfterCancel = v.TxtGroup.Enabled
                                    Answer("OK")
                                    v.BtnDestination.PerformClick()
                                    v.TxtGroup.Text = "1,2" & vbCrLf & "3"
@@ -176,5 +181,6 @@ Public Class MacroCollectionRunVisualizerTests
         StringAssert.Contains(written, "data_folder = " & WorkDir & "/" & vbCrLf & "data_file = vizrun.csv" & vbCrLf & "destination_folder = vizrun_vis")
         StringAssert.Contains(written, "group = 1,2" & vbCrLf & "group = 3")
         Assert.AreEqual(written, File.ReadAllText(ran))
+        Assert.IsFalse(groupsAfterCancel)
     End Sub
 End Class

@@ -247,6 +247,7 @@ Public Class FrmVisualizer
             '
             chosenFolderName = InputBox("Name of visualization folder:",
                             "Folder name", chosenFolderName)
+            If chosenFolderName = "" Then Exit Sub    ' Cancel or an empty name
             If InStr(chosenFolderName, " ") > 0 Then problems += 1    ' check the name
             If InStr(chosenFolderName, "\") > 0 Then problems += 1    ' no slash
             If InStr(chosenFolderName, "/") > 0 Then problems += 1    ' no slash
