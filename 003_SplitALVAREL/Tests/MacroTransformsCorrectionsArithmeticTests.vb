@@ -241,6 +241,10 @@ Public Class MacroTransformsCorrectionsArithmeticTests
             Assert.IsFalse(Interpret(line), line)
             CollectionAssert.AreEqual(before, TestSupport.Channel(0), line)
         Next
+        ' A general transform that fails part way is undone on any active channel.
+        Assert.IsTrue(Interpret("active channel y"))
+        Assert.IsFalse(Interpret("transform general expression y = (5-x)^0.5"))
+        CollectionAssert.AreEqual(before, TestSupport.Channel(1))
         Assert.IsFalse(Interpret("transform general expression"))
         StringAssert.Contains(ALVAREL.ErrorString, "Expression not specified")
         zCursor.Selected = False

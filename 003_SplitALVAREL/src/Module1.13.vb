@@ -106,6 +106,7 @@ Partial Module Module1
     Dim Temp() As Boolean
     Dim TempMark() As Boolean
 
+    OldActive = ALVAREL.Active
     p = InStr(LCase(Op), "expression")
     ' The expression is everything after the first space following "expression". For example,
     ' "general expression x*2" gives "x*2".
