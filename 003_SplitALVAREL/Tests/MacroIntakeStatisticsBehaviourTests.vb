@@ -92,16 +92,19 @@ Public Class MacroIntakeStatisticsBehaviourTests
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("stats", {"y"}, 100, Function(c, s) 3 * s + 1))
         zCursor.Selected = False
         Spread_Delete()
+        ALVAREL.Remarks = "cage gain=4 mouse 12"
         Assert.AreEqual(-1, TestSupport.RunMacro(
             "getstats linear_regression timebase seconds from 10 to 19" & vbLf & "writestats Slope" & vbLf &
             "getstats integrate timebase seconds from 0 to 10" & vbLf & "writestats Area" & vbLf &
             "statcommand Sum = Slope_y_1 + Area_y_1" & vbLf &
             "writestuff general 2 * 3 to user_variable 6" & vbLf &
+            "writestuff general {gain} to user_variable 8" & vbLf &
             "getstats mean from 10 to 19" & vbLf & "writestats Mean to user_variable 7"))
         Assert.AreEqual("3", Cell(0, "Slope_y_1"))
         Assert.AreEqual("160", Cell(0, "Area_y_1"))
         Assert.AreEqual("163", Cell(0, "Sum"))
         Assert.AreEqual(6, ALVAREL.UserVars(6))
+        Assert.AreEqual(4, ALVAREL.UserVars(8))             ' gain=4 followed by more remarks
         Assert.AreEqual(44.5, ALVAREL.UserVars(7), 0.001)
         Assert.AreEqual(0, TestSupport.RunMacro("writestats NoSuchStatistic"))
 

@@ -302,7 +302,7 @@ Partial Module Module1
     j = InStr(LCase(ALVAREL.Remarks), p)
     If j < 1 Then Return a
     b = InStr(j, ALVAREL.Remarks, " ")
-    If b < 1 Then b = InStr(j, ALVAREL.Remarks, "=")
+    If b < 1 Or (InStr(j, ALVAREL.Remarks, "=") > 0 And InStr(j, ALVAREL.Remarks, "=") < b) Then b = InStr(j, ALVAREL.Remarks, "=")
     If b < 1 Then b = InStr(j, ALVAREL.Remarks, vbTab)
     If b < 1 Then b = InStr(j, ALVAREL.Remarks, Chr(13))
     ' The delimiter must lie within Len(p)+5 characters of the match, otherwise the command is
