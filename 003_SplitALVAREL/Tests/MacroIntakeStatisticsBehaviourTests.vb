@@ -97,12 +97,14 @@ Public Class MacroIntakeStatisticsBehaviourTests
             "getstats linear_regression timebase seconds from 10 to 19" & vbLf & "writestats Slope" & vbLf &
             "getstats integrate timebase seconds from 0 to 10" & vbLf & "writestats Area" & vbLf &
             "statcommand Sum = Slope_y_1 + Area_y_1" & vbLf &
+            "statcommand Fn = int(Slope_y_1) + abs(Area_y_1)" & vbLf &
             "writestuff general 2 * 3 to user_variable 6" & vbLf &
             "writestuff general {gain} to user_variable 8" & vbLf &
             "getstats mean from 10 to 19" & vbLf & "writestats Mean to user_variable 7"))
         Assert.AreEqual("3", Cell(0, "Slope_y_1"))
         Assert.AreEqual("160", Cell(0, "Area_y_1"))
         Assert.AreEqual("163", Cell(0, "Sum"))
+        Assert.AreEqual("163", Cell(0, "Fn"))               ' int before abs
         Assert.AreEqual(6, ALVAREL.UserVars(6))
         Assert.AreEqual(4, ALVAREL.UserVars(8))             ' gain=4 followed by more remarks
         Assert.AreEqual(44.5, ALVAREL.UserVars(7), 0.001)

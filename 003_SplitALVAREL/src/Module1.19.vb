@@ -439,7 +439,7 @@ Partial Public Module Module1
         ' result, which needs both strings to keep the same length.
         J = 1
         Do
-            J = FindNextFun(J, Copy)
+            J = FindNextFun(1, Copy)
             If J = 0 Then
                 Exit Do
             End If
