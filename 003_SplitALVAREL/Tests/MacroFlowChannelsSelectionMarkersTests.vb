@@ -185,6 +185,8 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         AssertSelection(20, 50, "between markers")
         Assert.AreEqual(-1, RunMacro("findwindow next_markers samples 5"))
         AssertSelection(80, 110, "next markers")
+        Assert.AreEqual(-1, RunMacro("select between_markers A C all"))
+        AssertSelection(20, 150, "bare markers and a last flag")
     End Sub
 
     <TestMethod>

@@ -239,7 +239,7 @@ Partial Public Module Module1
         CaseSensitive = False
         NextMarker = 0
         J = 2
-        While J <= K - 1
+        While J <= K
             Select Case LCase(Items(J))
                 Case "selected"
                 Case "from"
