@@ -226,6 +226,7 @@ Public Class MacroTransformsCorrectionsArithmeticTests
         Dim before = TestSupport.Channel(0)
         For Each line In {"transform bogus",
                           "transform linear intercept 1",
+                          "transform power",
                           "transform normalize channel nosuch",
                           "transform general expression if x>1 x=1",
                           "correction bogus",

@@ -286,6 +286,8 @@ Partial Module Module1
                 Dim pr As String
                 pr = GetStringParameterString(a, "exponent")
                 Exponent = GetValue(pr, 0)
+                'Fail if there is no exponent. Exponent is required.
+                If Exponent = Missing Or pr = "" Then Return False
                 Dim j As Integer
                 ' A negative sample raised to a fractional exponent gives NaN.
                 For j = Samp0 To Samp1
