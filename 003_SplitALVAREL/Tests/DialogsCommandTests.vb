@@ -61,6 +61,10 @@ Public Class DialogsCommandTests
         Dim dest = GetChannelNumber("interp_c")
         Assert.IsTrue(dest > 3)
         Assert.AreEqual(500, zData(dest)(500), 0.01)
+        ' Without a selection the middle of each section is taken, as the dialog's default.
+        zData(dest)(500) = 0
+        Run("create interpolated_channel source_channel c destination_channel interp_c value_channel valve = 1 percent 50")
+        Assert.AreEqual(500, zData(dest)(500), 0.01)
     End Sub
 
     <TestMethod>

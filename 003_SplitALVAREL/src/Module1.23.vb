@@ -186,9 +186,9 @@ Partial Module Module1
                         SelectStart = FindNadirSection1(SelectionChannel, n2, n3, SelectLength)
                         SelectEnd = SelectStart + SelectLength - 1
                         If SelectEnd > ALVAREL.Samples - 1 Then SelectEnd = ALVAREL.Samples - 1
-                    Case "middle"
-                        ' With n2=100, n3=300 and length 50, this gives 175..225, which is 51
-                        ' samples, centred in the section.
+                    Case Else
+                        ' "middle", and a missing or unknown selection. With n2=100, n3=300 and
+                        ' length 50, this gives 175..225, which is 51 samples, centred in the section.
                         SelectStart = CInt(n2 + ((n3 - n2) / 2) - (SelectLength / 2))
                         SelectEnd = CInt(n2 + ((n3 - n2) / 2) + (SelectLength / 2))
                         If SelectEnd > ALVAREL.Samples - 1 Then SelectEnd = ALVAREL.Samples - 1
