@@ -179,6 +179,8 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         AssertSelection(130, 150, "anchor")
         RunMacro("select all" & vbLf & "findwindow zenith samples 10")
         AssertSelection(190, 199, "zenith of a")
+        RunMacro("select all" & vbLf & "findwindow zenith samples 10 from 0 to 100")
+        AssertSelection(91, 100, "zenith within from and to")
         RunMacro("select data from 10 to 50" & vbLf & "findsection nadir samples 5")
         AssertSelection(10, 50, "find_section keeps the selection")
         Assert.AreEqual(-1, RunMacro("select all" & vbLf & "findwindow between_markers marker1 A marker2 B samples 5"))

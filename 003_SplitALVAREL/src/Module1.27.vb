@@ -38,12 +38,14 @@ Partial Module Module1
 
         End If
 
-        If i1 < 0 Then i1 = 0
-        If i2 < 0 Or i2 >= ALVAREL.Samples Then i2 = ALVAREL.Samples - 1
+        ' Without from/to the search runs over the cursor range.
+        If i1 < 0 Then i1 = zCursor.FromSample
+        If i2 < 0 Then i2 = zCursor.ToSample
+        If i2 >= ALVAREL.Samples Then i2 = ALVAREL.Samples - 1
 
         Dim chan As Integer = ALVAREL.Active
-        Dim i0 As Integer = zCursor.FromSample
-        Dim i3 As Integer = zCursor.ToSample
+        Dim i0 As Integer = i1
+        Dim i3 As Integer = i2
         Dim n2 As Integer
         Dim LeftS As Integer
 
