@@ -189,6 +189,8 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         AssertSelection(80, 110, "next markers")
         Assert.AreEqual(-1, RunMacro("select between_markers A C all"))
         AssertSelection(20, 150, "bare markers and a last flag")
+        Assert.AreEqual(-1, RunMacro("select all" & vbLf & "findwindow between_markers marker1 A marker2 B"))
+        AssertSelection(20, 50, "between markers without a width")
     End Sub
 
     <TestMethod>

@@ -76,10 +76,6 @@ Partial Module Module1
             End Select
         Next i
 
-        ' This runs before the mode is examined, so the marker modes also need a samples or width
-        ' value. It must be at least 2 and below the selection width. A selection of 0 to 99
-        ' allows 2 to 99.
-        If n2 < 2 Or n2 >= i3 - i0 + 1 Then Return False
         Select Case saflags(1)
             Case "zenith"
                 n = -1
@@ -173,6 +169,9 @@ Partial Module Module1
                 Return False
         End Select
 
+        ' Only the window search needs the samples or width value. It must be at least 2 and below
+        ' the width of the search range. A range of 0 to 99 allows 2 to 99.
+        If n2 < 2 Or n2 >= i3 - i0 + 1 Then Return False
         'begin searching for minimum variance section of ones
         Select Case n
             Case -1 : FoundAt = FindZenithSection(i0, i3, n2)
