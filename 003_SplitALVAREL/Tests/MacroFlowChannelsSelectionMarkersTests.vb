@@ -162,6 +162,9 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         Assert.IsTrue(Channel(2).All(Function(v) v = 0))
         ' Cages 1 and 2 take 15 s each of the 30 s cycle.
         CollectionAssert.AreEqual(New Single() {1, 1, 2, 2, 1}, {0, 14, 15, 29, 30}.Select(Function(s) Channel(4)(s)).ToArray())
+        ' Deleting the first channel while the last is active leaves the new last one active.
+        Assert.AreEqual(-1, RunMacro("active channel RespCage_A" & vbLf & "delete channel o2_1"))
+        Assert.AreEqual(3, ALVAREL.Active)
     End Sub
 
     <TestMethod>

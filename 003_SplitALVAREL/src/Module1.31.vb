@@ -301,7 +301,7 @@ Partial Public Module Module1
                             Next i
                             ALVAREL.Units(ALVAREL.Channels - 1) = ""
                             ALVAREL.Channels -= 1
-                            If ALVAREL.Active > ALVAREL.Channels Then ALVAREL.Active = ALVAREL.Channels
+                            If ALVAREL.Active > ALVAREL.Channels - 1 Then ALVAREL.Active = ALVAREL.Channels - 1
 
                         Case Is < ALVAREL.Channels - 1
                             For i = s1 + 1 To ALVAREL.Channels - 1
