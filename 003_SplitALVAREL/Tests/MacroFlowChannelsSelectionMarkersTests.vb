@@ -165,6 +165,9 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         ' Deleting the first channel while the last is active leaves the new last one active.
         Assert.AreEqual(-1, RunMacro("active channel RespCage_A" & vbLf & "delete channel o2_1"))
         Assert.AreEqual(3, ALVAREL.Active)
+        ' A sample interval longer than a cage's share of the cycle is refused.
+        ALVAREL.SInt = 100
+        Assert.AreEqual(0, RunMacro("create respcage A cycle_secs 30"))
     End Sub
 
     <TestMethod>

@@ -55,8 +55,9 @@ Partial Module Module1
         ' success.
         If NOn = 0 Then Return True
 
-        ' Each cage needs at least one second of the cycle.
-        If NOn >= CycleTimeSecs Then
+        ' Each cage needs at least one second of the cycle, and at least one sample, as the
+        ' on-samples are worked out below.
+        If NOn >= CycleTimeSecs Or CInt((CycleTimeSecs \ NOn) / ALVAREL.SInt) < 1 Then
             MsgBox("Cycle time specified (" & Format(CycleTimeSecs) & " sec) is too short for" & Str(NOn) & " cages!")
             Return False
         End If
