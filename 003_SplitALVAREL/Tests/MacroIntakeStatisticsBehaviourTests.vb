@@ -219,6 +219,12 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Dim meals = Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None).Where(Function(l) l.Contains(vbTab & "EFODA" & vbTab)).ToList()
         Assert.AreEqual(2, meals.Count)
         StringAssert.StartsWith(meals(1), "2" & vbTab)
+        ' Animals chosen by "all" or by a cage range are listed too.
+        For Each pick In {"animals all", "start_cage 1 end_cage 2"}
+            Macro.MacroString2 = ""
+            Assert.AreEqual(-1, TestSupport.RunMacro("make_ethoscan_list destination string " & pick))
+            Assert.AreEqual(2, Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None).Count(Function(l) l.Contains(vbTab & "EFODA" & vbTab)))
+        Next
 
         Clipboard.Clear()
         Assert.AreEqual(-1, TestSupport.RunMacro("make_ethoscan_timebudget start_animal 1 end_animal 2"))

@@ -56,7 +56,7 @@ Partial Module Module1
                     k = GetValue(myLcaseItems(i), 0)
                     ' The range runs from the last start value; absent animals are left out.
                     For l = animal To k
-                        If ExistsSuffix(l) Then animalN(l) = True
+                        If ExistsSuffix(l) Then animalN(l) = True : nAnimalSelected += 1
                     Next
                 Case "destination", "to"
                     i += 1
@@ -65,7 +65,7 @@ Partial Module Module1
                     If myLcaseItems(i + 1) = "all" Then
                         ' "all" scans IDs 1 to 64 only.
                         For l = 1 To 64
-                            If ExistsSuffix(l) Then animalN(l) = True
+                            If ExistsSuffix(l) Then animalN(l) = True : nAnimalSelected += 1
                         Next l
                     Else
                         For m = i + 1 To mz
@@ -87,7 +87,7 @@ Partial Module Module1
             End Select
         Next
 
-        ' Only IDs given explicitly after "animals" are counted here.
+        ' No animal selected by the range, "all" or the list: nothing to do.
         If nAnimalSelected < 1 Then
             Return False
         End If
