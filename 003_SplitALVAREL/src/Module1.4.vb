@@ -721,6 +721,8 @@ Partial Public Module Module1
                 End If
             End If
 
+            ' The event rows are written again, each followed by its meal columns.
+            txt2 = ""
             For k = 0 To UBound(sb1)
                 sb2 = Split(sb1(k), FieldDelimiter)
                 txt2 &= Format(df2, "") & FieldDelimiter
