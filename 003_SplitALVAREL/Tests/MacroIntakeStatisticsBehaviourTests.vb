@@ -54,9 +54,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         ' 200 samples.
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("intake24", {"food_1", "bodymass_1"}, 1200,
             Function(c, s) If(c = 0, Scale(s, 100, (300, 1.0F), (700, 2.0F)), If(s Mod 200 < 100, 200, 230) + If(s Mod 2 = 0, 0.001F, -0.001F))))
-        ' Both events lie within 1000 s, and each event row is listed once with its meal columns.
+        ' Both events lie within 1000 s, so their 3 g make one meal; each event row is listed once.
         Macro.MacroString2 = ""
         Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_meal_mass 2.5 max_meal_pause 1000 save_summary summary_destination string"))
+        Assert.AreEqual(1, UDTIntake.MealN)
         Assert.AreEqual(1, Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None).Count(Function(l) l.Contains(vbTab & "0002" & vbTab)))
         Assert.AreEqual(-1, TestSupport.RunMacro(
             "transform intake_pattern channel food_1" & vbLf & "getstats intake" & vbLf &

@@ -691,8 +691,8 @@ Partial Public Module Module1
             ' compare with, is closed here.
             If bout > 0 Then
                 ' a meal is still open at the last event
+                SumMealForce += totalintake2(k)
                 If SumMealForce >= MinMealMass Then
-                    SumMealForce += totalintake2(k)
                     intakePerson(k) = Format(SumMealForce, "")
                     intakeObj(k) = Format(meallength2(k) - bout, "")
                     MealSum += SumMealForce
