@@ -177,6 +177,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_by_criterion crit_channel crit extract_sources :val_ mean destination string"))
         Assert.AreEqual("Animal" & vbTab & "val_M" & vbCrLf & "1" & vbTab & "10" & vbCrLf & "1" & vbTab & "11" & vbCrLf &
                         "2" & vbTab & "100" & vbCrLf & "2" & vbTab & "101" & vbCrLf, Macro.MacroString2)
+        ' With date_time every row starts with a date, and all four rows are kept.
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("extract_by_criterion crit_channel crit extract_sources :val_ mean destination string date_time"))
+        Assert.AreEqual(5, Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Length)
 
         Macro.MacroString2 = ""
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_by_interval interval_sec 200 suffix_min 1 suffix_max 2 extract_sources :val_ mean destination string"))

@@ -473,10 +473,9 @@ Partial Public Module Module1
             i = i + 1
             j = InStrRev(s, "/")   ' find last time break (i.e. text string is trimmed to last suffix)
             If j > 0 Then
-                s = Mid(s, 1, j)
-                j = InStrRev(s, vbCrLf)
+                j = InStr(j, s, vbCrLf)    ' the end of the row that holds it, which is kept
                 If j > 0 Then
-                    s = Mid(s, 1, j)
+                    s = Mid(s, 1, j + 1)
                 End If
             Else
                 Exit Do
