@@ -171,6 +171,13 @@ Public Class MacroFlowChannelsSelectionMarkersTests
     End Sub
 
     <TestMethod>
+    Public Sub StripChannels_RaisesSuffixesAndKeepsShortNames()
+        OpenDataFile(MakeDataFile("strip", {"o2_1", "sig"}, 10, Function(c, s) s))
+        Assert.IsTrue(StripChannels(2))
+        CollectionAssert.AreEqual({"o2_3", "sig"}, ALVAREL.Units.Take(ALVAREL.Channels).ToArray())
+    End Sub
+
+    <TestMethod>
     Public Sub Selection_SelectStoreRestoreAnchorTimesAndFindWindows()
         OpenMarkedFile()
         RunMacro("select data from 10 to 50" & vbLf & "select store" & vbLf & "select all")

@@ -273,14 +273,14 @@ Partial Public Module Module1
                     'bring up the back number
                     a2 = CInt(Val(s))
                     ' A name of one to three characters with no underscore also passes the test
-                    ' above with UnderscorePos = 0. This guard keeps such a name unchanged when it is
-                    ' numeric.
+                    ' above with UnderscorePos = 0. This guard, and the same one on the letter
+                    ' branch, keep such a name unchanged.
                     If UnderscorePos > 0 Then
                         a2 += baseNumber
                         Buff = Mid(Buff, 1, UnderscorePos) & Format(a2, "")
                         ALVAREL.Units(i) = Buff
                     End If
-                Else
+                ElseIf UnderscorePos > 0 Then
                     'bring up the middle letter
                     a2 = Asc(s)
                     a2 = a2 + 1
