@@ -171,6 +171,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual("11", Cell(1, "val_1"))
         Assert.AreEqual("20", Cell(0, "val_2"))
         Assert.AreEqual("21", Cell(1, "val_2"))
+        ' To the clipboard, the cells are added tab-separated to its existing lines.
+        Clipboard.SetText("a" & vbCrLf & "b" & vbCrLf & "c" & vbCrLf)
+        Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source val_1 criterion crit from 1 to 2 destination clipboard"))
+        Assert.AreEqual("a" & vbTab & "val_1" & vbTab & "val_2" & vbCrLf & "b" & vbTab & "10" & vbTab & "20" & vbCrLf & "c" & vbTab & "11" & vbTab & "21" & vbCrLf, Clipboard.GetText())
 
         ' Sections of value n are read from the root's channel val_n.
         Macro.MacroString2 = ""

@@ -536,6 +536,7 @@ Partial Public Module Module1
                     If zLines(j) <> "" Then
                         aStr.Append(zLines(j) & vbTab)
                         For i = 0 To UBound(Are, 2) - 1
+                            If i > 0 Then aStr.Append(vbTab)
                             aStr.Append(Are(j, i))
                         Next i
                         aStr.Append(Are(j, UBound(Are, 2)) & vbCrLf)
