@@ -168,6 +168,11 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         ' A sample interval longer than a cage's share of the cycle is refused.
         ALVAREL.SInt = 100
         Assert.AreEqual(0, RunMacro("create respcage A cycle_secs 30"))
+        ' At 2 s a sample, 14 s a cage are 7 samples each, and the 28 s cycle leaves no rest.
+        OpenDataFile(MakeDataFile("cages2", {"o2_1", "o2_2"}, 100, Function(c, s) s))
+        ALVAREL.SInt = 2
+        Assert.AreEqual(-1, RunMacro("create respcage A cycle_secs 28"))
+        CollectionAssert.AreEqual(New Single() {1, 1, 2, 2, 1}, {0, 6, 7, 13, 14}.Select(Function(s) Channel(2)(s)).ToArray())
     End Sub
 
     <TestMethod>

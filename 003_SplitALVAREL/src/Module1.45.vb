@@ -79,7 +79,7 @@ Partial Module Module1
         ' Assigning to an Integer rounds the result of the division by the sample interval.
         OnTimeSamples /= ALVAREL.SInt
 
-        RestTimeSamples = CycleTimeSecs - OnTimeSamples * NOn
+        RestTimeSamples = CycleTimeSecs - (CycleTimeSecs \ NOn) * NOn
         RestTimeSamples /= ALVAREL.SInt
 
 
