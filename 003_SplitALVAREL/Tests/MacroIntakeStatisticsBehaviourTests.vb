@@ -59,6 +59,13 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_meal_mass 2.5 max_meal_pause 1000 save_summary summary_destination string"))
         Assert.AreEqual(1, UDTIntake.MealN)
         Assert.AreEqual(1, Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None).Count(Function(l) l.Contains(vbTab & "0002" & vbTab)))
+        ' The 5-sample SD sees event 1 over samples 298..342 and event 2 over 698..742 (1 s each),
+        ' so the meal lasts 742 - 298 = 444 s and holds 1 + 2 = 3 g. The 356 s pause between them
+        ' is over a max_meal_pause of 300, which makes them two meals.
+        Assert.AreEqual(3, UDTIntake.MealMean, 0.01)
+        Assert.AreEqual(444, UDTIntake.MealDurMin, 1)
+        Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_meal_mass 0.5 max_meal_pause 300"))
+        Assert.AreEqual(2, UDTIntake.MealN)
         Assert.AreEqual(-1, TestSupport.RunMacro(
             "transform intake_pattern channel food_1" & vbLf & "getstats intake" & vbLf &
             "writestats UpN to user_variable 4" & vbLf & "writestats UpMean to user_variable 5" & vbLf &

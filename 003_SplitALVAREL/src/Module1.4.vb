@@ -623,21 +623,28 @@ Partial Public Module Module1
             ReDim intakePerson(LastRow + 4)
             ReDim intakeObj(LastRow + 4)
 
-            For k = 0 To LastRow
+            ' Start and end times are seconds from the first sample, read from the StartDate,
+            ' StartTime, EndDate and EndTime columns; the mass is In_g in grams. An event starts at
+            ' least prefixpostscan samples in, so (with SInt of 1/8 s or more) its start time is
+            ' above 0, the "no meal open" value of bout. A header row in txt2 is row 0 and is
+            ' skipped here and in the grouping below.
+            Dim FirstRow As Integer = If(MakeStats And SummaryOutputType <> "file", 1, 0)
+            Dim FirstSampleTime As Date = CDate(GetSampleDateAndTime(0, 5))
+            For k = FirstRow To LastRow
                 sb2 = Split(sb1(k), FieldDelimiter)
-                inTime2(k) = CInt(Val(sb2(1)))
-                meallength2(k) = CInt(Val(sb2(2)))
-                totalintake2(k) = CInt(Val(sb2(9)))
+                inTime2(k) = DateDiff("s", FirstSampleTime, CDate(sb2(2) & " " & sb2(3)))
+                meallength2(k) = DateDiff("s", FirstSampleTime, CDate(sb2(4) & " " & sb2(5)))
+                totalintake2(k) = CSng(Val(sb2(8)))
             Next
 
             Dim SumMealForce As Single = 0
             Dim SumMealForce2 As Single = 0
             Dim bout As Integer = 0
 
-            For k = 0 To LastRow - 1
+            For k = FirstRow To LastRow - 1
 
                 ' Consecutive events closer than MaxMealPause belong to one meal. bout holds the
-                ' meal's first start value. A meal counts only if its summed mass reaches
+                ' meal's first start time. A meal counts only if its summed mass reaches
                 ' MinMealMass; otherwise its columns show "-".
                 If inTime2(k + 1) - meallength2(k) < MaxMealPause Then
 
