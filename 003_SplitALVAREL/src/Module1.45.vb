@@ -55,9 +55,17 @@ Partial Module Module1
         ' success.
         If NOn = 0 Then Return True
 
-        ' Each cage needs at least one second of the cycle, and at least one sample, as the
-        ' on-samples are worked out below.
-        If NOn >= CycleTimeSecs Or CInt((CycleTimeSecs \ NOn) / ALVAREL.SInt) < 1 Then
+        Dim OnTimeSamples As Integer
+        Dim RestTimeSamples As Integer
+        ' The cycle is split evenly in whole seconds and the remainder becomes a rest gap.
+        ' Example: 300 s and 7 cages give 300 \ 7 = 42 s per cage and 300 - 294 = 6 s of rest.
+        ' With SInt = 2 that is 21 on-samples and 3 rest-samples.
+        OnTimeSamples = CycleTimeSecs \ NOn
+        ' Assigning to an Integer rounds the result of the division by the sample interval.
+        OnTimeSamples /= ALVAREL.SInt
+
+        ' Each cage needs at least one second of the cycle, and at least one sample.
+        If NOn >= CycleTimeSecs Or OnTimeSamples < 1 Then
             MsgBox("Cycle time specified (" & Format(CycleTimeSecs) & " sec) is too short for" & Str(NOn) & " cages!")
             Return False
         End If
@@ -70,16 +78,7 @@ Partial Module Module1
         ChannelName = "RespCage_" & UCase(AlphaSuffix)
         Interpret_Assign("assign title last_channel " & ChannelName)
 
-        Dim OnTimeSamples As Integer
-        Dim RestTimeSamples As Integer
-        ' The cycle is split evenly in whole seconds and the remainder becomes a rest gap.
-        ' Example: 300 s and 7 cages give 300 \ 7 = 42 s per cage and 300 - 294 = 6 s of rest.
-        ' With SInt = 2 that is 21 on-samples and 3 rest-samples.
-        OnTimeSamples = CycleTimeSecs \ NOn
-        ' Assigning to an Integer rounds the result of the division by the sample interval.
-        OnTimeSamples /= ALVAREL.SInt
-
-        RestTimeSamples = CycleTimeSecs - (CycleTimeSecs \ NOn) * NOn
+        RestTimeSamples = CycleTimeSecs Mod NOn
         RestTimeSamples /= ALVAREL.SInt
 
 
