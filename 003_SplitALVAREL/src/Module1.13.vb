@@ -279,6 +279,7 @@ Partial Module Module1
   Function ScanForRemarksParameter(ByVal a As String) As String
     Dim j As Integer
     Dim b As Integer
+    Dim eq As Integer
     Dim m As String
     Dim n As String
     Dim ReturnValue As String
@@ -302,7 +303,8 @@ Partial Module Module1
     j = InStr(LCase(ALVAREL.Remarks), p)
     If j < 1 Then Return a
     b = InStr(j, ALVAREL.Remarks, " ")
-    If b < 1 Or (InStr(j, ALVAREL.Remarks, "=") > 0 And InStr(j, ALVAREL.Remarks, "=") < b) Then b = InStr(j, ALVAREL.Remarks, "=")
+    eq = InStr(j, ALVAREL.Remarks, "=")
+    If b < 1 Or (eq > 0 And eq < b) Then b = eq
     If b < 1 Then b = InStr(j, ALVAREL.Remarks, vbTab)
     If b < 1 Then b = InStr(j, ALVAREL.Remarks, Chr(13))
     ' The delimiter must lie within Len(p)+5 characters of the match, otherwise the command is

@@ -437,7 +437,6 @@ Partial Public Module Module1
         ' Function names are blanked in Copy only, so the scan treats them as separators;
         ' delimiter characters are copied from Express, not Copy, so the names still reach the
         ' result, which needs both strings to keep the same length.
-        J = 1
         Do
             J = FindNextFun(1, Copy)
             If J = 0 Then
