@@ -65,6 +65,13 @@ Public Class DialogsCommandTests
         zData(dest)(500) = 0
         Run("create interpolated_channel source_channel c destination_channel interp_c value_channel valve = 1 percent 50")
         Assert.AreEqual(500, zData(dest)(500), 0.01)
+        ' Valve samples that differ from 1 only by float noise still belong to their section.
+        For s = 1 To 999 Step 2
+            If zData(3)(s) = 1 Then zData(3)(s) = 1.0000001F
+        Next
+        zData(dest)(500) = 0
+        Run("create interpolated_channel source_channel c destination_channel interp_c value_channel valve = 1 percent 50")
+        Assert.AreEqual(500, zData(dest)(500), 0.01)
     End Sub
 
     <TestMethod>

@@ -150,7 +150,7 @@ Partial Module Module1
                 v1 = zData(ValueChNum)(Ind)
                 Select Case CompareOperator
                     Case "="
-                        If v1 <> CriterionValue Then RetVal = True
+                        If Abs(v1 - CriterionValue) >= 0.000001 Then RetVal = True
                     Case ">="
                         If v1 < CriterionValue Then RetVal = True
                     Case "<="
