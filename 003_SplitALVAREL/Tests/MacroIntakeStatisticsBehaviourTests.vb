@@ -121,6 +121,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(4, ALVAREL.UserVars(8))             ' gain=4 followed by more remarks
         Assert.AreEqual(44.5, ALVAREL.UserVars(7), 0.001)
         Assert.AreEqual(0, TestSupport.RunMacro("writestats NoSuchStatistic"))
+        ' from/to may come before the timebase; without a timebase the area is refused.
+        Assert.AreEqual(-1, TestSupport.RunMacro("getstats integrate from 0 to 10 timebase seconds"))
+        Assert.AreEqual(160, StatsStuff(0).NumValue, 0.001)
+        Assert.AreEqual(0, TestSupport.RunMacro("getstats integrate from 0 to 10"))
 
         ' A condition joined by "and" holds only where both sides do.
         Spread_Delete()

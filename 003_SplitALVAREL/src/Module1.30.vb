@@ -557,8 +557,8 @@ label11:
         f = 0      '0 if no 'timebase' argument; chan if 'xchan'
         RegParams.XChannel = 0
         BaseType = ""
-        ' Any token that is not a keyword stops argument parsing, including an empty token left by
-        ' extra spaces, so later arguments are not read.
+        ' Any token that is not a keyword, including an empty token left by extra spaces, makes the
+        ' command fail. from and to were read above, so only their values are skipped here.
         For i = 2 To ArgumentCount
             Select Case LCase(p(i))
                 Case "baseline"
@@ -602,6 +602,8 @@ label11:
                     i += 1                          'skip timebase
                     IntParams.XSecMultiplier = f        'passing this for the control panel
                     IntParams.XChannel = 0
+                Case "from", "to"
+                    i += 1
                 Case Else
                     'i.e. don't touch values after 'value'
                     InvalidArgument = True
@@ -612,6 +614,7 @@ label11:
         If f = 0 And UnitSample = 0 Then
             InvalidArgument = True
         End If
+        If InvalidArgument Then Return False
 
         'calculate area                   ***********
 
@@ -663,8 +666,7 @@ label11:
         Next
 
         fy = 0
-        ' The step width in the chosen time units is zero when no timebase is given, which makes
-        ' the area 0.
+        ' The step width in the chosen time units.
         x = ALVAREL.SInt * f
 
         For j = FromCursorSample To ToCursorSample - 1
