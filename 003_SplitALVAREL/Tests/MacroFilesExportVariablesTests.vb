@@ -139,6 +139,12 @@ Public Class MacroFilesExportVariablesTests
         Dim sheet = File.ReadAllText(xml)
         StringAssert.Contains(sheet, "<ss:Worksheet ss:Name=""Sheet9"">")
         StringAssert.Contains(sheet, "<ss:Data ss:Type=""Number"">1.5</ss:Data>")
+        ' A workbook held open elsewhere is reported, and the macro stops.
+        Dim message = AnswerMessageBox("OK")
+        Using held As New FileStream(xml, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Assert.AreEqual(0, TestSupport.RunMacro("assign spreadsheet to excel_xml_worksheet Sheet10"))
+        End Using
+        StringAssert.Contains(message(), "open in another")
     End Sub
 
     <TestMethod>

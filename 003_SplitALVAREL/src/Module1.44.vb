@@ -430,10 +430,10 @@ WrapIT001:
             Return bDone
         End If
 AppendData:
-        Dim xlwkbk = File.ReadAllLines(newfilename)
-        ' The outer Try covers opening the file for writing. If that fails, for example while the
-        ' workbook is open elsewhere, the user is told and False is returned.
+        ' The outer Try covers reading the file and opening it for writing. If that fails, for
+        ' example while the workbook is open elsewhere, the user is told and False is returned.
         Try
+            Dim xlwkbk = File.ReadAllLines(newfilename)
             Dim self As StreamWriter = New StreamWriter(newfilename, False)
             Try
                 ' Everything but the final closing workbook line is kept, as in SpreadsheetToXML,
