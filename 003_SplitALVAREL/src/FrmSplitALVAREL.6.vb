@@ -500,6 +500,18 @@ Partial Public Class FrmSplitALVAREL
         Dim st As DialogResult
         st = DlgEditText.ShowDialog
         If st = DialogResult.OK Then
+            ' Each line of the edited text is one marker: its character, a tab or space and its
+            ' sample. The edited list replaces the markers.
+            Dim Lines() As String = Split(Replace(Scratch.JustAString, vbCr, ""), vbLf)
+            ReDim Markers(UBound(Lines) + 10)
+            ALVAREL.Markers = 0
+            For Each Line As String In Lines
+                Dim Fields() As String = Split(Trim(Replace(Line, vbTab, " ")), " ")
+                If UBound(Fields) < 1 OrElse Len(Fields(0)) <> 1 Then Continue For
+                Markers(ALVAREL.Markers) = CInt(Val(Fields(UBound(Fields)))) + AscW(Fields(0)) * 1000000
+                ALVAREL.Markers += 1
+            Next
+            MarkerSort()
             UpdateInfo()
         End If
     End Sub
