@@ -244,6 +244,9 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         ' Events shorter than 11 samples get no markers; 12:00:00 is 1800 samples before the end.
         Assert.AreEqual("p20 q39 p100 q139 K20 L100 M200 S10 E50 H2199", MarkerList())
         Assert.IsFalse(Exists_Marker("C"))
+        ' ">=" and a lone "=" followed by a space stay the comparison written.
+        Assert.AreEqual(-1, RunMacro("assign no_markers" & vbLf & "assign single_data_marker >= 1 marker G" & vbLf & "assign single_data_marker = 1 marker F"))
+        Assert.AreEqual("G20 F20", MarkerList())
     End Sub
 
     <TestMethod>
@@ -253,6 +256,8 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         OpenDataFile(MakeDataFile("events", {"p"}, 600, Function(c, s) If((s >= 300 And s < 310) Or (s >= 400 And s < 420), 1, 0)))
         Assert.AreEqual(-1, RunMacro("assign no_markers" & vbLf & "active p" & vbLf &
                                      "assign event_markers start_event > 0.5 end_event_false_sec 5 start_marker S end_marker E"))
+        Assert.AreEqual("S298 E313 S398 E423", MarkerList())
+        Assert.AreEqual(-1, RunMacro("assign no_markers" & vbLf & "assign event_markers start_event >= 1 end_event_false_sec = 5 start_marker S end_marker E"))
         Assert.AreEqual("S298 E313 S398 E423", MarkerList())
     End Sub
 

@@ -3,6 +3,7 @@ Imports System.IO
 Imports LibExpeData
 Imports System.Drawing.Imaging
 Imports LibDataAnalysis.Statistics
+Imports System.Text.RegularExpressions
 
 Partial Public Module Module1
 
@@ -23,9 +24,10 @@ Partial Public Module Module1
         ' line.
         a = Replace(a, vbTab, " ")
         ' Every "=" followed by a space is removed together with that space, so "k = 5"
-        ' reaches the parser as "k 5". The same applies to words ending in "=": ">= 12"
-        ' arrives as "> 12". After this, a "=" word survives only at the end of a line.
-        a = Replace(a, "= ", " ")
+        ' reaches the parser as "k 5". A comparison keeps its "=": the one ending ">=", "<=",
+        ' "==" or "!=", and a lone "=" where a data-marker action (after any "selected") or
+        ' start_event takes its operator. Any other "=" word survives only at the end of a line.
+        a = Regex.Replace(a, "(?<![<>=!]|_data_markers? +(selected +)?|start_event +)= ", " ", RegexOptions.IgnoreCase)
         ' This is a single pass, so three spaces become two. Longer runs of spaces still leave
         ' empty words, and most option loops below stop at the first empty word.
         a = Replace(a, "  ", " ")
