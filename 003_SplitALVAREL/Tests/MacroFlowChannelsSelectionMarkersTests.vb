@@ -128,6 +128,7 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         Dim conditions = {("exists_in_remarks diet", True), ("exists_in_remarks cat", False), ("exists_analysis rq", True), ("exists_analysis ee", False),
                           ("exists_channel b", True), ("no_channel b", False), ("exist_channels a b", True), ("exist_channels a zz", False),
                           ("exists_marker C", True), ("exists_marker D", False), ("exists_marker_pair A B", True), ("exists_marker_pair C C", False), ("batch_start", False),
+                          ("exists_marker n(67)", True), ("exists_marker n(68)", False), ("exists_marker_pair n(65) n(66)", True),
                           ("(3 > 2)", True), ("(3 < 2)", False), ("(3 >= 3)", True), ("(2 <= 1)", False), ("(2 = 2)", True), ("(2 == 3)", False),
                           ("(2 <> 3)", True), ("(2 != 2)", False), ("(1+1 = 2)", True), ("(samples = 200)", True), ("(k1 > 7)", False)}
         For Each c In conditions

@@ -726,9 +726,10 @@ Partial Module Module1
                     Condition = Trim(Strings.Mid(CurrentLine, 3, Len(CurrentLine)))
                     Lines = InStr(Condition, " then")
                     If Lines > 0 Then Condition = Trim(Strings.Mid(Condition, 1, Lines))
-                    ' Any '(' followed later by ')' makes only the bracketed text the condition,
-                    ' even after a keyword. For example, 'exists_marker n(5)' yields '(5)'.
-                    If InStr(Condition, "(") >= 1 And InStr(Condition, ")") > InStr(Condition, "(") Then
+                    ' A condition that starts with '(' and has a later ')' is reduced to the
+                    ' bracketed text. After a keyword, as in 'exists_marker n(5)', brackets
+                    ' belong to the argument.
+                    If InStr(Condition, "(") = 1 And InStr(Condition, ")") > InStr(Condition, "(") Then
                         'it's a condition in parentheses on the command line: extract the condition delimited by parentheses.
                         Condition = Trim(Strings.Mid(Condition, InStr(Condition, "("), InStr(Condition, ")") - InStr(Condition, "(") + 1))
                         TempString = ""
