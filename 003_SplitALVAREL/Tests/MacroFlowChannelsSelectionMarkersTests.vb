@@ -87,6 +87,12 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         Assert.AreEqual("n1 n2 pair pair more more pairs pairs sub second", Lines())
         Assert.AreEqual(20, ALVAREL.UserVars(1))
         Assert.AreEqual(40, ALVAREL.UserVars(2))
+
+        ' A trailing "selected" limits the intervals to the selection.
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, RunMacro("select data from 10 to 199" & vbLf & "for time_intervals " & Clock(20) & " to " & Clock(40) & " selected" & vbLf &
+                                     "assign line interval" & vbLf & "next time_intervals"))
+        Assert.AreEqual("interval", Lines())
     End Sub
 
     <TestMethod>

@@ -362,6 +362,9 @@ Partial Module Module1
                         MsgBox("No TO.", vbCritical)
                     End If
                     EndTime = Trim(Strings.Mid(CurrentLine, Lines + 3, Len(CurrentLine)))
+                    ' A trailing selected or within_selected limits the loop below and is not part
+                    ' of the end time.
+                    EndTime = Trim(Replace(Replace(EndTime, "within_selected", "", Compare:=CompareMethod.Text), "selected", "", Compare:=CompareMethod.Text))
                     If EndTime = "" Then
                         Macro.Cancel = True
                         MsgBox("No end time specified.", vbCritical)
