@@ -93,6 +93,14 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         Assert.AreEqual(-1, RunMacro("select data from 10 to 199" & vbLf & "for time_intervals " & Clock(20) & " to " & Clock(40) & " selected" & vbLf &
                                      "assign line interval" & vbLf & "next time_intervals"))
         Assert.AreEqual("interval", Lines())
+        ' At an hour a sample the start time comes daily: the intervals are those that start
+        ' within the selection, not only those after the first start in the data.
+        ALVAREL.SInt = 3600
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, RunMacro("select data from 100 to 199" & vbLf & "for time_intervals " & Clock(110) & " to " & Clock(114) & " selected" & vbLf &
+                                     "assign line interval" & vbLf & "assign user_variable 1 start_selection" & vbLf & "next time_intervals"))
+        Assert.AreEqual("interval interval interval interval", Lines())
+        Assert.AreEqual(182.0F, ALVAREL.UserVars(1))
     End Sub
 
     <TestMethod>

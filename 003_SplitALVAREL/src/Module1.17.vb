@@ -390,11 +390,11 @@ Partial Module Module1
 
                     Dim SvTimeSample As Integer
                     Dim EvTimeSample As Integer
-                    SvTimeSample = 0
+                    SvTimeSample = FirstSample
 
                     ' Each pass searches for the next start time from the end of the previous
-                    ' interval. It then selects that interval before running the body. A start
-                    ' found before FirstSample ends the loop rather than skipping ahead.
+                    ' interval, the first from FirstSample. It then selects that interval before
+                    ' running the body. A start time not found (-1) ends the loop.
                     Do
                         SvTimeSample = GetSampleFromTime(SvTimeSample, StartTime)
                         If SvTimeSample < FirstSample Then Exit Do
