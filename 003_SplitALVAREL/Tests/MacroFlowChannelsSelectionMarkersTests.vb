@@ -224,6 +224,10 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         AssertSelection(20, 150, "bare markers and a last flag")
         Assert.AreEqual(-1, RunMacro("select all" & vbLf & "findwindow between_markers marker1 A marker2 B"))
         AssertSelection(20, 50, "between markers without a width")
+        ' A width in seconds is converted to samples before it is checked: 2 s at 0.1 s a sample.
+        ALVAREL.SInt = 0.1
+        Assert.AreEqual(-1, RunMacro("select marker_anchor C 2 seconds left search_all_samples"))
+        AssertSelection(130, 150, "anchor in seconds")
     End Sub
 
     <TestMethod>

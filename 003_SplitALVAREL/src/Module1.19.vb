@@ -153,14 +153,14 @@ Partial Public Module Module1
                     Return False
                 End If
                 J = Int(GetValue(Items(3), 0))
-                ' Widths under 3 are rejected; the width is truncated to a whole number first, and
-                ' one not given in samples is divided by ALVAREL.SInt, e.g. 2 with SInt 0.01 gives
-                ' 200 samples.
-                If J < 3 Then
-                    Return False
-                End If
+                ' The width is truncated to a whole number first, and one not given in samples is
+                ' divided by ALVAREL.SInt, e.g. 2 with SInt 0.01 gives 200 samples; widths under 3
+                ' samples are then rejected.
                 If LCase(Items(4)) <> "samples" Then
                     J = J / ALVAREL.SInt
+                End If
+                If J < 3 Then
+                    Return False
                 End If
                 Dim LeftRight As String = LCase(Items(5))
                 Dim SearchAll As String = LCase(Items(6))
