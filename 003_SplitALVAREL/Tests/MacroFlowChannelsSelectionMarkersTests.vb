@@ -210,6 +210,8 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         AssertSelection(20, 40, "clock times")
         RunMacro("select marker_anchor C 20 samples left search_all_samples")
         AssertSelection(130, 150, "anchor")
+        Assert.AreEqual(-1, RunMacro("select all" & vbLf & "select marker_anchor n(67) 10 samples right search_all_samples"))
+        AssertSelection(150, 160, "anchor named n(67), that is C")
         RunMacro("select all" & vbLf & "findwindow zenith samples 10")
         AssertSelection(190, 199, "zenith of a")
         RunMacro("select all" & vbLf & "findwindow zenith samples 10 from 0 to 100")

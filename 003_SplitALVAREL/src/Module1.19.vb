@@ -164,8 +164,10 @@ Partial Public Module Module1
                 End If
                 Dim LeftRight As String = LCase(Items(5))
                 Dim SearchAll As String = LCase(Items(6))
-                ' The marker is identified by the code of the first character of its name.
+                ' The marker is identified by the code of the first character of its name, or
+                ' by the number of an n(#) name, as Exists_Marker reads it above.
                 MarkerPos = Asc(Itm)
+                If Len(Itm) > 2 AndAlso LCase(Left(Itm, 2)) = "n(" Then MarkerPos = Val(Mid(Itm, 3, 3))
                 If SearchAll = "search_all_samples" Then
                     MarkerPos = GetMarkerPosition(0, MarkerPos, 0, False)
                 Else
