@@ -419,7 +419,7 @@ Partial Public Module Module1
         Dim ck, bk As Integer
 
         TranslateExpression = ""
-        If Express = "" Then
+        If Trim(Express) = "" Then
             Exit Function
         End If
         ''''''''''''''''''''''''''''''''''''''''''''
