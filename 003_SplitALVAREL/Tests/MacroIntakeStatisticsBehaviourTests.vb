@@ -80,6 +80,14 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(3, food(1199), 0.05)
         Assert.AreEqual("bodymass_1", ALVAREL.Units(1))
         Assert.IsTrue(TestSupport.Channel(1).All(Function(v) Math.Abs(v - 30) < 0.01))
+
+        ' The scale is shaken, with no mass lost, at 380..389 and 500..509.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("intakeshaken", {"food_1"}, 1200,
+            Function(c, s) Scale(s, 100, (300, 1.0F), (700, 2.0F)) + If((s >= 380 And s < 390) Or (s >= 500 And s < 510), If(s Mod 2 = 0, 0.3F, -0.3F), 0)))
+        ' At 2 s a sample the 1 g event's 45 samples last 1.5 min: 0.667 g/min.
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("assign sampling_interval 2" & vbLf & "transform intake_pattern channel food_1 save_summary summary_destination string"))
+        Assert.AreEqual("0.667", Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None)(1).Split(vbTab(0))(9))
     End Sub
 
     <TestMethod>

@@ -559,7 +559,7 @@ Partial Public Module Module1
                         txt2 &= Format(intakeEvent.total_intake, "##0.000") & FieldDelimiter
 
                         InForce = intakeEvent.total_intake / (W_End - W_Start + 1)
-                        txt2 &= Format(InForce * ALVAREL.SInt * 60, "##0.000") & FieldDelimiter ' force, in g/min
+                        txt2 &= Format(InForce / ALVAREL.SInt * 60, "##0.000") & FieldDelimiter ' force, in g/min
                         txt2 &= Format(meanz, "##0.00") & FieldDelimiter
                         txt2 &= Format(tp, "##0.00") & FieldDelimiter
                         txt2 &= Format(ts, "##0.000") & FieldDelimiter
