@@ -423,6 +423,7 @@ Partial Public Module Module1
             If intakeEvent.end_index - intakeEvent.start_index >= MinEventSamples Then
                 intakeEvent.mean_sd = Stats.CalculateAverage(sddata, intakeEvent.start_index, intakeEvent.end_index)
                 W_Start = intakeEvent.start_index
+                W_End = intakeEvent.end_index
 
                 ' Residual of each sample after removing a straight line that starts at pre_mass
                 ' and changes by sW per sample. meanz is the trapezoid area of that residual in
