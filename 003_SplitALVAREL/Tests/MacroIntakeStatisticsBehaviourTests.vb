@@ -84,6 +84,9 @@ Public Class MacroIntakeStatisticsBehaviourTests
         ' The scale is shaken, with no mass lost, at 380..389 and 500..509.
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("intakeshaken", {"food_1"}, 1200,
             Function(c, s) Scale(s, 100, (300, 1.0F), (700, 2.0F)) + If((s >= 380 And s < 390) Or (s >= 500 And s < 510), If(s Mod 2 = 0, 0.3F, -0.3F), 0)))
+        ' Each shaking alone is no event, so it places no markers: four for each of the two events.
+        Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_intake_mass 0.1 make_markers"))
+        Assert.AreEqual(8, ALVAREL.Markers)
         ' Shaking 38 s after the 1 g event, within a 60 s pause, leaves it as it is: 298..342, 0.75 min.
         Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_intake_mass 0.1 max_pause_sec 60"))
         Assert.AreEqual(2, UDTIntake.InN)

@@ -384,7 +384,7 @@ Partial Public Module Module1
             txt = "0"
             i = IntakeAnalysis.DetectActiveEvent(sddata, i, Trigger_SD)
 
-            intakeEvent.sub_events = New List(Of IntakeEventData)
+            intakeEvent = New IntakeEventData With {.sub_events = New List(Of IntakeEventData)}
             intakeEvent.total_intake = 0
 
             If i >= EndSample - prefixpostscan - 1 Then Exit Do
