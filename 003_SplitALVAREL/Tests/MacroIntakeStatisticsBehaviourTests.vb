@@ -95,6 +95,17 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Macro.MacroString2 = ""
         Assert.AreEqual(-1, TestSupport.RunMacro("assign sampling_interval 2" & vbLf & "transform intake_pattern channel food_1 save_summary summary_destination string"))
         Assert.AreEqual("0.667", Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None)(1).Split(vbTab(0))(9))
+
+        ' Tag 101 eats the 1 g and tag 102, which the lookup file maps to no animal, the 2 g. The
+        ' summary file's header has a column for 101 alone, as its rows have.
+        TestSupport.MakeDataFile("intakerfid", {"food_1", "RFIDfood_1"}, 1200,
+            Function(c, s) If(c = 0, Scale(s, 100, (300, 1.0F), (700, 2.0F)), If(s >= 300 And s < 340, 101, If(s >= 700 And s < 740, 102, 0))))
+        File.WriteAllText(Path.Combine(TestSupport.WorkDir, "intakerfid_lookups.json"), "{""tags"": {""2000000000000000"": 102}}")
+        TestSupport.OpenDataFile(TestSupport.WorkDir & "\intakerfid.exp")
+        Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 rfid_channel RFIDfood_1 save_summary summary_destination file"))
+        Dim lines = File.ReadAllLines(Directory.GetFiles(TestSupport.WorkDir, "intakerfid_*.csv").Single())
+        StringAssert.EndsWith(lines(3), ",Accum_g,RFID,101")
+        Assert.AreEqual(lines(3).Split(","c).Length, lines(4).Split(","c).Length)
     End Sub
 
     <TestMethod>

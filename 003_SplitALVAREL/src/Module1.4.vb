@@ -825,7 +825,7 @@ Partial Public Module Module1
                 SummaryHeader &= FieldDelimiter & "Accum_g"
                 If DoRFID Then
                     SummaryHeader &= FieldDelimiter & "RFID"
-                    AllRFIDs = RFIDAnalysis.Extract_IDs_From_Channel(zData(RFIDChannel).ToList)
+                    AllRFIDs = RFIDAnalysis.Extract_IDs_From_Channel(zData(RFIDChannel).ToList).Where(Function(r As Integer) getRealRFID(r) <> 0).ToList
                     For Each singleID As Integer In AllRFIDs
                         SummaryHeader &= FieldDelimiter & singleID
                     Next
