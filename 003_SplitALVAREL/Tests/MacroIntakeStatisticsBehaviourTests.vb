@@ -91,6 +91,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_intake_mass 0.1 max_pause_sec 60"))
         Assert.AreEqual(2, UDTIntake.InN)
         Assert.AreEqual(0.75, UDTIntake.InDurMin, 0.001)
+        ' Without a channel the active one, food_1, is analysed, and its rows are cage 1's.
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern save_summary summary_destination string"))
+        StringAssert.StartsWith(Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.None)(1), "1" & vbTab & "0001" & vbTab)
         ' At 2 s a sample the 1 g event's 45 samples last 1.5 min: 0.667 g/min.
         Macro.MacroString2 = ""
         Assert.AreEqual(-1, TestSupport.RunMacro("assign sampling_interval 2" & vbLf & "transform intake_pattern channel food_1 save_summary summary_destination string"))

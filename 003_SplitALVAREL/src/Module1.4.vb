@@ -212,7 +212,7 @@ Partial Public Module Module1
             Exit Function
         End If
 
-        If ChannelName = "" Then ChannelName = ALVAREL.Units2(ALVAREL.Active)
+        If ChannelName = "" Then ChannelName = ALVAREL.Units(ALVAREL.Active)
 
         ' Cage number is the text after the last underscore of the channel name, e.g. "food_12"
         ' gives 12. It stays 0 with no underscore or a trailing one.
