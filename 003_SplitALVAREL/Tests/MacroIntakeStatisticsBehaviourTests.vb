@@ -81,9 +81,13 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual("bodymass_1", ALVAREL.Units(1))
         Assert.IsTrue(TestSupport.Channel(1).All(Function(v) Math.Abs(v - 30) < 0.01))
 
-        ' The scale is shaken, with no mass lost, at 380..389 and 500..509.
-        TestSupport.OpenDataFile(TestSupport.MakeDataFile("intakeshaken", {"food_1"}, 1200,
-            Function(c, s) Scale(s, 100, (300, 1.0F), (700, 2.0F)) + If((s >= 380 And s < 390) Or (s >= 500 And s < 510), If(s Mod 2 = 0, 0.3F, -0.3F), 0)))
+        ' food_1 is shaken, with no mass lost, at 380..389 and 500..509; food_2 stays still.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("intakeshaken", {"food_1", "food_2"}, 1200,
+            Function(c, s) If(c = 0, Scale(s, 100, (300, 1.0F), (700, 2.0F)) + If((s >= 380 And s < 390) Or (s >= 500 And s < 510), If(s Mod 2 = 0, 0.3F, -0.3F), 0), Scale(s, 50))))
+        ' A scale with no event has no meal either.
+        Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_2 max_meal_pause 300"))
+        Assert.AreEqual(0, UDTIntake.InN)
+        Assert.AreEqual(0, UDTIntake.MealN)
         ' Each shaking alone is no event, so it places no markers: four for each of the two events.
         Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_intake_mass 0.1 make_markers"))
         Assert.AreEqual(8, ALVAREL.Markers)

@@ -696,7 +696,7 @@ Partial Public Module Module1
             Next
 
             ' After the loop k equals LastRow, so the last event, which had no successor to
-            ' compare with, is closed here.
+            ' compare with, is closed here. With no event k is past LastRow and nothing is closed.
             If bout > 0 Then
                 ' a meal is still open at the last event
                 SumMealForce += totalintake2(k)
@@ -713,7 +713,7 @@ Partial Public Module Module1
                     intakePerson(k) = "-"
                     intakeObj(k) = "-"
                 End If
-            Else
+            ElseIf k <= LastRow Then
                 If totalintake2(k) >= MinMealMass Then
                     intakePerson(k) = Format(totalintake2(k), "")
                     intakeObj(k) = Format(meallength2(k) - inTime2(k), "")
