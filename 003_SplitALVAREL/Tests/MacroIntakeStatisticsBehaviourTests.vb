@@ -88,6 +88,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_2 max_meal_pause 300"))
         Assert.AreEqual(0, UDTIntake.InN)
         Assert.AreEqual(0, UDTIntake.MealN)
+        ' Its rows, pasted without a header, are none: the clipboard is cleared.
+        Clipboard.SetText("before")
+        Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_2 paste_summary no_header"))
+        Assert.AreEqual("", Clipboard.GetText())
         ' Each shaking alone is no event, so it places no markers: four for each of the two events.
         Assert.AreEqual(-1, TestSupport.RunMacro("transform intake_pattern channel food_1 min_intake_mass 0.1 make_markers"))
         Assert.AreEqual(8, ALVAREL.Markers)

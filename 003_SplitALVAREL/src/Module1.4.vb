@@ -905,11 +905,12 @@ Partial Public Module Module1
         End If
 
         ' This runs independently of SaveSummary and InN, so the clipboard gets txt2 even when no
-        ' event was found.
+        ' event was found. With no_header and no event txt2 is empty and the clipboard is only
+        ' cleared.
         If SaveClipboard Then
             Clipboard.Clear()
             Application.DoEvents()
-            Clipboard.SetText(txt2)
+            If txt2 <> "" Then Clipboard.SetText(txt2)
         End If
 
         ' Indices 0..41 are filled. Entry 7 is a line break carrying vbCrLf, and entries from 24
