@@ -208,6 +208,8 @@ Public Class MacroTransformsCorrectionsArithmeticTests
         Assert.AreEqual(50.0F, Ch("dist")(10), 0.001)
         Assert.AreEqual(50.0F, Ch("xq")(10), 0.001)                      ' written over x
         ' The counter stands still while masked and the 10 counts gained there come off later.
+        ' The unmasked first samples keep their own counts.
+        Assert.AreEqual(0.0F, Ch("cnt")(0))
         Assert.AreEqual(19.0F, Ch("cnt")(25))
         Assert.AreEqual(40.0F, Ch("cnt")(50))
         Assert.AreEqual(89.0F, Ch("cnt")(99))

@@ -164,8 +164,8 @@ Partial Public Module Module1
             End If
 
             c2 = 0
-            ' This finds the first set value after sample 0 and copies it over every sample up to
-            ' that index.
+            ' This finds the first set value and, when it lies after sample 0, copies it over every
+            ' sample up to that index.
             For i = 0 To ALVAREL.Samples - 1
                 If xmask(i) <> -1003 Then
                     If i > 0 Then
@@ -173,12 +173,12 @@ Partial Public Module Module1
                         For m = 0 To i
                             xmask(m) = c2
                         Next
-                        Exit For
                     End If
+                    Exit For
                 End If
             Next
-            ' i at or past the last sample means no set value was found after sample 0 before the
-            ' end, and the counter channel is set to all zeros.
+            ' i at or past the last sample means no set value was found before the last sample, and
+            ' the counter channel is set to all zeros.
             If i >= ALVAREL.Samples - 1 Then
                 For i = 0 To ALVAREL.Samples - 1
                     zData(ch)(i) = 0
