@@ -246,6 +246,11 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         Assert.AreEqual(-1, RunMacro("delete marker a"))
         Assert.AreEqual("B50 B110 C150", MarkerList())
 
+        ' A marker from sample 500000 on is written with its own code, not the next one.
+        OpenDataFile(MakeDataFile("longmarked", {"a"}, 500200, Function(c, s) 0, {(500100, "A"c)}))
+        Assert.AreEqual(-1, RunMacro("active a" & vbLf & "markers write_to_channel"))
+        Assert.AreEqual(65.0F, Channel(0)(500100))
+
         ' Restored markers come back in sample order.
         OpenDataFile(MakeDataFile("unsorted", {"a"}, 50, Function(c, s) s, {(30, "C"c), (20, "B"c), (10, "A"c)}))
         Assert.AreEqual(-1, RunMacro("markers store" & vbLf & "markers restore"))

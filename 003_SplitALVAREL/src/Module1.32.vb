@@ -275,7 +275,7 @@ Partial Module Module1
                 Next S
                 Dim yy As Integer
                 For n = 0 To ALVAREL.Markers - 1
-                    yy = CInt(Markers(n) / 1000000)
+                    yy = Markers(n) \ 1000000
                     Value = Markers(n) Mod 1000000
                     zData(ALVAREL.Active)(Value) = yy
                 Next
