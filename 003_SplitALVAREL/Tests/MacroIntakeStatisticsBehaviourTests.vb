@@ -155,6 +155,9 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual("160", Cell(0, "Area_y_1"))
         Assert.AreEqual("163", Cell(0, "Sum"))
         Assert.AreEqual("163", Cell(0, "Fn"))               ' int before abs
+        ' The first column takes a new formula like any other.
+        Assert.AreEqual(-1, TestSupport.RunMacro("statcommand Slope_y_1 = Slope_y_1 * 2"))
+        Assert.AreEqual("6", Cell(0, "Slope_y_1"))
         Assert.AreEqual(6, ALVAREL.UserVars(6))
         Assert.AreEqual(4, ALVAREL.UserVars(8))             ' gain=4 followed by more remarks
         Assert.AreEqual(44.5, ALVAREL.UserVars(7), 0.001)

@@ -440,7 +440,7 @@ Partial Module Module1
 
             If LCase(ColumnLetter) = tData Then UsedBefore = True : Exit For
         Next i
-        If i < 1 Then
+        If i < 1 And Not UsedBefore Then
             'NEH!  NO NAMES (NOT EVEN FIRST1st COLLUMN)
             ALVAREL.ErrorString = "Rectangular array of real data Not found."
 
