@@ -494,7 +494,7 @@ Partial Module Module1
                         Dim tcol(5) As String
                         GetColumnNames(tcol)
                         Dim k As Integer = frmSplitALVAREL.DGV1.ColumnCount
-                        For j = 0 To k
+                        For j = 0 To k - 1
                             If frmSplitALVAREL.DGV1.Columns(j).Name Is Nothing Then Exit For
                             stmp = LCase(Trim(frmSplitALVAREL.DGV1.Columns(j).Name))
                             If stmp = "" Then Exit For
