@@ -92,6 +92,16 @@ Public Class DialogsMarkerTests
         Assert.IsTrue(Interpret(i.Read()))
         i.Close()
         Assert.AreEqual(98 + 5 * 14 / 10, TestSupport.Channel(0)(105), 0.001)
+
+        ' A range limits the search: the run of criterion 2 at 200..209 lies outside 0..150, given
+        ' as the selection or as from and to, so Val keeps it; from 150 to 250 bridges it.
+        Assert.IsTrue(Interpret("select data from 0 to 150"))
+        Assert.IsFalse(Interpret("interpolate_across_criterion channel Val criterion_channel Crit criterion_value 2 selected"))
+        Assert.IsFalse(Interpret("interpolate_across_criterion channel Val criterion_channel Crit criterion_value 2 from 0 to 150"))
+        Assert.AreEqual(20.0F, TestSupport.Channel(2)(205))
+        Assert.IsTrue(Interpret("interpolate_across_criterion channel Val criterion_channel Crit criterion_value 2 from 150 to 250"))
+        Assert.AreEqual(7.0F, TestSupport.Channel(2)(205))
+        zCursor.Selected = False
     End Sub
 
     <TestMethod>

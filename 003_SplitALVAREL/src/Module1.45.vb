@@ -164,7 +164,7 @@ Partial Module Module1
         i_From_Sample = False
         ArgError = False
 
-        If zCursor.Selected Then
+        If InStr(LCase(a), " selected") > 0 And zCursor.Selected Then
             FromSample = zCursor.FromSample
             ToSample = zCursor.ToSample
         Else
@@ -200,7 +200,7 @@ Partial Module Module1
                 Case "to"
                     ToSample = GetValue(words(i + 1), 0)
                     ' A "to" past the end of the data is also an argument error.
-                    If ToSample > ALVAREL.Samples Then ArgError = True
+                    If ToSample >= ALVAREL.Samples Then ArgError = True
                     i += 1
 
                 Case "of"
@@ -274,19 +274,20 @@ Partial Module Module1
         ReDim CriterionChangeOffSamples(ALVAREL.Samples \ 2)
 
         Dim LastOnSample As Integer = 0
-        Dim LastOffSample As Integer = 0
+        Dim LastOffSample As Integer = FromSample
         Dim NrOfMatches As Integer = 0
         Dim NrOfOffMatches As Integer = 0
         Dim WasOn As Boolean
 
         deltap = 0
 
-        ' A run starts at the first sample equal to criterion_value (an exact Single comparison).
-        ' It ends at the next sample that differs, or at the last sample.
-        Do While LastOffSample < ALVAREL.Samples - 1
+        ' Runs are looked for after the range's first sample. A run starts at the first sample equal
+        ' to criterion_value (an exact Single comparison). It ends at the next sample that differs,
+        ' or at the range's last sample.
+        Do While LastOffSample < ToSample
             ' first find next ON
             WasOn = False
-            For j = LastOffSample + 1 To ALVAREL.Samples - 1
+            For j = LastOffSample + 1 To ToSample
                 If zData(criterion_channel_number)(j) = criterion_value Then WasOn = True
                 If WasOn Then Exit For
             Next
@@ -297,11 +298,11 @@ Partial Module Module1
 
             ' then find OFF
             WasOn = False
-            For j = LastOnSample + 1 To ALVAREL.Samples - 1
-                If Not zData(criterion_channel_number)(j) = criterion_value Or j = ALVAREL.Samples - 1 Then WasOn = True
+            For j = LastOnSample + 1 To ToSample
+                If Not zData(criterion_channel_number)(j) = criterion_value Or j = ToSample Then WasOn = True
                 If WasOn Then Exit For
             Next
-            ' A match found only on the very last sample has no end sample, so it is dropped.
+            ' A match found only on the range's last sample has no end sample, so it is dropped.
             If Not WasOn Then
                 NrOfMatches -= 1
                 Exit Do
