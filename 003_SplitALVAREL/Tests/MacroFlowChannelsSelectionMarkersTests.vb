@@ -180,6 +180,11 @@ Public Class MacroFlowChannelsSelectionMarkersTests
         ' Deleting the first channel while the last is active leaves the new last one active.
         Assert.AreEqual(-1, RunMacro("active channel RespCage_A" & vbLf & "delete channel o2_1"))
         Assert.AreEqual(3, ALVAREL.Active)
+        ' Deleting the last 10 samples leaves every other sample at its clock time.
+        Dim kept = GetSampleDate(50)
+        Assert.AreEqual(-1, RunMacro("delete all_data from 90"))
+        Assert.AreEqual(90, ALVAREL.Samples)
+        Assert.AreEqual(kept, GetSampleDate(50))
         ' A sample interval longer than a cage's share of the cycle is refused.
         ALVAREL.SInt = 100
         Assert.AreEqual(0, RunMacro("create respcage A cycle_secs 30"))

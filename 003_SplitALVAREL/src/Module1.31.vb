@@ -355,7 +355,7 @@ Partial Public Module Module1
                     Next i
                     ' When the deleted range ends within 10 samples of the end, the end date and
                     ' its fields are moved back by SInt seconds per deleted sample.
-                    If ALVAREL.Samples - _to <= 10 Then Dim dx As Date = ALVAREL.EndDate : Dim dy As Double = ALVAREL.SInt * (_to - _from) : ALVAREL.EndDate = DateAdd("s", -dy, dx) : ALVAREL.Second = ALVAREL.EndDate.Second : ALVAREL.Minute = ALVAREL.EndDate.Minute : ALVAREL.Hour = ALVAREL.EndDate.Hour : ALVAREL.Day = ALVAREL.EndDate.Day : ALVAREL.Month = ALVAREL.EndDate.Month : ALVAREL.Year = ALVAREL.EndDate.Year
+                    If ALVAREL.Samples - _to <= 10 Then Dim dx As Date = ALVAREL.EndDate : Dim dy As Double = ALVAREL.SInt * di : ALVAREL.EndDate = DateAdd("s", -dy, dx) : ALVAREL.Second = ALVAREL.EndDate.Second : ALVAREL.Minute = ALVAREL.EndDate.Minute : ALVAREL.Hour = ALVAREL.EndDate.Hour : ALVAREL.Day = ALVAREL.EndDate.Day : ALVAREL.Month = ALVAREL.EndDate.Month : ALVAREL.Year = ALVAREL.EndDate.Year
                     ALVAREL.Samples -= di
                     ' zData keeps Channels + 1 rows, index Channels included, and every row is cut
                     ' to the new sample count.
