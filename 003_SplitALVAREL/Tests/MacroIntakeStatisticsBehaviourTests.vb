@@ -173,6 +173,11 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("assign string a,n" & vbLf & "assign string 1,0" & vbLf & "assign string 2,0" & vbLf & "assign string 3,0" & vbLf &
                                                  "assign string to spreadsheet" & vbLf & "statcommand if a > 1 and a < 3 then b = 7"))
         CollectionAssert.AreEqual({".", "7", "."}, {0, 1, 2}.Select(Function(r) Cell(r, "b")).ToArray())
+        ' A header-only paste names every column of the grid, and rename still finds its column.
+        Spread_Delete()
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("assign string a,n" & vbLf & "assign string to spreadsheet" & vbLf & "statcommand rename n m"))
+        Assert.AreEqual("m", Spread_GetTitle(1))
     End Sub
 
     <TestMethod>

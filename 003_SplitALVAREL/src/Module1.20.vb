@@ -279,7 +279,7 @@ Partial Public Module Module1
         ' The loop stops at the first empty title, and ReDim Preserve trims the array to the
         ' titles found.
         ReDim Names(FrmSplitALVAREL.DGV1.ColumnCount)
-        For i = 0 To FrmSplitALVAREL.DGV1.ColumnCount
+        For i = 0 To FrmSplitALVAREL.DGV1.ColumnCount - 1
             Def = Spread_GetTitle(i)
             If (Def = "") Then Exit For
             UP += 1
