@@ -258,6 +258,13 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Spread_Delete()
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 1 to 120"))
         Assert.AreEqual("120", Cell(0, "v_120"))
+
+        ' k is 1 on samples 10-14, 2 on 30-34, 50-54 and 70-74, 3 on 90-94. To a cleared clipboard,
+        ' a value with fewer sections leaves its cells empty, each row keeping its columns.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("extractuneven", {"v", "k"}, 100,
+            Function(c, s) If(c = 0, s, If(s Mod 20 >= 10 And s Mod 20 < 15, If(s < 20, 1, If(s < 90, 2, 3)), 0))))
+        Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 2 to 3 destination clipboard clear_first"))
+        Assert.AreEqual("v_2" & vbTab & "v_3" & vbCrLf & "32" & vbTab & "92" & vbCrLf & "52" & vbTab & vbCrLf & "72" & vbTab & vbCrLf, Clipboard.GetText())
     End Sub
 
     ''' <summary>

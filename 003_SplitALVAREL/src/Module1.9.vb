@@ -510,19 +510,18 @@ Partial Public Module Module1
                 sFormat = Space(iNthFound * 2)
                 iNthFound = 1
                 For j = 0 To UBound(Are) - 1
+                    ' Fields are tab-separated, an empty cell keeping its place, and CrLf follows
+                    ' the last column. Rows past the last section hold only tabs and are left out.
+                    zStr = ""
                     For i = 0 To UBound(Are, 2) - 1
-                        zStr = Trim(Are(j, i))
-                        If zStr <> "" Then
-                            ' Fields are tab-separated, and CrLf follows the last column.
-                            If i < UBound(Are, 2) - 1 Then
-                                zStr &= vbTab
-                            Else
-                                zStr &= vbCrLf
-                            End If
-                            Mid$(sFormat, iNthFound, Len(zStr)) = zStr
-                            iNthFound += Len(zStr)
-                        End If
+                        If i > 0 Then zStr &= vbTab
+                        zStr &= Trim(Are(j, i))
                     Next i
+                    If Replace(zStr, vbTab, "") <> "" Then
+                        zStr &= vbCrLf
+                        Mid$(sFormat, iNthFound, Len(zStr)) = zStr
+                        iNthFound += Len(zStr)
+                    End If
                 Next j
                 sFormat = Trim(sFormat)
                 Clipboard.SetText(sFormat)
