@@ -265,6 +265,9 @@ Public Class MacroIntakeStatisticsBehaviourTests
             Function(c, s) If(c = 0, s, If(s Mod 20 >= 10 And s Mod 20 < 15, If(s < 20, 1, If(s < 90, 2, 3)), 0))))
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 2 to 3 destination clipboard clear_first"))
         Assert.AreEqual("v_2" & vbTab & "v_3" & vbCrLf & "32" & vbTab & "92" & vbCrLf & "52" & vbTab & vbCrLf & "72" & vbTab & vbCrLf, Clipboard.GetText())
+        ' A later value with three times the sections of the FROM value gets a row for each.
+        Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 1 to 2 destination clipboard clear_first"))
+        Assert.AreEqual("v_1" & vbTab & "v_2" & vbCrLf & "12" & vbTab & "32" & vbCrLf & vbTab & "52" & vbCrLf & vbTab & "72" & vbCrLf, Clipboard.GetText())
     End Sub
 
     ''' <summary>

@@ -273,17 +273,24 @@ Partial Public Module Module1
             ElseIf zDestination = "clipboard" Then
                 ' Find the total number of criterion values available
                 iTotal = 0
-                ' Counts separate runs of the FROM value only. The inner loop skips the rest of
-                ' each run so that it counts once.
-                For j = selZRef To selZLimit
-                    If zData(jCrit)(j) = criteria Then
-                        iTotal += 1
-                        Do Until j >= selZLimit - 1
-                            j += 1
-                            If zData(jCrit)(j) <> criteria Then Exit Do
-                        Loop
-                    End If
-                Next j
+                ' Counts the separate runs of each value from FROM to TO and keeps the largest
+                ' count, as each value's sections fill the rows of its own column. The inner loop
+                ' skips the rest of each run so that it counts once. A missing FROM value stops
+                ' the count at 0.
+                For iCrita = CInt(criteria) To CInt(criteriaEnd)
+                    iNthFound = 0
+                    For j = selZRef To selZLimit
+                        If zData(jCrit)(j) = iCrita Then
+                            iNthFound += 1
+                            Do Until j >= selZLimit - 1
+                                j += 1
+                                If zData(jCrit)(j) <> iCrita Then Exit Do
+                            Loop
+                        End If
+                    Next j
+                    If iNthFound > iTotal Then iTotal = iNthFound
+                    If iTotal < 1 Then Exit For
+                Next iCrita
                 If iTotal < 1 Then
                     ALVAREL.ErrorString = "Extract_Data: Criterion value" & Str(criteria) & " not found."
                     Return False
