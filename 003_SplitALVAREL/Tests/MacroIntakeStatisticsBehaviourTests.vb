@@ -268,6 +268,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         ' A later value with three times the sections of the FROM value gets a row for each.
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 1 to 2 destination clipboard clear_first"))
         Assert.AreEqual("v_1" & vbTab & "v_2" & vbCrLf & "12" & vbTab & "32" & vbCrLf & vbTab & "52" & vbCrLf & vbTab & "72" & vbCrLf, Clipboard.GetText())
+        ' Appended to those four lines, the one section of value 3 leaves the last two cells empty.
+        Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 3 to 3 destination clipboard"))
+        Assert.AreEqual("v_1" & vbTab & "v_2" & vbTab & "v_3" & vbCrLf & "12" & vbTab & "32" & vbTab & "92" & vbCrLf &
+                        vbTab & "52" & vbTab & vbCrLf & vbTab & "72" & vbTab & vbCrLf, Clipboard.GetText())
     End Sub
 
     ''' <summary>

@@ -298,6 +298,8 @@ Partial Public Module Module1
                 ' Adds 110% to the count, giving about 2.1 times as many rows. Example: 10 runs
                 ' give 21 rows.
                 iTotal += iTotal * 1.1
+                ' Appended to the clipboard's text, the table needs a row for each of its lines.
+                If Clipboard.ContainsText Then iTotal = Math.Max(iTotal, UBound(Split(Clipboard.GetText, vbCrLf)))
                 iResult = 0
                 ' Row 0 holds the column titles, and there is one column per criterion value from
                 ' FROM to TO.
