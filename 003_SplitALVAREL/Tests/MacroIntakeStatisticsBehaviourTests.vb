@@ -232,6 +232,9 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Clipboard.SetText("a" & vbCrLf & "b" & vbCrLf & "c" & vbCrLf)
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source val_1 criterion crit from 1 to 2 destination clipboard"))
         Assert.AreEqual("a" & vbTab & "val_1" & vbTab & "val_2" & vbCrLf & "b" & vbTab & "10" & vbTab & "20" & vbCrLf & "c" & vbTab & "11" & vbTab & "21" & vbCrLf, Clipboard.GetText())
+        ' The column of the last line's last field is titled; the text ends with a line break.
+        Assert.AreEqual(-1, TestSupport.RunMacro("assign column_title Mean to clipboard"))
+        Assert.AreEqual("a" & vbTab & "val_1" & vbTab & "Mean" & vbCrLf & "b" & vbTab & "10" & vbTab & "20" & vbCrLf & "c" & vbTab & "11" & vbTab & "21" & vbCrLf, Clipboard.GetText())
 
         ' Sections of value n are read from the root's channel val_n.
         Macro.MacroString2 = ""

@@ -606,7 +606,8 @@ Partial Public Module Module1
                 If Not Clipboard.ContainsText Then Return False
                 Dim zText As String = Clipboard.GetText()
                 If zText = "" Then Return False
-                Dim zRows() As String = Split(zText, vbCrLf)
+                ' Line breaks that end the text are left out, so the last line is the last data line.
+                Dim zRows() As String = Split(zText.TrimEnd(vbCrLf.ToCharArray()), vbCrLf)
                 If UBound(zRows) < 1 Then Return False
                 ' After spliting titles, titles are not compared. Eastablished delimiter may be different
                 Dim zRowTitle() As String = Split(zRows(0), ALVAREL.Delimiter)
