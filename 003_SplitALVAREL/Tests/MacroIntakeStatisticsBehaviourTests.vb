@@ -334,6 +334,16 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual("100.00", afterEating(8))
         ' 13 values under the 13 headings, then the sum.
         Assert.AreEqual("sum:100%", afterEating(14))
+
+        ' A cage with fewer than two of the counted channels gives no records, so nothing is put
+        ' on the clipboard.
+        TestSupport.OpenDataFile(TestSupport.MakeDataFile("etholone", {"xpos_1", "ypos_1"}, 200, Function(c, s) 10))
+        ALVAREL.Remarks = "Recorded by Promethion Live"
+        For Each line In {"make_ethoscan_list animals 1", "make_ethoscan_locobudget dendro animals 1", "make_ethoscan_btm animals 1"}
+            Clipboard.SetText("old")
+            Assert.AreEqual(-1, TestSupport.RunMacro(line), line)
+            Assert.IsFalse(Clipboard.ContainsText(), line)
+        Next
     End Sub
 
     <TestMethod>

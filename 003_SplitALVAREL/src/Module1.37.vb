@@ -114,7 +114,8 @@ Partial Module Module1
         Select Case DemandedToDestination
             Case "clipboard"
                 Clipboard.Clear()
-                Clipboard.SetText(result)
+                ' Without records the clipboard is left empty, as SetText refuses empty text.
+                If result <> "" Then Clipboard.SetText(result)
             Case "string"
                 Macro.MacroString2 = result
             Case "spreadsheet"
@@ -485,7 +486,8 @@ Partial Module Module1
         Select Case DemandedToDestination
             Case "clipboard"
                 Clipboard.Clear()
-                Clipboard.SetText(result)
+                ' Without records the clipboard is left empty, as SetText refuses empty text.
+                If result <> "" Then Clipboard.SetText(result)
             Case "string"
                 Macro.MacroString2 = result
             Case "spreadsheet"

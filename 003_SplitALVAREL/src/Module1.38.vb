@@ -750,7 +750,8 @@ Partial Public Module Module1
             Case "clipboard"
 
                 Clipboard.Clear()
-                Clipboard.SetText(tempStr)
+                ' Without output the clipboard is left empty, as SetText refuses empty text.
+                If tempStr <> "" Then Clipboard.SetText(tempStr)
 
             Case "string"
 
