@@ -334,6 +334,18 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual("100.00", afterEating(8))
         ' 13 values under the 13 headings, then the sum.
         Assert.AreEqual("sum:100%", afterEating(14))
+        ' Linearized, each cage's row has a title for its number and each of the 156 transitions
+        ' among the 13 behaviours.
+        Macro.MacroString2 = ""
+        Assert.AreEqual(-1, TestSupport.RunMacro("make_ethoscan_btm destination string linearized start_animal 1 end_animal 2"))
+        Dim linear = Macro.MacroString2.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(l) l.Split(vbTab(0))).ToArray()
+        Assert.AreEqual(3, linear.Length)
+        Assert.AreEqual(157, linear(0).Length)
+        Assert.AreEqual(157, linear(2).Length)
+        Assert.AreEqual("2", linear(2)(0))
+        Assert.AreEqual("Animal", linear(0)(0))
+        Assert.AreEqual("efoda_tfoda", linear(0)(1))
+        Assert.AreEqual("twatrb_dwatrb", linear(0)(156))
 
         ' A cage with fewer than two of the counted channels gives no records, so nothing is put
         ' on the clipboard.

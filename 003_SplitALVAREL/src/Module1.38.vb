@@ -343,12 +343,15 @@ Partial Public Module Module1
         str = ""
 
         If linearized Then
-            ' The linearized header pairs the first two letters of each of behaviours 1 to 9
-            ' with every other behaviour, giving 72 columns. The trailing tab is then trimmed.
-            For I = 1 To 9
-                For jj = 1 To 9
+            ' The linearized header titles the cage number column (left out in the dendrogram
+            ' layout) and then pairs each of behaviours 1 to 13 with every other behaviour, giving
+            ' 156 columns as in the rows below. Whole names keep A and B apart. The trailing tab
+            ' is then trimmed.
+            If Not DendroLayout Then str = "Animal" & TMS
+            For I = 1 To 13
+                For jj = 1 To 13
 
-                    If I <> jj Then str = str & Mid(FunctionName(I), 1, 2) + "_" + Mid(FunctionName(jj), 1, 2) + TMS
+                    If I <> jj Then str = str & FunctionName(I) + "_" + FunctionName(jj) + TMS
 
                 Next
             Next
