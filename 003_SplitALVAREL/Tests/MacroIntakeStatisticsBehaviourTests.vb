@@ -207,6 +207,10 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("get_z channel cz criterion valve"))
         Assert.AreEqual(1 / 3, ALVAREL.ZStored, 0.01)
         Assert.AreEqual(1, ALVAREL.UserVars(50))
+        ' The last fit's statistics carry the file's sample count and the date and time it ends.
+        Assert.AreEqual(3000, StatsStuff(24).NumValue)
+        Assert.AreEqual(Format(ALVAREL.EndDate, "yyyy/MM/dd"), StatsStuff(19).StringValue)
+        Assert.AreEqual(Format(ALVAREL.EndDate, "HH:mm:ss"), StatsStuff(20).StringValue)
         Assert.AreEqual(0, TestSupport.RunMacro("get_z channel cz criterion nosuch"))
     End Sub
 

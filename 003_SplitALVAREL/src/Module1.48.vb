@@ -32,10 +32,8 @@ Partial Public Module Module1
         Dim zx, sy, SlopeS, asy, Intc, SESlope, SS_model, SS_residuals, TSE, SEEstimate As Single
         Dim counter, i As Integer
         Dim iMax As Integer
-        Dim xmax As Integer
         Dim Ffit As Single
         Dim Prob As Single
-        Dim FileDate, FileTime As String
         Dim Start As Integer = 0
         ' The whole array is fitted; Start and Cend are also reported as the sample range in
         ' StatsStuff(10) and (11).
@@ -474,13 +472,13 @@ Partial Public Module Module1
         StatsStuff(16).StringValue = Str((HoursSinceNewYear() - (ALVAREL.Samples - Start) * ALVAREL.SInt / 3600) / 24)
         StatsStuff(17).StringValue = Str((HoursSinceNewYear() - (ALVAREL.Samples - Cend) * ALVAREL.SInt / 3600) / 24)
         StatsStuff(18).StringValue = ALVAREL.FileName
-        StatsStuff(19).StringValue = FileDate
-        StatsStuff(20).StringValue = FileTime
+        StatsStuff(19).StringValue = GetSampleDateAndTime(ALVAREL.Samples - 1, 6)
+        StatsStuff(20).StringValue = GetSampleDateAndTime(ALVAREL.Samples - 1, 2)
         counter = GetFileNumber(ALVAREL.FileName)
         StatsStuff(21).NumValue = counter
         StatsStuff(22).StringValue = ALVAREL.Remarks
         StatsStuff(23).NumValue = ALVAREL.SInt
-        StatsStuff(24).NumValue = xmax
+        StatsStuff(24).NumValue = ALVAREL.Samples
         Dim am, r2 As Single
         am = Math.Abs(Ar(2, iMax))
         r2 = Ar(1, iMax)
