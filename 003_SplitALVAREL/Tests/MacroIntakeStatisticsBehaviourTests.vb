@@ -279,6 +279,13 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual(-1, TestSupport.RunMacro("extract_data source v criterion k from 3 to 3 destination clipboard"))
         Assert.AreEqual("v_1" & vbTab & "v_2" & vbTab & "v_3" & vbCrLf & "12" & vbTab & "32" & vbTab & "92" & vbCrLf &
                         vbTab & "52" & vbTab & vbCrLf & vbTab & "72" & vbTab & vbCrLf, Clipboard.GetText())
+        ' With "selected", only the sections within the selection are extracted.
+        Spread_Delete()
+        Assert.AreEqual(-1, TestSupport.RunMacro("select data from 0 to 60" & vbLf & "extract_data source v criterion k from 2 to 2 selected"))
+        Assert.AreEqual("32", Cell(0, "v_2"))
+        Assert.AreEqual("52", Cell(1, "v_2"))
+        Assert.IsNull(Cell(2, "v_2"))
+        zCursor.Selected = False
     End Sub
 
     ''' <summary>

@@ -321,7 +321,9 @@ Partial Public Module Module1
             If jFind Then
                 For k = selZRef To selZLimit
                     GetCriterionSection(k, jCrit, iCrita, iDisDeStart, iDisDeEnd)
-                    If iDisDeStart <> -1 Then
+                    ' The search runs on to the end of the data, so a section starting past the
+                    ' selection is not taken.
+                    If iDisDeStart <> -1 And iDisDeStart <= selZLimit Then
                         ' The window length is the section length times the percentage, and never
                         ' less than 1. Example: a section from 200 to 299 at 33% gives 99 * 0.33 =
                         ' 32.67, stored as 33. A missing percentage gives 0, which becomes 1.
