@@ -188,6 +188,8 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Assert.AreEqual("Asymptote", StatsStuff(0).Description)
         Assert.AreEqual(50, StatsStuff(0).NumValue, 0.5)
         Assert.AreEqual(200, StatsStuff(3).NumValue)
+        Assert.AreEqual(Format(ALVAREL.EndDate, "yyyy/MM/dd"), StatsStuff(19).StringValue)
+        Assert.AreEqual(Format(ALVAREL.EndDate, "HH:mm:ss"), StatsStuff(20).StringValue)
         Assert.AreEqual(0, TestSupport.RunMacro("getstats find_asymptote all_sample"))
     End Sub
 

@@ -14,7 +14,6 @@ Partial Public Module Module1
         'Loop through the input string
 
         Dim j, bestx As Integer
-        Dim br, bs As String
 
         a = Replace(a, vbTab, " ")
         ' Turning "from = 10" into "from 10" makes each option and its value adjacent tokens.
@@ -621,8 +620,8 @@ Partial Public Module Module1
         StatsStuff(17).StringValue = Str((HoursSinceNewYear() - (ALVAREL.Samples - EndSample) * ALVAREL.SInt / 3600.0!) / 24.0)
 
         StatsStuff(18).StringValue = ALVAREL.FileName
-        StatsStuff(19).StringValue = br
-        StatsStuff(20).StringValue = bs
+        StatsStuff(19).StringValue = GetSampleDateAndTime(ALVAREL.Samples - 1, 6)
+        StatsStuff(20).StringValue = GetSampleDateAndTime(ALVAREL.Samples - 1, 2)
 
         j = GetFileNumber(ALVAREL.FileName)
         StatsStuff(21).NumValue = j
