@@ -117,7 +117,7 @@ Public Class DialogsInputTests
     <TestMethod>
     Public Sub EditText_MarkersTakeTheEditedText()
         TestSupport.OpenDataFile(TestSupport.MakeDataFile("dlgmarkers", {"A"}, 1000, Function(c, s) s, {(200, "A"c), (600, "B"c)}))
-        Answer(Of DlgEditText)(Sub(f) f.TextBox1.Text = "A" & vbTab & "250" & vbCrLf & "C 700")
+        Answer(Of DlgEditText)(Sub(f) f.TextBox1.Text = "A" & vbTab & "250" & vbLf & "C 700")
         FrmSplitALVAREL.MarkersToolStripMenuItem.PerformClick()
         Assert.AreEqual(2, ALVAREL.Markers)
         Assert.AreEqual("A" & vbTab & "250" & vbCrLf & "C" & vbTab & "700" & vbCrLf, GetStringFromMarkers())
