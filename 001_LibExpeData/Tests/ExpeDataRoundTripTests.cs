@@ -75,6 +75,10 @@ namespace LibExpeData.Tests
                 data.WriteSample(0, 30.0);
                 data.WriteSample(1, 31.0);
                 data.IncrementSample();
+                // User variables and their names are kept by the rewrite.
+                data.UserVars[4] = 7.5f;
+                data.VariableList = "K5=mass";
+                data.VariableLength = 7;
                 data.Save();
             }
             using (var saved = ExpeDataFile.FromFile(file))
@@ -82,6 +86,9 @@ namespace LibExpeData.Tests
                 Assert.AreEqual(11u, saved.SampleCount);
                 Assert.AreEqual(2.5f, saved.ReadSample(0, 4));
                 Assert.AreEqual(31f, saved.ReadSample(1, 10));
+                Assert.AreEqual(7.5f, saved.UserVars[4]);
+                Assert.AreEqual("K5=mass", saved.VariableList);
+                Assert.AreEqual("roundtrip.exp", saved.FileName.Trim());
             }
         }
 

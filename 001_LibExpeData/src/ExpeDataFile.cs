@@ -774,6 +774,15 @@ namespace LibExpeData
                 Channels[i].ToByteArray().CopyTo(footer, StartOfChannelDetails(i) - ancOffset);
             }
 
+            // The 50 user variables follow the channel descriptors, then the variable list's
+            // length and text.
+            if (UserVars != null)
+                for (int i = 0; i < UserVars.Length; i++)
+                    BitConverter.GetBytes(UserVars[i]).CopyTo(footer, StartOfChannelDetails(ChannelCount) + 4 * i - ancOffset);
+            BitConverter.GetBytes(VariableLength).CopyTo(footer, StartOfVariableLength() - ancOffset);
+            if (VariableLength > 0)
+                Array.Copy(Encoding.ASCII.GetBytes(VariableList), 0, footer, StartOfVariableLength() + 4 - ancOffset, VariableLength);
+
             string filename = FileName;
             string filepath = FilePath;
             if (FileName.Length < 64) filename = FileName.PadRight(64);
@@ -818,7 +827,7 @@ namespace LibExpeData
             length += 4 + (268 * ChannelCount);
             // ~UserVars
             length += (50 * 4);
-            length += 4;
+            length += 4 + VariableLength;
             // file name and path
             length += 196;
             // Remarks Length
