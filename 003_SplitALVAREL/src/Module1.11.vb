@@ -37,8 +37,8 @@ Partial Public Module Module1
         ' Pads the array to twice its upper bound, so option lookups past the last word read
         ' Nothing instead of throwing. Nothing compares equal to "" in VB string tests.
         ' Example: 4 words (upper bound 3) become 7 slots (upper bound 6), so words(6) can be
-        ' read. A line of a single word keeps upper bound 0, which leaves no words(1).
-        ReDim Preserve words(UBound(words) * 2)
+        ' read. Shorter lines are padded to upper bound 6 as well.
+        ReDim Preserve words(Math.Max(UBound(words) * 2, 6))
         jump = -1
         ' lastWord includes the padding, so loops up to lastWord also visit the empty padding
         ' slots.
