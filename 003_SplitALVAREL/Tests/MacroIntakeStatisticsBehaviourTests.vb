@@ -178,6 +178,11 @@ Public Class MacroIntakeStatisticsBehaviourTests
         Macro.MacroString2 = ""
         Assert.AreEqual(-1, TestSupport.RunMacro("assign string a,n" & vbLf & "assign string to spreadsheet" & vbLf & "statcommand rename n m"))
         Assert.AreEqual("m", Spread_GetTitle(1))
+        ' The short alias renames too, and new alone empties the grid.
+        Assert.AreEqual(-1, TestSupport.RunMacro("statcommand ren m k"))
+        Assert.AreEqual("k", Spread_GetTitle(1))
+        Assert.AreEqual(-1, TestSupport.RunMacro("statcommand new"))
+        Assert.AreEqual("", Spread_GetTitle(1))
     End Sub
 
     <TestMethod>

@@ -382,11 +382,11 @@ Partial Module Module1
         If Express = "" Then Exit Function
 
         Express = Trim(Express)
-        i = InStr(Express, Chr(32))
-        ' Only a first word of four or more characters is tried as a spreadsheet command. Anything
-        ' else falls through to the assignment form.
-        If i > 4 Then
-            If ParseSpreadCommand(Express) Then
+        i = InStr(Express & " ", Chr(32))
+        ' Only a first word of three or more characters is tried as a spreadsheet command, alone or
+        ' with more words. Anything else falls through to the assignment form.
+        If i > 3 Then
+            If ParseSpreadCommand(Express & " ") Then
                 Return True 'COMMANDS INCLUDE NEW,ERASE,RENAME
             End If
         End If
