@@ -121,12 +121,13 @@ Public Class MacroFilesExportVariablesTests
         Dim result = TestSupport.RunMacro("delete spreadsheet" & vbLf &
                                           "assign string name,value" & vbLf &
                                           "assign string x,1.5" & vbLf &
+                                          "assign string R&D,2" & vbLf &
                                           "assign string to spreadsheet" & vbLf &
                                           "assign spreadsheet to clipboard" & vbLf &
                                           "assign spreadsheet to excel" & vbLf &
                                           "assign spreadsheet to excel_worksheet Results" & vbLf &
                                           "assign excel_save_exit" & vbLf &
-                                          "assign spreadsheet to excel_xml_worksheet Sheet9" & vbLf &
+                                          "assign spreadsheet to excel_xml_worksheet Q&A" & vbLf &
                                           "assign spreadsheet to string")
         Assert.AreEqual(-1, result)
         Assert.AreEqual("x", FrmSplitALVAREL.DGV1.Rows(0).Cells(0).Value)
@@ -137,8 +138,11 @@ Public Class MacroFilesExportVariablesTests
         Dim book = Directory.GetFiles(TestSupport.WorkDir, "export_analysis_*.xlsx").Single()
         CollectionAssert.AreEqual({"Results", "name" & vbTab & "value", "x" & vbTab & "1.5"}, File.ReadAllLines(book).Take(3).ToArray())
         Dim sheet = File.ReadAllText(xml)
-        StringAssert.Contains(sheet, "<ss:Worksheet ss:Name=""Sheet9"">")
         StringAssert.Contains(sheet, "<ss:Data ss:Type=""Number"">1.5</ss:Data>")
+        ' Names and text are escaped, so the workbook reads as XML.
+        Dim book2 = System.Xml.Linq.XDocument.Parse(sheet)
+        CollectionAssert.AreEqual({"Q&A"}, book2.Descendants().Where(Function(e) e.Name.LocalName = "Worksheet").Select(Function(e) e.Attributes().First().Value).ToArray())
+        Assert.IsTrue(book2.Descendants().Any(Function(e) e.Value = "R&D"))
         ' A workbook held open elsewhere is reported, and the macro stops.
         Dim message = AnswerMessageBox("OK")
         Using held As New FileStream(xml, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
@@ -153,6 +157,8 @@ Public Class MacroFilesExportVariablesTests
         Assert.IsTrue(Interpret("assign spreadsheet to string"))
         Assert.AreEqual("No data available", Macro.MacroString2)
         Assert.IsFalse(Interpret("assign spreadsheet string"))
+        Assert.IsFalse(Interpret("assign metadata"))
+        Assert.IsFalse(Interpret("assign"))
     End Sub
 
     <TestMethod>

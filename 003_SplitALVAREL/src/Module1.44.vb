@@ -65,8 +65,8 @@ Partial Public Module Module1
                 self.WriteLine("      <ss:Alignment ss:Vertical=""Center"" ss:WrapText=""1""/>")
                 self.WriteLine("    </ss:Style>")
                 self.WriteLine("  </ss:Styles>")
-                ' SheetName and cell text are written as they are, without XML escaping.
-                self.WriteLine("<ss:Worksheet ss:Name=""" + SheetName + """>")
+                ' SheetName and cell text are XML-escaped.
+                self.WriteLine("<ss:Worksheet ss:Name=""" + Security.SecurityElement.Escape(SheetName) + """>")
                 self.WriteLine("  <ss:Table>")
                 For k = 0 To grdView.Columns.Count - 1
                     If grdView.Item(k, 2).Value <> Nothing Then
@@ -82,7 +82,7 @@ Partial Public Module Module1
                 For k = 0 To grdView.Columns.Count - 1
                     ' Header cells are written only for visible columns that have a header text.
                     If grdView.Columns(k).Visible And grdView.Columns(k).HeaderText <> Nothing Then
-                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", grdView.Columns(k).HeaderText))
+                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(grdView.Columns(k).HeaderText)))
                     End If
                 Next
                 self.WriteLine("    </ss:Row>")
@@ -96,7 +96,7 @@ Partial Public Module Module1
                                     Sauce = grdView.Item(p, j).Value.ToString
                                     If Sauce = Nothing Then Sauce = ""
                                     If Not IsNumeric(Sauce) Then
-                                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Sauce))
+                                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce)))
                                     Else
                                         ' Values pass through Single, so only about seven
                                         ' significant digits survive. Zero is written as "0".
@@ -159,7 +159,7 @@ AppendData:
             For k = 0 To UBound(xlwkbk) - 1
                 selfAppend.WriteLine(xlwkbk(k))
             Next
-            selfAppend.WriteLine("<ss:Worksheet ss:Name=""" + SheetName + """>")
+            selfAppend.WriteLine("<ss:Worksheet ss:Name=""" + Security.SecurityElement.Escape(SheetName) + """>")
             selfAppend.WriteLine("  <ss:Table>")
             For k = 0 To grdView.Columns.Count - 1
                 If grdView.Item(k, 2).Value <> Nothing Then
@@ -174,7 +174,7 @@ AppendData:
             selfAppend.WriteLine("    <ss:Row>")
             For k = 0 To grdView.Columns.Count - 1
                 If grdView.Columns(k).Visible And grdView.Columns(k).HeaderText <> Nothing Then
-                    selfAppend.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", grdView.Columns(k).HeaderText))
+                    selfAppend.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(grdView.Columns(k).HeaderText)))
                 End If
             Next
             selfAppend.WriteLine("    </ss:Row>")
@@ -196,7 +196,7 @@ AppendData:
                                 Sauce = grdView.Item(p, j).Value.ToString
                                 If Sauce = Nothing Then Sauce = ""
                                 If Not IsNumeric(Sauce) Then
-                                    selfAppend.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Sauce))
+                                    selfAppend.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & thisColumnType(p) & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce)))
                                 Else
                                     ' Same number formatting as in the create branch.
                                     Dim y As Single, z As Single, Res1 As Boolean
@@ -360,7 +360,7 @@ GotRowCount:
                 self.WriteLine("      <ss:Alignment ss:Vertical=""Center"" ss:WrapText=""1""/>")
                 self.WriteLine("    </ss:Style>")
                 self.WriteLine("  </ss:Styles>")
-                self.WriteLine("<ss:Worksheet ss:Name=""" + SheetName + """>")
+                self.WriteLine("<ss:Worksheet ss:Name=""" + Security.SecurityElement.Escape(SheetName) + """>")
                 self.WriteLine("  <ss:Table>")
                 For k = 0 To NoOfColumns
                     self.WriteLine(String.Format("    <ss:Column ss:Width=""" & Format(ColumnWidth(k), "") & """/>"))
@@ -371,7 +371,7 @@ GotRowCount:
                 For k = 0 To UBound(cells)
                     Sauce2 = cells(k)
                     If Sauce2 <> "" Then
-                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Sauce2))
+                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce2)))
                     End If
                 Next
                 self.WriteLine("    </ss:Row>")
@@ -385,9 +385,9 @@ GotRowCount:
                         Sauce2 = cells(k)
                         If Not IsNumeric(Sauce2) Then
                             If IsDate(Sauce2) Then
-                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Sauce2))
+                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce2)))
                             Else
-                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Sauce2))
+                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce2)))
                             End If
                         Else
                             Dim y As Single, z As Single, Res1 As Boolean
@@ -441,7 +441,7 @@ AppendData:
                 For k = 0 To UBound(xlwkbk) - 1
                     self.WriteLine(xlwkbk(k))
                 Next
-                self.WriteLine("<ss:Worksheet ss:Name=""" + SheetName + """>")
+                self.WriteLine("<ss:Worksheet ss:Name=""" + Security.SecurityElement.Escape(SheetName) + """>")
 
                 self.WriteLine("  <ss:Table>")
                 For k = 0 To NoOfColumns
@@ -452,7 +452,7 @@ AppendData:
                 For k = 0 To UBound(cells)
                     Sauce2 = cells(k)
                     If Sauce2 <> "" Then
-                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Sauce2))
+                        self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "1" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce2)))
                     End If
                 Next
                 self.WriteLine("    </ss:Row>")
@@ -463,9 +463,9 @@ AppendData:
                         Sauce2 = cells(k)
                         If Not IsNumeric(Sauce2) Then
                             If IsDate(Sauce2) Then
-                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Sauce2))
+                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce2)))
                             Else
-                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Sauce2))
+                                self.WriteLine(String.Format("      <ss:Cell ss:StyleID=""" & "2" & """><ss:Data ss:Type=""" & "String" & """>{0}</ss:Data></ss:Cell>", Security.SecurityElement.Escape(Sauce2)))
                             End If
                         Else
                             Dim y As Single, z As Single, Res1 As Boolean
