@@ -138,11 +138,10 @@ Public Class MacroFilesExportVariablesTests
         Dim book = Directory.GetFiles(TestSupport.WorkDir, "export_analysis_*.xlsx").Single()
         CollectionAssert.AreEqual({"Results", "name" & vbTab & "value", "x" & vbTab & "1.5"}, File.ReadAllLines(book).Take(3).ToArray())
         Dim sheet = File.ReadAllText(xml)
-        StringAssert.Contains(sheet, "<ss:Data ss:Type=""Number"">1.5</ss:Data>")
         ' Names and text are escaped, so the workbook reads as XML.
-        Dim book2 = System.Xml.Linq.XDocument.Parse(sheet)
-        CollectionAssert.AreEqual({"Q&A"}, book2.Descendants().Where(Function(e) e.Name.LocalName = "Worksheet").Select(Function(e) e.Attributes().First().Value).ToArray())
-        Assert.IsTrue(book2.Descendants().Any(Function(e) e.Value = "R&D"))
+        StringAssert.Contains(sheet, "<ss:Worksheet ss:Name=""Q&amp;A"">")
+        StringAssert.Contains(sheet, "<ss:Data ss:Type=""Number"">1.5</ss:Data>")
+        Assert.IsTrue(System.Xml.Linq.XDocument.Parse(sheet).Descendants().Any(Function(e) e.Value = "R&D"))
         ' A workbook held open elsewhere is reported, and the macro stops.
         Dim message = AnswerMessageBox("OK")
         Using held As New FileStream(xml, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
